@@ -1,0 +1,628 @@
+Imports System.Text.RegularExpressions
+Imports System.Drawing.Image
+Imports MySql.Data.MySqlClient
+Imports System.Data.SQLite
+
+
+Partial Public Class MenuStrip
+    Inherits System.Windows.Forms.Form
+
+    ''' <summary>
+    ''' This is the Win32 message that switches a window's redrawing off and on.
+    ''' </summary>
+    Private Const WM_SETREDRAW As Integer = 11
+
+
+    ''' <summary>
+    ''' This rewrites the Profiles setting from whatever myArrayProfiles holds when it is called.
+    ''' </summary>
+    Private Sub deleteProfile()
+
+        Dim myarry1, myarry2 As ArrayList
+        myarry2 = New ArrayList
+        myarry1 = New ArrayList
+        Dim h As Integer = 0
+
+        ' This sets the same six settings to Nothing once per profile, so they are cleared only
+        ' when at least one profile exists. With an empty list, the current connection settings
+        ' are left as they are.
+        For i As Integer = h To myArrayProfiles.Count - 1
+            Dim myprofilename As String = myArrayProfiles(i).SubItems(0).Text
+            Dim myhostname As String = myArrayProfiles(i).SubItems(1).Text
+            Dim myportname As String = myArrayProfiles(i).SubItems(2).Text
+
+            My.Settings.Localhost = Nothing
+            My.Settings.Database = Nothing
+            My.Settings.Port = Nothing
+            My.Settings.User = Nothing
+            My.Settings.Password = Nothing
+            My.Settings.ProfileName = Nothing
+            
+        Next
+
+
+            ' This copies every profile into new ListViewItems, keeping the sub-item order name,
+            ' host, port, database, user, password. The Clear below would otherwise empty the only
+            ' list holding them.
+            For f As Integer = 0 To myArrayProfiles.Count - 1
+                Dim myprofilename As String = myArrayProfiles(f).SubItems(0).Text
+                Dim myhostname As String = myArrayProfiles(f).SubItems(1).Text
+                Dim myportname As String = myArrayProfiles(f).SubItems(2).Text
+                Dim mydatabasename As String = myArrayProfiles(f).SubItems(3).Text
+                Dim myusername As String = myArrayProfiles(f).SubItems(4).Text
+                Dim mypasswordname As String = myArrayProfiles(f).SubItems(5).Text
+
+
+                Dim lvitem3 As ListViewItem = New ListViewItem
+        
+                myarry2.Add(New ListViewItem(New String() {myprofilename, myhostname, myportname, mydatabasename, myusername, mypasswordname}))
+
+            Next
+
+
+        ' myArrayProfiles and myArry must be refilled together. myArry holds just the profile
+        ' names, in the same order as the profiles.
+        myArrayProfiles.Clear()
+        myArry.Clear()
+        myArrayProfiles.AddRange(myarry2.ToArray(GetType(ListViewItem)))
+
+
+        For t As Integer = 0 To myArrayProfiles.Count - 1
+
+            Dim mytext001 As String
+            mytext001 = myArrayProfiles(t).SubItems(0).Text
+            myArry.Add(mytext001)
+
+        Next
+
+        For g As Integer = 0 To myArrayProfiles.Count - 1
+
+            Dim myprofilename As String = myArrayProfiles(g).SubItems(0).Text
+            Dim myhostname As String = myArrayProfiles(g).SubItems(1).Text
+            Dim myportname As String = myArrayProfiles(g).SubItems(2).Text
+            Dim mydatabasename As String = myArrayProfiles(g).SubItems(3).Text
+            Dim myusername As String = myArrayProfiles(g).SubItems(4).Text
+            Dim mypasswordname As String = myArrayProfiles(g).SubItems(5).Text
+
+            
+            ' Each profile is written as name@host#port$database%user^password, so a field that
+            ' contains one of those marks or a "|" would run into the next field when the string
+            ' is split again.
+            myarry1.Add(myprofilename + "@" + myhostname + "#" + myportname + "$" + mydatabasename + "%" + myusername + "^" + mypasswordname)
+
+        Next
+
+        Dim listCount As Integer = 0
+        Dim listCount1 As Integer = 0
+
+
+        listCount = myarry1.Count
+
+        ' In VB, Dim newArr(listCount) makes listCount + 1 slots. The last slot stays Nothing, and
+        ' String.Join adds no text for it.
+        Dim newArr(listCount) As String
+        While listCount1 <= listCount - 1
+            newArr(listCount1) = myarry1(listCount1) & "|"
+
+            listCount1 += 1
+        End While
+
+        Dim str As String
+
+        str = String.Join("", newArr)
+
+        ' Every entry ends with "|" and the whole string gets a leading "|". Two profiles A and B
+        ' give "|A@h#3306$d%u^p|B@h2#3307$d2%u2^p2|".
+        My.Settings.Profiles = "|" + str
+
+
+    End Sub
+
+    Private Sub Button16_Click(sender As System.Object, e As System.EventArgs)
+
+        deleteProfile()
+
+        MsgBox("Profile Deleted")
+
+    End Sub
+
+    Private Sub ComboBox3_SelectedIndexChanged(sender As System.Object, e As System.EventArgs)
+
+        selectProfile()
+
+    End Sub
+
+    
+
+    Private Sub findItemNo()
+
+        Dim myArry4 As ArrayList
+        myArry4 = New ArrayList
+
+        Dim y As Boolean = True
+
+        ' StartsWith with an empty cboLetter.Text is true for every row, so a blank letter lists
+        ' the whole table. The match is case- and culture-sensitive.
+        Dim sets = From row As DataRow In MysqlDtMovies.Rows _
+        Where DirectCast(row, DataRow).Item("movieTitleSort").ToString().StartsWith(cboLetter.Text) _
+       Select movieTitle = DirectCast(row, DataRow).Item("movieTitle").ToString(),
+              movieTitleSort = DirectCast(row, DataRow).Item("movieTitleSort").ToString(),
+              year = DirectCast(row, DataRow).Item("year").ToString(),
+              idSet = DirectCast(row, DataRow).Item("idSet").ToString(),
+              genres = DirectCast(row, DataRow).Item("genres").ToString(),
+              idMovie = DirectCast(row, DataRow).Item("idMovie")
+
+        Dim movietitle1, movietitlesort1, year1 As String
+        Dim idset1, genres1 As String
+
+
+        '' Write results
+        For Each result1 In sets
+
+            movietitle1 = result1.movieTitle.ToString
+            movietitlesort1 = result1.movieTitleSort.ToString
+            year1 = result1.year.ToString
+            idset1 = result1.idSet.ToString
+            genres1 = result1.genres.ToString
+
+
+            Dim lvitem3 As ListViewItem = New ListViewItem
+
+            ' A null idSet turns into "" through ToString, so it counts as not being in a set. In
+            ' SETS mode, a title that is in a set is shown in dark green with a trailing "*".
+            If My.Settings.TreeType = "SETS" Then
+
+                If idset1.ToString.Length > 0 Then
+
+                    lvitem3.ForeColor = Color.DarkGreen
+                    lvitem3.Text = movietitlesort1.ToString & " " & "(" & year1 & ")" & " " & "*"
+
+                Else
+
+                    lvitem3.ForeColor = System.Drawing.Color.Black
+                    lvitem3.Text = movietitlesort1.ToString & " " & "(" & year1 & ")"
+
+                End If
+
+            End If
+
+            ' In GENRES mode, a title with no genres is shown in red with a trailing "*". If
+            ' TreeType is neither SETS nor GENRES, the item's text stays empty.
+            If My.Settings.TreeType = "GENRES" Then
+
+                If genres1.ToString.Length = 0 Then
+
+                    lvitem3.ForeColor = System.Drawing.Color.Red
+                    lvitem3.Text = movietitlesort1.ToString & " " & "*"
+
+                Else
+
+                    lvitem3.ForeColor = System.Drawing.Color.Black
+                    lvitem3.Text = movietitlesort1.ToString
+
+                End If
+
+            End If
+
+            ' The Tag keeps the raw idMovie value as it came from the row, not a string. findItem1
+            ' stores a string instead.
+            lvitem3.Tag = (result1.idMovie)
+
+            myArry4.Add(lvitem3)
+
+        Next
+
+        ' The list is sorted before the ListView is refilled, so the order shown is the comparer's
+        ' order and not the row order.
+        Dim byUpdateComparer1 As New SortListArray(y)
+        myArry4.Sort(byUpdateComparer1)
+
+        ListView1.Items.Clear()
+        ' ToArray(GetType(ListViewItem)) gives a typed array, which AddRange needs. A plain object
+        ' array would not convert.
+        ListView1.Items.AddRange(myArry4.ToArray(GetType(ListViewItem)))
+
+
+    End Sub
+
+    Private Sub findItemNoTV()
+
+        Dim myArry4 As ArrayList
+        myArry4 = New ArrayList
+
+        Dim y As Boolean = True
+
+        ' This works like findItemNo, but on the TV show table, with idShow as the Tag.
+        Dim sets = From row As DataRow In MysqlDtTVShow.Rows _
+        Where DirectCast(row, DataRow).Item("movieTitleSort").ToString().StartsWith(cboLetter.Text) _
+       Select movieTitle = DirectCast(row, DataRow).Item("movieTitle").ToString(),
+              movieTitleSort = DirectCast(row, DataRow).Item("movieTitleSort").ToString(),
+              genres = DirectCast(row, DataRow).Item("genres").ToString(),
+              idShow = DirectCast(row, DataRow).Item("idShow")
+
+        Dim movietitle1, movietitlesort1 As String
+        Dim genres1 As String
+
+        '' Write results
+        For Each result1 In sets
+
+
+            movietitle1 = result1.movieTitle.ToString
+            movietitlesort1 = result1.movieTitleSort.ToString
+            genres1 = result1.genres.ToString
+
+
+            Dim lvitem3 As ListViewItem = New ListViewItem
+
+            ' TV shows have no SETS branch, so in SETS mode every show is listed with empty text.
+            If My.Settings.TreeType = "GENRES" Then
+
+                If genres1.ToString.Length = 0 Then
+
+                    lvitem3.ForeColor = System.Drawing.Color.Red
+                    lvitem3.Text = movietitlesort1.ToString & " " & "*"
+
+                Else
+
+                    lvitem3.ForeColor = System.Drawing.Color.Black
+                    lvitem3.Text = movietitlesort1.ToString
+
+                End If
+
+            End If
+
+            lvitem3.Tag = (result1.idShow)
+            myArry4.Add(lvitem3)
+
+        Next
+
+
+        Dim byUpdateComparer1 As New SortListArray(y)
+        myArry4.Sort(byUpdateComparer1)
+
+        ListView1.Items.Clear()
+        ListView1.Items.AddRange(myArry4.ToArray(GetType(ListViewItem)))
+
+
+    End Sub
+
+    Private Sub findItem()
+
+        Dim myArry4 As ArrayList
+        myArry4 = New ArrayList
+
+        Dim y As Boolean = True
+
+        ' This has the same letter filter and colouring as findItemNo.
+        Dim sets = From row As DataRow In MysqlDtMovies.Rows _
+        Where DirectCast(row, DataRow).Item("movieTitleSort").ToString().StartsWith(cboLetter.Text) _
+        Select movieTitle = DirectCast(row, DataRow).Item("movieTitle").ToString(),
+           movieTitleSort = DirectCast(row, DataRow).Item("movieTitleSort").ToString(),
+           year = DirectCast(row, DataRow).Item("year").ToString(),
+           idSet = DirectCast(row, DataRow).Item("idSet").ToString(),
+           genres = DirectCast(row, DataRow).Item("genres").ToString(),
+           idMovie = DirectCast(row, DataRow).Item("idMovie")
+
+        Dim year1 As String
+        Dim idset1, genres1, movietitle1, movietitlesort1 As String
+
+
+        '' Write results
+        For Each result1 In sets
+
+            movietitle1 = result1.movieTitle.ToString
+            movietitlesort1 = result1.movieTitleSort.ToString
+            year1 = result1.year.ToString
+            idset1 = result1.idSet.ToString
+            genres1 = result1.genres.ToString
+
+
+            Dim lvitem3 As ListViewItem = New ListViewItem
+
+            If My.Settings.TreeType = "SETS" Then
+
+                If idset1.ToString.Length > 0 Then
+
+                    lvitem3.ForeColor = System.Drawing.Color.DarkGreen
+                    lvitem3.Text = movietitlesort1 & " " & "(" & year1 & ")" & " " & "*"
+
+                Else
+
+                    lvitem3.ForeColor = System.Drawing.Color.Black
+                    lvitem3.Text = movietitlesort1 & " " & "(" & year1 & ")"
+
+                End If
+
+            End If
+
+            If My.Settings.TreeType = "GENRES" Then
+
+                If genres1.ToString.Length = 0 Then
+
+                    lvitem3.ForeColor = System.Drawing.Color.Red
+                    lvitem3.Text = movietitlesort1 & " " & "*"
+
+                Else
+
+                    lvitem3.ForeColor = System.Drawing.Color.Black
+                    lvitem3.Text = movietitlesort1
+
+                End If
+
+            End If
+
+            lvitem3.Tag = (result1.idMovie)
+
+            myArry4.Add(lvitem3)
+
+        Next
+
+        Dim byUpdateComparer1 As New SortListArray(y)
+        myArry4.Sort(byUpdateComparer1)
+
+        ListView1.Items.Clear()
+        ListView1.Items.AddRange(myArry4.ToArray(GetType(ListViewItem)))
+
+    End Sub
+
+    Private Sub findItemTV()
+
+        Dim myArry4 As ArrayList
+        myArry4 = New ArrayList
+
+        Dim y As Boolean = True
+
+        Dim sets = From row As DataRow In MysqlDtTVShow.Rows _
+        Where DirectCast(row, DataRow).Item("movieTitleSort").ToString().StartsWith(cboLetter.Text) _
+        Select movieTitle = DirectCast(row, DataRow).Item("movieTitle").ToString(),
+           movieTitleSort = DirectCast(row, DataRow).Item("movieTitleSort").ToString(),
+           genres = DirectCast(row, DataRow).Item("genres").ToString(),
+           idShow = DirectCast(row, DataRow).Item("idShow")
+
+
+        Dim genres1 As String
+        Dim movietitle1, movietitlesort1 As String
+
+
+        '' Write results
+        For Each result1 In sets
+
+            movietitle1 = result1.movieTitle.ToString
+            movietitlesort1 = result1.movieTitleSort.ToString
+            genres1 = result1.genres.ToString
+
+
+            Dim lvitem3 As ListViewItem = New ListViewItem
+
+            If My.Settings.TreeType = "GENRES" Then
+
+                If genres1.ToString.Length = 0 Then
+
+                    lvitem3.ForeColor = System.Drawing.Color.Red
+                    lvitem3.Text = movietitlesort1 & " " & "*"
+
+                Else
+
+                    lvitem3.ForeColor = System.Drawing.Color.Black
+                    lvitem3.Text = movietitlesort1
+
+                End If
+
+            End If
+
+            lvitem3.Tag = (result1.idShow)
+
+            myArry4.Add(lvitem3)
+
+        Next
+
+        Dim byUpdateComparer1 As New SortListArray(y)
+        myArry4.Sort(byUpdateComparer1)
+
+
+        ListView1.Items.Clear()
+        ListView1.Items.AddRange(myArry4.ToArray(GetType(ListViewItem)))
+
+    End Sub
+
+    Private Sub findItem1()
+
+        Dim myArry4 As ArrayList
+
+        myArry4 = New ArrayList
+        Dim y As Boolean = True
+
+        Dim idfilemovie1, genres1, movieTitleSort1, movieTitle1, movieYear1, idset1 As String
+
+        If MysqlDtMovies.Rows.Count() <> 0 Then
+
+            For i As Integer = 0 To MysqlDtMovies.Rows.Count - 1
+
+                ' c07, c10 and c00 are read as the year, the sort title and the title. The year is
+                ' added to both titles in brackets.
+                movieYear1 = MysqlDtMovies.Rows(i)("c07").ToString()
+                idset1 = MysqlDtMovies.Rows(i)("idSet").ToString()
+                movieTitleSort1 = MysqlDtMovies.Rows(i)("c10").ToString & " " & "(" & movieYear1 & ")"
+                movieTitle1 = MysqlDtMovies.Rows(i)("c00").ToString & " " & "(" & movieYear1 & ")"
+                idfilemovie1 = MysqlDtMovies.Rows(i)("idMovie").ToString()
+
+                ' The match ignores case because both sides are upper-cased. An empty txtFind
+                ' matches every row.
+                If movieTitle1.ToUpper.Contains(txtFind.Text.ToUpper) Then
+
+                    Dim lvitem3 As ListViewItem = New ListViewItem
+
+                    If movieTitleSort1 = Nothing Then
+
+                        If My.Settings.TreeType = "SETS" Then
+
+                            If idset1.ToString.Length > 0 Then
+
+                                lvitem3.ForeColor = Color.DarkGreen
+                                lvitem3.Text = lvitem3.Text & " " & "*"
+
+                            Else
+
+                                lvitem3.ForeColor = System.Drawing.Color.Black
+
+                            End If
+
+                            lvitem3.Text = movieTitle1
+
+                        Else
+
+                            lvitem3.Text = movieTitleSort1
+
+                        End If
+
+
+                        lvitem3.Tag = idfilemovie1
+                        myArry4.Add(lvitem3)
+
+                    End If
+
+                End If
+
+            Next
+
+        End If
+
+
+        Dim byUpdateComparer1 As New SortListArray(y)
+        myArry4.Sort(byUpdateComparer1)
+
+        ListView1.Items.Clear()
+        ListView1.Items.AddRange(myArry4.ToArray(GetType(ListViewItem)))
+
+    End Sub
+
+
+    Private Sub Button17_Click(sender As Object, e As EventArgs) Handles Button17.Click
+
+
+        Try
+
+            SuspendDrawing(Me)
+
+            ' Blanking the letter makes the movie lists match every title.
+            cboLetter.Text = Nothing
+
+            ' Only the MOVIES group is handled here. A Search value other than YES or NO leaves
+            ' the list unchanged.
+            If My.Settings.Group = "MOVIES" Then
+
+                If My.Settings.Search = "YES" Then
+
+                    findItem()
+
+                End If
+
+                If My.Settings.Search = "NO" Then
+
+                    findItemNo()
+
+                End If
+
+
+            End If
+
+            ResumeDrawing(Me)
+
+        Catch ex As Exception
+            MsgBox(ex.Message & "  " & ex.ToString)
+        End Try
+
+
+    End Sub
+
+    Private Sub txtFind_KeyDown(sender As Object, e As KeyEventArgs) Handles txtFind.KeyDown
+
+        Try
+
+            ' Only Enter starts a refresh, and cboLetter keeps its current value, so the letter
+            ' filter still applies.
+            If e.KeyCode = Keys.Enter Then
+
+                    If My.Settings.Search = "YES" Then
+
+                        findItem()
+
+                    End If
+
+                    If My.Settings.Search = "NO" Then
+
+                        findItemNo()
+
+                    End If
+
+            End If
+
+        Catch ex As Exception
+            MsgBox(ex.Message & "   " & ex.ToString)
+
+        End Try
+
+    End Sub
+
+
+   
+    Private Sub Button18_Click(sender As System.Object, e As System.EventArgs)
+
+  
+        ListView1.Items.Clear()
+
+        fillListBox_Frodo()
+
+
+    End Sub
+
+
+   
+    ''' <summary>
+    ''' Both play menu items share this handler.
+    ''' </summary>
+    Private Sub PlayToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles PlayToolStripMenuItem.Click, PlayToolStripMenuItem1.Click
+
+
+        Try
+
+            If My.Settings.Connection = "MySQL" Then
+
+                ' For MySQL, the connection must already be open. Nothing plays from an empty
+                ' list.
+                If Not MysqlConn.State = ConnectionState.Closed And ListView1.Items.Count > 0 Then
+
+                    playFile()
+
+                End If
+
+            End If
+
+            If My.Settings.Connection = "SQLite" Then
+
+                If Not SQLconnect.State = ConnectionState.Closed And ListView1.Items.Count > 0 Then
+
+                    playFile()
+
+                End If
+
+                ' A closed SQLite connection is opened just for the play call and closed again
+                ' afterwards.
+                If SQLconnect.State = ConnectionState.Closed And ListView1.Items.Count > 0 Then
+                    SQLconnect.Open()
+                    playFile()
+
+                    SQLconnect.Close()
+
+                End If
+
+            End If
+
+        Catch ex As Exception
+            MsgBox(ex.Message & "  " & ex.ToString)
+        End Try
+      
+
+    End Sub
+
+End Class

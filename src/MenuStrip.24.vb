@@ -1,0 +1,502 @@
+Imports MySql.Data.MySqlClient
+
+Partial Public Class MenuStrip
+    Inherits System.Windows.Forms.Form
+
+    Private Sub MenuClickhandler_TV(sender As Object, e As EventArgs)
+        'the value for the original MenuItem clicked
+        SuspendDrawing(Me)
+        ' The menu item's Tag holds the target genre id and its Text holds the genre name. Both
+        ' are read late-bound from the untyped sender.
+        Dim mysender As String = sender.tag.ToString
+
+        'gerne movie?
+        Dim text_1 As String = sender.text.ToString
+        'find movie
+        Dim intL As Integer
+        If Not TreeView1.SelectedNode Is Nothing Then
+            Dim txt As String = TreeView1.SelectedNode.Tag
+            Dim myText1 As String = TreeView1.SelectedNode.Text
+            Dim _listshows As New ArrayList
+            ' A node tag is "<id>|SET" for a genre node and "<id>|ITEMS" for a title under a
+            ' genre. The id is everything before the first "|". The two checks are separate Ifs,
+            ' so a tag containing both markers runs both branches.
+            If txt.Contains("|SET") Then
+                'A.) update genre  of selected node
+                intL = txt.IndexOf("|")
+                myText = txt.Substring(0, intL)
+                ' This query is deferred and runs only at the For Each below. That loop still
+                ' reads the in-memory link table, which is not refilled until after the commit. So
+                ' it lists every show of the source genre even though the DELETE has already
+                ' removed those links from the database.
+                Dim numbers = From row As DataRow In MysqlDtGenreslinktvshow.Rows _
+                          Where row.Item("idGenre") = myText _
+                          Select idGenre = row.Item("idGenre"), idShow = row.Item("idShow")
+                'Delete databaseitem in table genrelinktvshow
+                Dim cmd As New MySqlCommand("DELETE FROM genrelinktvshow WHERE idGenre = ?idGenre", MysqlConn)
+                cmd.Parameters.AddWithValue("?idGenre", myText)
+                cmd.ExecuteNonQuery()
+                'Insert database on table genrelinktvshow
+                trans = MysqlConn.BeginTransaction()
+                ' The command object is shared by all handlers. Each use resets its Transaction,
+                ' CommandText and Connection before executing.
+                command.Transaction = trans
+                'compare dtgenrelinkmovie
+                command.CommandText = "INSERT INTO genrelinktvshow (idGenre,idShow) VALUES (?idGenre,?idShow)"
+                command.Connection = MysqlConn
+                For Each number In numbers
+                    Dim choice As String = number.idShow
+                    ' Shows already linked to the target genre get no second link and are left out
+                    ' of the list whose c08 is rebuilt.
+                    Dim myResult = From row As DataRow In MysqlDtGenreslinktvshow.Rows _
+                                                     Where row.Item("idGenre") = mysender And row.Item("idShow") = choice _
+                                                     Select idShow = row.Item("idShow"), idGenre = row.Item("idGenre")
+                    If (myResult.Count = 0) Then
+                        _listshows.Add(number.idShow)
+                        command.Parameters.AddWithValue("?idGenre", mysender)
+                        command.Parameters.AddWithValue("?idShow", number.idShow)
+                        command.ExecuteNonQuery()
+                        ' AddWithValue adds a new parameter on every call, so the shared command
+                        ' must be cleared after each execute. Otherwise the next row would add a
+                        ' second parameter with the same name.
+                        command.Parameters.Clear()
+                    End If
+                Next
+
+                trans.Commit()
+                trans.Dispose()
+                'A2.) update genre  of other items in tree view
+                'update HERE: select GENRES
+
+                MysqlDtGenres.Rows.Clear()
+                MysqlDtGenreslinktvshow.Rows.Clear()
+                MySqlDataAdapter10.Fill(MysqlDtGenres)
+                MySqlDataAdapter15.Fill(MysqlDtGenreslinktvshow)
+
+                trans = MysqlConn.BeginTransaction()
+                command.Transaction = trans
+                command.CommandText = "UPDATE tvshow SET c08 = ?c08 WHERE idShow = ?idShow"
+                command.Connection = MysqlConn
+                For Each line In _listshows
+
+                    Dim choice2 = line.ToString
+
+                    Dim Result1 = From row1 As DataRow In MysqlDtGenreslinktvshow.Rows _
+                                  Where row1.Item("idShow") = choice2 _
+                                  Select idShow = row1.Item("idShow"), idGenre = row1.Item("idGenre")
+
+                    Dim movieresult1 = From row10 As DataRow In MysqlDtGenres.Rows _
+                                       Select idGenre = row10.Item("idGenre"), strGenre = row10.Item("strGenre")
+
+                    Dim join1 = From row1 In Result1 _
+                                Join row10 In movieresult1 On row1.idGenre Equals row10.idGenre _
+                                Select row10.strGenre
+
+                    ' Rebuilds the show's genre text from its current links in link-table order.
+                    ' For example, links to "Drama" and "Comedy" give "Drama / Comedy". A show
+                    ' with no links gets an empty string.
+                    Dim showstrings1 As String = String.Join(" / ", join1)
+
+                    command.Parameters.AddWithValue("?c08", showstrings1)
+                    command.Parameters.AddWithValue("?idShow", choice2)
+                    command.ExecuteNonQuery()
+                    command.Parameters.Clear()
+                Next
+                trans.Commit()
+                trans.Dispose()
+
+            End If
+            'end of SET
+
+            If txt.Contains("|ITEMS") Then
+                ' The parent of a title node is its genre node. Its tag id is the genre the show
+                ' is moved out of, even though the variable below is called selected_show_id.
+                Dim levelMovie As String = TreeView1.SelectedNode.Parent.Text
+                Dim levelINT As String = TreeView1.SelectedNode.Parent.Tag
+                Dim g As Integer = levelINT.IndexOf("|")
+                Dim selected_show_id As String = levelINT.Substring(0, g)
+                intL = txt.IndexOf("|")
+                myText = txt.Substring(0, intL)
+                Dim numbers = From row As DataRow In MysqlDtGenreslinktvshow.Rows _
+                            Where row.Item("idGenre") = mysender And row.Item("idShow") = myText _
+                            Select idShow = row.Item("idShow"), idGenre = row.Item("idGenre")
+
+                'add if unique
+                If numbers.Count = 1 Then
+                    MsgBox("This genre for TV Series  """ & myText1 & """ already exist")
+                    Exit Sub
+                Else
+                    ' Moves the show: first the link to the parent genre is removed, then the link
+                    ' to the target genre is added.
+                    Dim cmd As New MySqlCommand("DELETE FROM genrelinktvshow WHERE idGenre = ?idGenre AND idShow = ?idShow", MysqlConn)
+                    cmd.Parameters.AddWithValue("?idGenre", selected_show_id)
+                    cmd.Parameters.AddWithValue("?idShow", myText)
+                    cmd.ExecuteNonQuery()
+
+                    'insert on database
+                    Dim cmd1 As New MySqlCommand("INSERT INTO genrelinktvshow (idGenre,idShow) VALUES (?idGenre,?idShow)", MysqlConn)
+                    cmd1.Parameters.AddWithValue("?idGenre", mysender)
+                    cmd1.Parameters.AddWithValue("?idShow", myText)
+                    cmd1.ExecuteNonQuery()
+                End If
+                'end: add if unique
+
+
+                'update database table database tvshow
+
+                'add indien niet aanwezig
+
+                MysqlDtGenres.Rows.Clear()
+                ' Refilled so the c08 text below includes the link just inserted and no longer
+                ' includes the removed one.
+                MysqlDtGenreslinktvshow.Rows.Clear()
+                MySqlDataAdapter10.Fill(MysqlDtGenres)
+                MySqlDataAdapter15.Fill(MysqlDtGenreslinktvshow)
+
+                Dim Result = From row As DataRow In MysqlDtGenreslinktvshow.Rows _
+                              Where row.Item("idShow") = myText _
+                              Select idShow = row.Item("idShow"), idGenre = row.Item("idGenre")
+
+                Dim movieresult = From row1 As DataRow In MysqlDtGenres.Rows _
+                                   Select idGenre = row1.Item("idGenre"), strGenre = row1.Item("strGenre")
+
+                Dim [join] = From row In Result _
+                            Join row1 In movieresult On row.idGenre Equals row1.idGenre _
+                            Select row1.strGenre
+                Dim showstring As String = String.Join(" / ", [join])
+
+                Dim cmd2 As New MySqlCommand("UPDATE tvshow SET c08 = ?c08 WHERE idShow = ?idShow", MysqlConn)
+                cmd2.Parameters.AddWithValue("?c08", showstring)
+                cmd2.Parameters.AddWithValue("?idShow", myText)
+                cmd2.ExecuteNonQuery()
+            End If
+
+            'retreive movie and repopulate datagridview------------------------------------
+            MysqlDtTVShow.Rows.Clear()
+            MySqlDataAdapter12.Fill(MysqlDtTVShow)
+            'update the combobox selection
+            getAutocomplete_Genres_TV()
+
+            '----------------------------------------------
+            'retreive genres and repopulate datagridview------------------------------------
+            '3. refill treeview
+            TreeView1.Nodes.Clear()
+            fillTreeView_Frodo_Genres_TV()
+        End If
+        ResumeDrawing(Me)
+
+    End Sub
+
+    Private Sub MenuClickhandler2(sender As Object, e As EventArgs)
+        'the value for the original MenuItem clicked
+        Dim mysender As String = sender.tag.ToString
+
+        'gerne movie?
+        Dim text_1 As String = sender.text.ToString
+        'find movie
+        Dim intL As Integer
+        If Not TreeView1.SelectedNode Is Nothing Then
+            Dim txt As String = TreeView1.SelectedNode.Tag
+            Dim myText1 As String = TreeView1.SelectedNode.Text
+            Dim _listMovies As New ArrayList
+            If txt.Contains("|SET") Then
+                'A.) update genre  of selected node
+                intL = txt.IndexOf("|")
+                myText = txt.Substring(0, intL)
+                ' This query is deferred. It is read in the loop below from the cached link table,
+                ' which still holds the source genre's movies after the DELETE. It must be read
+                ' before the table is cleared and refilled.
+                Dim numbers = From row As DataRow In MysqlDtGenreslinkmovie.Rows _
+                          Where row.Item("idGenre") = myText _
+                          Select idGenre = row.Item("idGenre"), idMovie = row.Item("idMovie")
+                'Delete databaseitem in table genrelinkmovie
+                Dim cmd As New MySqlCommand("DELETE FROM genrelinkmovie WHERE idGenre = ?idGenre", MysqlConn)
+                cmd.Parameters.AddWithValue("?idGenre", myText)
+                cmd.ExecuteNonQuery()
+                'Insert database on table genrelinkmovie
+                trans = MysqlConn.BeginTransaction()
+                command.Transaction = trans
+                'compare dtgenrelinkmovie
+                command.CommandText = "INSERT INTO genrelinkmovie (idGenre,idMovie) VALUES (?idGenre,?idMovie)"
+                command.Connection = MysqlConn
+                For Each number In numbers
+                    Dim choice As String = number.idMovie
+
+                    ' Movies already linked to the target genre get no second link and are left
+                    ' out of the list whose c14 is rebuilt.
+                    Dim myResult = From row As DataRow In MysqlDtGenreslinkmovie.Rows _
+                                                     Where row.Item("idGenre") = mysender And row.Item("idMovie") = choice _
+                                                     Select idMovie = row.Item("idMovie"), idGenre = row.Item("idGenre")
+                    If (myResult.Count = 0) Then
+                        _listMovies.Add(number.idMovie)
+                        command.Parameters.AddWithValue("?idGenre", mysender)
+                        command.Parameters.AddWithValue("?idMovie", number.idMovie)
+                        command.ExecuteNonQuery()
+                        command.Parameters.Clear()
+                    End If
+                Next
+
+                trans.Commit()
+                trans.Dispose()
+                'A2.) update genre  of other items in tree view
+                'update HERE: select GENRES
+
+                MysqlDtGenres.Rows.Clear()
+                MysqlDtGenreslinkmovie.Rows.Clear()
+                MySqlDataAdapter10.Fill(MysqlDtGenres)
+                MySqlDataAdapter11.Fill(MysqlDtGenreslinkmovie)
+
+                'update HERE: select GENRELINK
+                'Loop it
+
+                trans = MysqlConn.BeginTransaction()
+                command.Transaction = trans
+                command.CommandText = "UPDATE movie SET c14 = ?c14 WHERE idMovie = ?idMovie"
+                command.Connection = MysqlConn
+                For Each line In _listMovies
+
+                    Dim choice2 = line.ToString
+
+                    Dim Result1 = From row1 As DataRow In MysqlDtGenreslinkmovie.Rows _
+                                  Where row1.Item("idMovie") = choice2 _
+                                  Select idMovie = row1.Item("idMovie"), idGenre = row1.Item("idGenre")
+
+                    Dim movieresult1 = From row10 As DataRow In MysqlDtGenres.Rows _
+                                       Select idGenre = row10.Item("idGenre"), strGenre = row10.Item("strGenre")
+
+                    Dim join1 = From row1 In Result1 _
+                                Join row10 In movieresult1 On row1.idGenre Equals row10.idGenre _
+                                Select row10.strGenre
+
+                    ' Same rule as for shows. For example, links to "Action" and "Thriller" give
+                    ' "Action / Thriller". No links gives an empty string.
+                    Dim moviestrings1 As String = String.Join(" / ", join1)
+
+                    command.Parameters.AddWithValue("?c14", moviestrings1)
+                    command.Parameters.AddWithValue("?idMovie", choice2)
+                    command.ExecuteNonQuery()
+                    command.Parameters.Clear()
+                Next
+                trans.Commit()
+                trans.Dispose()
+
+                'retreive movie and repopulate datagridview------------------------------------
+                MysqlDtMovies.Rows.Clear()
+                MySqlDataAdapter1.Fill(MysqlDtMovies)
+                'update the combobox selection
+                getAutocomplete_Genres()
+
+                '----------------------------------------------
+                'retreive genres and repopulate datagridview------------------------------------
+                '3. refill treeview
+                TreeView1.Nodes.Clear()
+                fillTreeView_Frodo_Genres()
+                '----------------------------------------------
+
+            End If
+            'end of SET
+
+            If txt.Contains("|ITEMS") Then
+                Dim levelMovie As String = TreeView1.SelectedNode.Parent.Text
+                Dim levelINT As String = TreeView1.SelectedNode.Parent.Tag
+                Dim g As Integer = levelINT.IndexOf("|")
+                Dim selected_movie_id As String = levelINT.Substring(0, g)
+                intL = txt.IndexOf("|")
+                myText = txt.Substring(0, intL)
+                Dim numbers = From row As DataRow In MysqlDtGenreslinkmovie.Rows _
+                            Where row.Item("idGenre") = mysender And row.Item("idMovie") = myText _
+                            Select idMovie = row.Item("idMovie"), idGenre = row.Item("idGenre")
+
+                'add if unique
+                If numbers.Count = 1 Then
+                    MsgBox("This genre for movie  """ & myText1 & """ already exist")
+                    Exit Sub
+                Else
+                    ' Moves the movie: the link to the parent genre (selected_movie_id holds that
+                    ' genre's id) is dropped, then the target link is added.
+                    Dim cmd As New MySqlCommand("DELETE FROM genrelinkmovie WHERE idGenre = ?idGenre AND idMovie = ?idMovie", MysqlConn)
+                    cmd.Parameters.AddWithValue("?idGenre", selected_movie_id)
+                    cmd.Parameters.AddWithValue("?idMovie", myText)
+                    cmd.ExecuteNonQuery()
+
+                    'insert on database
+                    Dim cmd1 As New MySqlCommand("INSERT INTO genrelinkmovie (idGenre,idMovie) VALUES (?idGenre,?idMovie)", MysqlConn)
+                    cmd1.Parameters.AddWithValue("?idGenre", mysender)
+                    cmd1.Parameters.AddWithValue("?idMovie", myText)
+                    cmd1.ExecuteNonQuery()
+                End If
+                'end: add if unique
+
+
+                'update database table database movie
+
+                'add genre to database c14
+                'add indien niet aanwezig
+
+                MysqlDtGenres.Rows.Clear()
+                ' Refilled so the c14 text below reflects the move just made.
+                MysqlDtGenreslinkmovie.Rows.Clear()
+                MySqlDataAdapter10.Fill(MysqlDtGenres)
+                MySqlDataAdapter11.Fill(MysqlDtGenreslinkmovie)
+
+                Dim Result = From row As DataRow In MysqlDtGenreslinkmovie.Rows _
+                              Where row.Item("idMovie") = myText _
+                              Select idMovie = row.Item("idMovie"), idGenre = row.Item("idGenre")
+
+                Dim movieresult = From row1 As DataRow In MysqlDtGenres.Rows _
+                                   Select idGenre = row1.Item("idGenre"), strGenre = row1.Item("strGenre")
+
+                Dim [join] = From row In Result _
+                            Join row1 In movieresult On row.idGenre Equals row1.idGenre _
+                            Select row1.strGenre
+                Dim moviestring As String = String.Join(" / ", [join])
+
+                Dim cmd2 As New MySqlCommand("UPDATE movie SET c14 = ?c14 WHERE idMovie = ?idMovie", MysqlConn)
+                cmd2.Parameters.AddWithValue("?c14", moviestring)
+                cmd2.Parameters.AddWithValue("?idMovie", myText)
+                cmd2.ExecuteNonQuery()
+            End If
+
+            'retreive movie and repopulate datagridview------------------------------------
+            MysqlDtMovies.Rows.Clear()
+            MySqlDataAdapter1.Fill(MysqlDtMovies)
+            'update the combobox selection
+            getAutocomplete_Genres()
+
+            '----------------------------------------------
+            'retreive genres and repopulate datagridview------------------------------------
+            '3. refill treeview
+            TreeView1.Nodes.Clear()
+            fillTreeView_Frodo_Genres()
+
+        End If
+
+    End Sub
+    Private Sub MenuClickhandler11(sender As Object, e As EventArgs)
+        Dim mysender As String = sender.tag.ToString
+        Dim c As String = sender.text.ToString
+        MsgBox(c)
+
+        If Not TreeView1.SelectedNode Is Nothing Then
+            Dim txt As String = TreeView1.SelectedNode.Tag
+            Dim myText1 As String = TreeView1.SelectedNode.Text
+            If txt.Contains("|ITEMS") Then
+                'get id and name of movie
+                Dim levelMovie As String = TreeView1.SelectedNode.Parent.Text
+                MsgBox(levelMovie)
+                Dim intL As Integer = txt.IndexOf("|")
+                myText = txt.Substring(0, intL)
+                Dim Result = From row2 As DataRow In MysqlDtMovies.Rows _
+                                                                     Where row2.Item("idMovie") = myText _
+                                                                     Select idMovie = row2.Item("idMovie"), genremovie = (row2.Item("c14"))
+                MsgBox(myText)
+                trans = MysqlConn.BeginTransaction()
+                command.Transaction = trans
+                command.CommandText = "UPDATE movie SET c14 = ?c14 WHERE idMovie = ?idMovie"
+                command.Connection = MysqlConn
+                For Each row In Result
+                    MsgBox(row.ToString)
+                    If row.ToString.Length > 0 Then
+                        ' Strips the parent genre's name from the stored text, then tidies the
+                        ' leftover separators. For example, "Action / Drama / Comedy" without
+                        ' "Drama" becomes "Action /  / Comedy", and the next line turns it into
+                        ' "Action / Comedy".
+                        Dim text1 As String = row.genremovie.ToString.Replace(levelMovie, Nothing)
+                        Dim text2 As String = text1.ToString.Replace("/  /", "/").Trim
+                        ' If the removed genre was first, the text now starts with "/". For
+                        ' example, "Drama / Comedy" becomes "/ Comedy", and then "Comedy".
+                        ' Substring needs at least one character, so an empty result here throws.
+                        Dim text3 As String = text2.Substring(0, 1)
+                        Dim text4 As String
+                        If text3.Contains("/") Then
+                            text4 = text2.Substring(1, text2.Length - 1).Trim
+                            MsgBox("text4 = " & text4)
+                        Else
+                            text4 = text2
+                            MsgBox("text2 = " & text2)
+                        End If
+                        ' Looks at the last three characters to see whether the removed genre was
+                        ' last. For example, "Action / Drama" leaves "Action /". Text shorter than
+                        ' three characters throws here.
+                        Dim text5 As String = text4.Substring(text4.Length - 3, 3)
+                        Dim text6 As String
+                        If text5.Contains("/") Then
+                            'remove " / " at the end
+                            text6 = text4.Substring(0, text4.Length - 1).Trim
+                            MsgBox("text6 = " & text6)
+                        Else
+                            ' Appends the clicked genre name unless the text already contains it.
+                            ' Contains matches any substring, not only a whole genre name. For
+                            ' example, "Action / Comedy" with "Horror" becomes "Action / Comedy /
+                            ' Horror".
+                            text6 = text4 & " / " & c
+                            If text4.Contains(c) Then
+                                text6 = text4
+                            Else
+                                text6 = text4 & " / " & c
+                            End If
+                            MsgBox("text6 = " & text6)
+                            command.Parameters.AddWithValue("?c14", text6)
+                            command.Parameters.AddWithValue("?idMovie", myText)
+                            MsgBox(text6 & "==" & myText)
+                            command.ExecuteNonQuery()
+                            command.Parameters.Clear()
+                            trans.Commit()
+                            trans.Dispose()
+                        End If
+                    End If
+                Next
+
+                'A2.) update genre  of other items in tree view
+                'update HERE: select GENRELINK
+                'Loop it
+                trans1 = MysqlConn.BeginTransaction()
+                command.Transaction = trans1
+                command.CommandText = "DELETE FROM genrelinkmovie WHERE idGenre = ?idGenre AND idMovie = ?idMovie"
+                command.Connection = MysqlConn
+
+                ' The parent genre node's id is the genre whose link to this movie is deleted. The
+                ' clicked genre is then linked below.
+                Dim intM As Integer = TreeView1.SelectedNode.Parent.Tag.IndexOf("|")
+                Dim myText3 As String = TreeView1.SelectedNode.Parent.Tag.Substring(0, intM)
+                command.Parameters.AddWithValue("?idGenre", myText3)
+                command.Parameters.AddWithValue("?idMovie", myText)
+                command.ExecuteNonQuery()
+                command.Parameters.Clear()
+
+                trans1.Commit()
+                trans1.Dispose()
+
+                ' Adds the link to the clicked genre after the old link has been deleted.
+                Dim cmd As New MySqlCommand("INSERT INTO genrelinkmovie (idGenre,idMovie) VALUES (?idGenre,?idMovie)", MysqlConn)
+                cmd.Parameters.AddWithValue("?idGenre", mysender)
+                cmd.Parameters.AddWithValue("?idMovie", myText)
+                cmd.ExecuteNonQuery()
+
+            End If
+        End If
+
+    End Sub
+
+    Private Sub SsToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+
+    End Sub
+    Private Sub ToolStripButton3_Click(sender As System.Object, e As System.EventArgs)
+        ' A new, non-modal settings window opens on every click.
+        Dim frmsettings1 As New frmSettings
+        frmsettings1.Show()
+    End Sub
+
+    Private Sub fillCombo()
+        ' Only paths of type "movie" are listed, sorted by path. AddRange appends, so calling this
+        ' twice lists every path twice.
+        cboMain.Items.AddRange(( _
+        From row As DataRow In MysqlDtPath.Rows _
+        Where CType(row.Item("type"), String) = "movie" _
+        Order By row.Item("Path") _
+        Select CType(row.Item("Path"), String)).ToArray() _
+            )
+
+    End Sub
+
+End Class

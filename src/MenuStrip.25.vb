@@ -1,0 +1,519 @@
+Imports MySql.Data.MySqlClient.MySqlException
+Imports MySql.Data.MySqlClient
+Imports System.Data.OleDb
+Imports System.Data
+Imports System.Data.SQLite
+Imports System.Drawing.Drawing2D
+Imports System.Data.Odbc
+Imports System.Runtime.InteropServices
+
+Partial Public Class MenuStrip
+    Inherits System.Windows.Forms.Form
+
+    ''' <summary>
+    ''' Fills cboMain with TV show folder paths, sorted by path, by joining each show's c13 to the
+    ''' path table's idPath.
+    ''' </summary>
+    Private Sub fillComboTV()
+
+        'get the season
+        '------------------------------------------------------------------------------------------------------------------------------------------
+        Dim joinSeasonNew = From daTVShow In MysqlDtTVShow.Rows.Cast(Of DataRow)()
+                         Where daTVShow.Field(Of Integer?)("idShow") IsNot Nothing
+                         Select c00 = daTVShow("c00"),
+                            c01 = daTVShow("c01"),
+                            c02 = daTVShow("c02"),
+                            c03 = daTVShow("c03"),
+                            c04 = daTVShow("c04"),
+                            c05 = daTVShow("c05"),
+                            c06 = daTVShow("c06"),
+                            c07 = daTVShow("c07"),
+                            c08 = daTVShow("c08"),
+                            c14 = daTVShow("c14"),
+                            idShow = daTVShow("idShow"),
+                            c12 = daTVShow("c12"),
+                            c13 = daTVShow("c13")
+
+        Dim joinPath = From daPath In MysqlDtPath.Rows.Cast(Of DataRow)()
+                           Select idPath = daPath("idPath"),
+                           strPath = daPath("strPath")
+
+        ' Keys are compared as strings, so c13 and idPath match even if their column types differ.
+        ' A null c13 becomes "" and matches only a path whose idPath is also null.
+        Dim joinTVSeasonNew = From A In joinSeasonNew
+                          Join B In joinPath On A.c13.ToString Equals B.idPath.ToString
+                          Select A.idShow, B.strPath
+
+        ' Distinct drops repeated idShow and strPath pairs, but one path still appears twice if
+        ' two shows share it.
+        Dim getTVSeasonNew = (From tv In joinTVSeasonNew
+                            Select tv.idShow, tv.strPath).Distinct
+
+        For Each item In getTVSeasonNew
+        Next
+
+        ' The deferred query runs again here. AddRange appends to whatever cboMain already holds,
+        ' and CStr throws on a null strPath.
+        cboMain.Items.AddRange((From a In getTVSeasonNew Order By a.strPath Select CStr(a.strPath)).ToArray())
+
+    End Sub
+
+    Private Sub ToolStripButton1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton1.Click
+
+        Try
+
+            SuspendDrawing(Me)
+
+            ' Group and TreeType are set before the fills, since cboMain's handler and the list
+            ' loader read them to pick movie mode and set colouring.
+            My.Settings.Group = "MOVIES"
+            My.Settings.TreeType = "SETS"
+
+            Button21.Text = "Sets"
+            Button22.Visible = True
+
+            Panel1.SendToBack()
+            Panel4.SendToBack()
+            Me.PictureBox1.Image = Nothing
+            Me.Label14.Text = Nothing
+            Me.Label13.Text = Nothing
+            Me.Label12.Text = Nothing
+            Me.Label3.Text = Nothing
+            Me.Label4.Text = Nothing
+            Me.Label9.Text = Nothing
+            Me.Label2.Text = Nothing
+            Me.Label5.Text = Nothing
+            Me.Label9.Text = Nothing
+            Me.Label6.Text = Nothing
+            Me.Label16.Text = Nothing
+            Me.Label6.Text = Nothing
+            Me.Label10.Text = Nothing
+            Me.Label8.Text = Nothing
+            Me.Label15.Text = Nothing
+            Button3.Visible = True
+            Button1.Visible = True
+
+            cboLetter.Text = Nothing
+
+            cboMain.ResetText()
+            txtFind.Text = Nothing
+            txtNewSet.Text = Nothing
+
+            ListView1.Items.Clear()
+
+            fillListBox_Frodo()
+
+            fillTreeView_Frodo_Sets()
+
+            getAutocomplete_Sets()
+
+            getSetsToRightClick()
+
+            ToolStripButton7.Text = "Latest Movies"
+
+            ' Cleared right before fillCombo so the picker holds only what fillCombo adds.
+            cboMain.Items.Clear()
+
+            fillCombo()
+
+            ResumeDrawing(Me)
+
+        Catch ex As Exception
+
+            ' Any failure is shown with its message and full exception text instead of
+            ' propagating.
+            MsgBox(ex.Message & "   " & ex.ToString)
+
+        End Try
+
+    End Sub
+
+    Private Sub loadListViewFromCombo()
+
+
+        ' The "Reset" entry reloads the full list with Search set to "YES". Any other entry sets
+        ' Search to "NO" and rebuilds the list below.
+        If cboMain.Text = "Reset" Then
+
+            My.Settings.Search = "YES"
+
+            ListView1.Items.Clear()
+
+            fillListBox_Frodo()
+
+        Else
+
+            My.Settings.Search = "NO"
+
+            Dim myList As New ArrayList
+            Dim alsoTest As Boolean = True
+
+            Dim mymovieTitle As String
+            Dim mymovieSortTitle As String
+            Dim myyear As String
+
+            Dim item As ListViewItem
+
+            ' Field(Of String) returns Nothing for a null movieTitle, so .Length throws on such a
+            ' row. Rows with empty titles are left out.
+            Dim getMovieBySet = From DaMovies In MysqlDtMovies.Rows.Cast(Of DataRow)() _
+            Where DaMovies.Field(Of String)("movieTitle").Length > 0 _
+            Select _
+            movieTitle = DaMovies("movieTitle"), _
+            movieTitleSort = DaMovies("movieTitleSort"), _
+            year = DaMovies("year"), _
+            idShow = DaMovies("idShow"), _
+            idSet = DaMovies("idSet"), _
+            genres = DaMovies("genres"), _
+            Writer = DaMovies("Writer"), _
+            idMovie = DaMovies("idMovie")
+            For Each Mov In getMovieBySet
+
+                mymovieTitle = Mov.movieTitle
+                mymovieSortTitle = Mov.movieTitleSort
+                myyear = Mov.year
+
+                item = New ListViewItem()
+
+                ' Only "SETS" and "GENRES" build items, so with any other TreeType the list ends
+                ' empty.
+                If My.Settings.TreeType = "SETS" Then
+
+                    If mymovieSortTitle.Length = 0 Then
+
+                        ' DBNull.ToString gives "", so a movie with no set shows in black. A movie
+                        ' with a set shows in dark green with a trailing " *", for example
+                        ' "Matrix, The (1999) *".
+                        If Mov.idSet.ToString.Length > 0 Then
+                            item.Tag = Mov.idMovie
+                            item.ForeColor = Color.DarkGreen
+                            item.Text = Mov.movieTitleSort & " " & "(" & myyear & ")" & " " & "*"
+                        Else
+                            item.Tag = Mov.idMovie
+                            item.ForeColor = Color.Black
+                            item.Text = Mov.movieTitleSort & " " & "(" & myyear & ")"
+                        End If
+
+                        myList.Add(item)
+                    Else
+
+                        If Mov.idSet.ToString.Length > 0 Then
+                            item.Tag = Mov.idMovie
+                            item.ForeColor = Color.DarkGreen
+                            item.Text = Mov.movieTitleSort & " " & "(" & myyear & ")" & " " & "*"
+                        Else
+                            item.Tag = Mov.idMovie
+                            item.ForeColor = Color.Black
+                            item.Text = Mov.movieTitleSort & " " & "(" & myyear & ")"
+                        End If
+
+                        myList.Add(item)
+                    End If
+
+                End If
+
+                If My.Settings.TreeType = "GENRES" Then
+
+                    If mymovieSortTitle.Length = 0 Then
+
+                        ' A movie with empty or null genres is flagged in red with a trailing "
+                        ' *".
+                        If Mov.genres.ToString.Length = 0 Then
+                            item.Tag = Mov.idMovie
+                            item.ForeColor = Color.Red
+                            item.Text = Mov.movieTitleSort & " " & "(" & myyear & ")" & " " & "*"
+                        Else
+                            item.Tag = Mov.idMovie
+                            item.ForeColor = Color.Black
+                            item.Text = Mov.movieTitleSort & " " & "(" & myyear & ")"
+                        End If
+
+                        myList.Add(item)
+                    Else
+
+                        If Mov.genres.ToString.Length = 0 Then
+                            item.Tag = Mov.idMovie
+                            item.ForeColor = Color.Red
+                            item.Text = Mov.movieTitleSort & " " & "(" & myyear & ")" & " " & "*"
+                        Else
+                            item.Tag = Mov.idMovie
+                            item.ForeColor = Color.Black
+                            item.Text = Mov.movieTitleSort & " " & "(" & myyear & ")"
+                        End If
+
+                        myList.Add(item)
+                    End If
+
+                End If
+
+            Next
+
+            'sort the listviewitem array used above here
+            Dim myDescending As New SortListArray(alsoTest)
+            myList.Sort(myDescending)
+
+            ListView1.Items.Clear()
+
+            ' ToArray(GetType(ListViewItem)) returns a ListViewItem() array, so the DirectCast
+            ' holds only while every element added is a ListViewItem.
+            ListView1.Items.AddRange(DirectCast(myList.ToArray((GetType(ListViewItem))), ListViewItem()))
+
+        End If
+
+    End Sub
+
+    Private Sub loadListViewFromComboTV()
+
+
+        If cboMain.Text = "Reset" Then
+
+            My.Settings.Search = "YES"
+
+            ListView1.Items.Clear()
+
+            fillListBox_Frodo()
+
+        Else
+
+            My.Settings.Search = "NO"
+
+            Dim myList As New ArrayList
+            Dim alsoTest As Boolean = True
+
+            Dim mymovieTitle As String
+            Dim mymovieSortTitle As String
+
+            Dim item As ListViewItem
+
+            Dim getMovieBySet = From DaMovies In MysqlDtTVShow.Rows.Cast(Of DataRow)() _
+            Where DaMovies.Field(Of String)("movieTitle").Length > 0 _
+            Select _
+            movieTitle = DaMovies("movieTitle"), _
+            movieTitleSort = DaMovies("movieTitleSort"), _
+            genres = DaMovies("genres"), _
+            idMovie = DaMovies("idMovie"), _
+            idShow = DaMovies("idShow")
+            For Each Mov In getMovieBySet
+
+                mymovieTitle = Mov.movieTitle
+                mymovieSortTitle = Mov.movieTitleSort
+
+                item = New ListViewItem()
+
+                ' For TV shows only GENRES mode builds items, so in SETS mode the list ends empty.
+                ' Tag holds idShow, and the text carries no year.
+                If My.Settings.TreeType = "GENRES" Then
+
+                    If mymovieSortTitle.Length = 0 Then
+
+                        If Mov.genres.ToString.Length = 0 Then
+                            item.Tag = Mov.idShow
+                            item.ForeColor = Color.Red
+                            item.Text = Mov.movieTitleSort & " " & "*"
+                        Else
+                            item.Tag = Mov.idShow
+                            item.ForeColor = Color.Black
+                            item.Text = Mov.movieTitleSort
+                        End If
+
+                        myList.Add(item)
+                    Else
+
+                        If Mov.genres.ToString.Length = 0 Then
+                            item.Tag = Mov.idShow
+                            item.ForeColor = Color.Red
+                            item.Text = Mov.movieTitleSort & " " & "*"
+                        Else
+                            item.Tag = Mov.idShow
+                            item.ForeColor = Color.Black
+                            item.Text = Mov.movieTitleSort
+                        End If
+
+                        myList.Add(item)
+                    End If
+
+                End If
+
+            Next
+
+            'sort the listviewitem array used above here
+            Dim myDescending As New SortListArray(alsoTest)
+            myList.Sort(myDescending)
+
+            ListView1.Items.Clear()
+
+            ListView1.Items.AddRange(DirectCast(myList.ToArray((GetType(ListViewItem))), ListViewItem()))
+
+        End If
+
+    End Sub
+
+    Private Sub cboMain_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboMain.SelectedIndexChanged
+
+        SuspendDrawing(Me)
+
+        ' Group picks the loader; for any other Group value nothing is reloaded.
+        If My.Settings.Group = "TVSHOWS" Then
+            cboLetter.Text = Nothing
+            loadListViewFromComboTV()
+        End If
+
+        If My.Settings.Group = "MOVIES" Then
+            cboLetter.Text = Nothing
+            loadListViewFromCombo()
+        End If
+
+        ResumeDrawing(Me)
+
+    End Sub
+    Private Sub fixSortTitle_SQLite()
+
+        ' Open throws if the connection is already open, so it is closed first.
+        If SQLconnect.State <> ConnectionState.Closed Then
+            SQLconnect.Close()
+        End If
+
+        SQLconnect.Open()
+
+        Dim Cmd As System.Data.SQLite.SQLiteCommand
+        ' This runs outside any transaction and blanks c10 on every movie first, so a title
+        ' matching none of the three prefixes keeps a null c10 until the last pass.
+        Cmd = New SQLite.SQLiteCommand("UPDATE movie SET c10 = Null", SQLconnect)
+        Cmd.ExecuteNonQuery()
+
+        ' Reload so the passes below read the rows as they stand after the blanking update.
+        MysqlDtMovies.Rows.Clear()
+        myAdapter1.Fill(MysqlDtMovies)
+
+        Dim cmd10 As New SQLiteCommand
+        Dim cmd11 As New SQLiteCommand
+
+        Dim FixTitle1 = (From CC In MysqlDtMovies.Rows.Cast(Of DataRow)()
+                         Where CC.Field(Of Integer?)("idMovie") IsNot Nothing
+                         Select movieTitle = CC("movieTitle"), _
+                         idMovie = CC("idMovie"))
+
+        Dim trans1 As SQLiteTransaction
+        trans1 = SQLconnect.BeginTransaction
+        cmd10.Transaction = trans1
+        cmd10.CommandText = "UPDATE movie SET c10 = @c10 WHERE idMovie = @idMovie"
+        cmd10.Connection = SQLconnect
+        ' FixTitle1 is a deferred query, so each of the three passes reads MysqlDtMovies again.
+        ' The table is not refilled between passes, so all three see the same titles. No title can
+        ' start with two of "THE ", "A " and "AN ", so each row is updated by at most one pass and
+        ' the order of the passes does not matter.
+        For Each SD In FixTitle1
+            ' movieTitle must not be null here, since converting a DBNull to String throws.
+            Dim myTitle As String = SD.movieTitle
+            Dim gotIt As String
+            Dim theIndex As Integer
+            Dim mystringlength As Integer = myTitle.Length
+            ' Titles shorter than the prefix are skipped, because Substring would throw
+            ' ArgumentOutOfRangeException on them.
+            If mystringlength >= Len("THE ") Then
+                gotIt = myTitle.Substring(0, Len("THE "))
+                ' theIndex is never assigned, so it stays 0. This test passes only when the first
+                ' four characters, upper-cased, are exactly "THE ", because IndexOf on a
+                ' four-character slice can only return 0 or -1.
+                If theIndex = gotIt.ToUpper.IndexOf("THE ") Then
+                    ' For example, "The Matrix" becomes "Matrix, The". The rest is trimmed, so
+                    ' extra spaces after the article are dropped.
+                    Dim myNewTitle As String = myTitle.Substring(Len("THE "), mystringlength - Len("THE ")).Trim & ", " & ("The")
+                    cmd10.Parameters.AddWithValue("@c10", myNewTitle)
+                    cmd10.Parameters.AddWithValue("@idMovie", SD.idMovie)
+                    cmd10.ExecuteNonQuery()
+                    ' Clearing after each execute keeps AddWithValue from adding a second @c10 and
+                    ' @idMovie to the reused command.
+                    cmd10.Parameters.Clear()
+                End If
+            End If
+        Next
+        trans1.Commit()
+        trans1.Dispose()
+
+        Dim trans2 As SQLiteTransaction
+        trans2 = SQLconnect.BeginTransaction
+        cmd10.Transaction = trans2
+        cmd10.CommandText = "UPDATE movie SET c10 = @c10 WHERE idMovie = @idMovie"
+        cmd10.Connection = SQLconnect
+        For Each SD In FixTitle1
+            Dim myTitle As String = SD.movieTitle
+            Dim gotIt As String
+            Dim aIndex As Integer
+            Dim mystringlength As Integer = myTitle.Length
+            If mystringlength >= Len("A ") Then
+                gotIt = myTitle.Substring(0, Len("A "))
+                If aIndex = gotIt.ToUpper.IndexOf("A ") Then
+                    ' For example, "A Beautiful Mind" becomes "Beautiful Mind, A".
+                    Dim myNewTitle As String = myTitle.Substring(Len("A "), mystringlength - Len("A ")).Trim & ", " & ("A")
+                    cmd10.Parameters.AddWithValue("@c10", myNewTitle)
+                    cmd10.Parameters.AddWithValue("@idMovie", SD.idMovie)
+                    cmd10.ExecuteNonQuery()
+                    cmd10.Parameters.Clear()
+                End If
+            End If
+        Next
+        trans2.Commit()
+        trans2.Dispose()
+
+        Dim trans3 As SQLiteTransaction
+        trans3 = SQLconnect.BeginTransaction
+        cmd10.Transaction = trans3
+        cmd10.CommandText = "UPDATE movie SET c10 = @c10 WHERE idMovie = @idMovie"
+        cmd10.Connection = SQLconnect
+        For Each SD In FixTitle1
+            Dim myTitle As String = SD.movieTitle
+            Dim gotIt As String
+            Dim anIndex As Integer
+            Dim mystringlength As Integer = myTitle.Length
+            If mystringlength >= Len("AN ") Then
+                gotIt = myTitle.Substring(0, Len("AN "))
+                If anIndex = gotIt.ToUpper.IndexOf("AN ") Then
+                    ' For example, "An Education" becomes "Education, An".
+                    Dim myNewTitle As String = myTitle.Substring(Len("AN "), mystringlength - Len("AN ")).Trim & ", " & ("An")
+                    MsgBox(myNewTitle)
+                    cmd10.Parameters.AddWithValue("@c10", myNewTitle)
+                    cmd10.Parameters.AddWithValue("@idMovie", SD.idMovie)
+                    cmd10.ExecuteNonQuery()
+                    cmd10.Parameters.Clear()
+                End If
+            End If
+        Next
+        trans3.Commit()
+        trans3.Dispose()
+
+        ' Reload so the last pass reads the movieTitle values the adapter returns after the three
+        ' article passes.
+        MysqlDtMovies.Rows.Clear()
+        myAdapter1.Fill(MysqlDtMovies)
+
+        Dim FixTitle4 = (From CC In MysqlDtMovies.Rows.Cast(Of DataRow)()
+                         Where CC.Field(Of Integer?)("idMovie") IsNot Nothing
+                         Select movieTitle = CC("movieTitle"), _
+                         idMovie = CC("idMovie"))
+
+        Dim trans4 As SQLiteTransaction
+        trans4 = SQLconnect.BeginTransaction
+        cmd10.Transaction = trans4
+        cmd10.CommandText = "UPDATE movie SET c10 = @c10 WHERE idMovie = @idMovie"
+        cmd10.Connection = SQLconnect
+        ' This writes the reloaded movieTitle into c10 for every movie, so each row's final c10 is
+        ' whatever the adapter's movieTitle column yields at this point.
+        For Each SD In FixTitle4
+            cmd10.Parameters.AddWithValue("@c10", SD.movieTitle)
+            cmd10.Parameters.AddWithValue("@idMovie", SD.idMovie)
+            cmd10.ExecuteNonQuery()
+            cmd10.Parameters.Clear()
+        Next
+        trans4.Commit()
+        trans4.Dispose()
+
+        ' Refill so MysqlDtMovies holds the final c10 values before the connection closes.
+        MysqlDtMovies.Rows.Clear()
+        myAdapter1.Fill(MysqlDtMovies)
+
+        SQLconnect.Close()
+
+    End Sub
+
+End Class

@@ -1,0 +1,469 @@
+Imports System.Data.SQLite
+Imports System.IO
+
+Partial Public Class MenuStrip
+    Inherits System.Windows.Forms.Form
+
+    Private imgDtPath As DataTable
+
+    Private Sub Button4_Click_2(sender As System.Object, e As System.EventArgs)
+
+        For Each row In (From imgrow As DataRow In imgDtPath.Rows
+                         Select New With {
+                             .media_type = imgrow("media_type"),
+                             .media_id = imgrow("media_id"),
+                             .url = imgrow("url")})
+
+            MsgBox(row.url)
+
+        Next
+
+    End Sub
+    Private Sub Label15_Click(sender As System.Object, e As System.EventArgs) Handles Label15.Click
+
+    End Sub
+
+    Private Sub Label16_Click(sender As System.Object, e As System.EventArgs) Handles Label16.Click
+
+    End Sub
+
+    Private Sub createDB_xbmc2set_backup()
+
+        ' The time is captured once, so every part of this run uses the same file name.
+        Dim DBTime As DateTime = DateTime.Now
+        ' "d" is not zero-padded, so a day below 10 gives one digit and a name one character
+        ' shorter. Names sorted as text therefore do not follow day order within a month.
+        Dim dateformattime = "yyyy.MM.d_HH.mm.ss"
+
+        ' With no destination set, the method returns without creating anything. Both callers
+        ' still report success afterwards.
+        If My.Settings.BackupDestination.Length > 0 Then
+
+            Dim CmdBackup As SQLiteCommand
+            Dim CmdBackup2 As SQLiteCommand
+            Dim CmdBackup3 As SQLiteCommand
+            Dim CmdBackup4 As SQLiteCommand
+            Dim CmdBackup5 As SQLiteCommand
+            Dim CmdBackup6 As SQLiteCommand
+            Dim CmdBackup7 As SQLiteCommand
+            Dim CmdBackup8 As SQLiteCommand
+
+            ' A destination folder that no longer exists also returns silently. No file is
+            ' created.
+            If Directory.Exists(My.Settings.BackupDestination) Then
+
+                ' The file name is the chosen folder plus "\xbmc2set_backup_" plus the start time,
+                ' with no extension. SQLite creates the file when the connection opens. Two runs
+                ' in the same second name the same file, and the CREATE TABLE statements below
+                ' then throw because the tables already exist.
+                SQLconnectBackup.ConnectionString = "Data Source=" & My.Settings.BackupDestination & "\xbmc2set_backup_" & DBTime.ToString(dateformattime) & ";"
+                SQLconnectBackup.Open()
+                CmdBackup = SQLconnectBackup.CreateCommand
+                CmdBackup2 = SQLconnectBackup.CreateCommand
+                CmdBackup3 = SQLconnectBackup.CreateCommand
+                CmdBackup4 = SQLconnectBackup.CreateCommand
+                CmdBackup5 = SQLconnectBackup.CreateCommand
+                CmdBackup6 = SQLconnectBackup.CreateCommand
+                CmdBackup7 = SQLconnectBackup.CreateCommand
+                CmdBackup8 = SQLconnectBackup.CreateCommand
+
+                ' Every copied column is TEXT whatever its source type. The local id is a separate
+                ' autoincrement key. The *New columns in this and the other tables are never
+                ' written during backup, so they stay NULL here.
+                CmdBackup.CommandText = "CREATE TABLE movie(id INTEGER PRIMARY KEY AUTOINCREMENT, idMovie TEXT, idFile TEXT, c00 TEXT, c07 TEXT, c14 TEXT, c18 TEXT, c21 TEXT, idSet TEXT, idMovieNew TEXT, idFileNew TEXT);"
+                CmdBackup2.CommandText = "CREATE TABLE sets(id INTEGER PRIMARY KEY AUTOINCREMENT, idSet TEXT, strSet TEXT);"
+                CmdBackup3.CommandText = "CREATE TABLE genre(id INTEGER PRIMARY KEY AUTOINCREMENT, idGenre TEXT, strGenre TEXT);"
+                CmdBackup4.CommandText = "CREATE TABLE genrelinkmovie(id INTEGER PRIMARY KEY AUTOINCREMENT, idGenre TEXT, idMovie TEXT, idMovieNew TEXT);"
+                CmdBackup5.CommandText = "CREATE TABLE files(id INTEGER PRIMARY KEY AUTOINCREMENT, idFile TEXT, idPath TEXT, strFilename TEXT, playCount TEXT, lastPlayed TEXT, idFileNew TEXT, idPathNew TEXT, fileCount TEXT);"
+                CmdBackup6.CommandText = "CREATE TABLE path(id INTEGER PRIMARY KEY AUTOINCREMENT, idPath TEXT, strPath TEXT, idPathNew TEXT);"
+                CmdBackup7.CommandText = "CREATE TABLE bookmark(id INTEGER PRIMARY KEY AUTOINCREMENT, idBookmark TEXT, idFile TEXT, timeInSeconds TEXT, totalTimeInSeconds TEXT, player TEXT, playerState TEXT, type TEXT, idFileNew TEXT);"
+                CmdBackup8.CommandText = "CREATE TABLE episode(id INTEGER PRIMARY KEY AUTOINCREMENT, idEpisode TEXT, idFile TEXT, c00 TEXT, c17 TEXT, idFileNew TEXT, idEpisodeNew TEXT);"
+
+                CmdBackup.ExecuteNonQuery()
+                CmdBackup2.ExecuteNonQuery()
+                CmdBackup3.ExecuteNonQuery()
+                CmdBackup4.ExecuteNonQuery()
+                CmdBackup5.ExecuteNonQuery()
+                CmdBackup6.ExecuteNonQuery()
+                CmdBackup7.ExecuteNonQuery()
+                CmdBackup8.ExecuteNonQuery()
+
+                Dim genresrowtobackup =
+                    From genresbackuprow As DataRow In MysqlDtGenres.Rows
+                    Select New With {
+                        .idgenre = genresbackuprow("idgenre"),
+                        .strGenre = genresbackuprow("strGenre")}
+
+                Dim genrelinkmovierowtobackup =
+                    From genrelinkmovierowbackuprow As DataRow In MysqlDtGenreslinkmovie.Rows
+                    Select New With {
+                        .idgenre = genrelinkmovierowbackuprow("idgenre"),
+                        .idMovie = genrelinkmovierowbackuprow("idMovie")}
+
+                Dim bookmarkrowtobackup =
+                    From bookmarkrowbackuprow As DataRow In MysqlDtBookmark.Rows
+                    Select New With {
+                        .idBookmark = bookmarkrowbackuprow("idBookmark"),
+                        .idFile = bookmarkrowbackuprow("idFile"),
+                        .timeInSeconds = bookmarkrowbackuprow("timeInSeconds"),
+                        .totalTimeInSeconds = bookmarkrowbackuprow("totalTimeInSeconds"),
+                        .player = bookmarkrowbackuprow("player"),
+                        .playerState = bookmarkrowbackuprow("playerState"),
+                        .type = bookmarkrowbackuprow("type")}
+
+                Dim setsrowtobackup =
+                From setsrowbackuprow As DataRow In MysqlDtSets.Rows
+                    Select New With {
+                        .idset = setsrowbackuprow("idset"),
+                        .strSet = setsrowbackuprow("strSet")}
+
+                Dim moviesrowtobackup =
+                From moviesrowbackuprow As DataRow In MysqlDtMovies.Rows
+                    Select New With {
+                        .idMovie = moviesrowbackuprow("idMovie"),
+                        .idFile = moviesrowbackuprow("idFile"),
+                        .c00 = moviesrowbackuprow("c00"),
+                        .c07 = moviesrowbackuprow("c07"),
+                        .c14 = moviesrowbackuprow("c14"),
+                        .c18 = moviesrowbackuprow("c18"),
+                        .c21 = moviesrowbackuprow("c21"),
+                        .idSet = moviesrowbackuprow("idSet")}
+
+                Dim pathrowtobackup =
+                From pathrowbackuprow As DataRow In MysqlDtPath.Rows
+                    Select New With {
+                        .idPath = pathrowbackuprow("idPath"),
+                        .strPath = pathrowbackuprow("strPath")}
+
+                ' Only file rows whose strPath is not "?" are kept, so the files table must carry
+                ' a strPath column even though it is not stored in the backup. The rows are sorted
+                ' by strFilename, so the backup's autoincrement id follows filename order, not
+                ' idFile.
+                Dim filesrowtobackup =
+                From filesrowbackuprow As DataRow In MysqlDtFiles.Rows.Cast(Of DataRow)().Where(Function(x) x("strPath") <> "?")
+                Order By filesrowbackuprow("strFilename")
+                Select New With {
+                    .idFile = filesrowbackuprow("idFile"),
+                    .idPath = filesrowbackuprow("idPath"),
+                    .strFilename = filesrowbackuprow("strFilename"),
+                    .playCount = filesrowbackuprow("playCount"),
+                    .lastPlayed = filesrowbackuprow("lastPlayed")}
+
+                Dim episoderowtobackup =
+               From episoderowbackuprow As DataRow In MysqlDtEpisode.Rows
+                   Select New With {
+                       .idEpisode = episoderowbackuprow("idEpisode"),
+                       .idFile = episoderowbackuprow("idFile"),
+                       .c00 = episoderowbackuprow("c00"),
+                       .c17 = episoderowbackuprow("c17")}
+
+
+                ' Each table is inserted in its own transaction. If a later table throws, the
+                ' tables already committed remain in the backup file.
+                SLiteTrans = SQLconnectBackup.BeginTransaction
+                ' SLitecommand and SQLconnectBackup are class fields that this method only
+                ' configures. Both must already be constructed before it runs.
+                SLitecommand.Transaction = SLiteTrans
+                SLitecommand.CommandText = "INSERT INTO genre (idGenre,strGenre) VALUES (@idGenre,@strGenre)"
+                SLitecommand.Connection = SQLconnectBackup
+                ' These LINQ queries are deferred. The source DataTables are read here, during
+                ' enumeration, not where the queries were declared.
+                For Each rowtobackup In genresrowtobackup
+                    SLitecommand.Parameters.AddWithValue("@idGenre", rowtobackup.idgenre)
+                    SLitecommand.Parameters.AddWithValue("@strGenre", rowtobackup.strGenre)
+                    SLitecommand.ExecuteNonQuery()
+                    ' AddWithValue appends to the collection. Without the clear, the next row
+                    ' would add a second set of parameters with the same names.
+                    SLitecommand.Parameters.Clear()
+                Next
+                SLiteTrans.Commit()
+                SLiteTrans.Dispose()
+
+                SLiteTrans = SQLconnectBackup.BeginTransaction
+                SLitecommand.Transaction = SLiteTrans
+                SLitecommand.CommandText = "INSERT INTO genrelinkmovie (idGenre,idMovie) VALUES (@idGenre,@idMovie)"
+                SLitecommand.Connection = SQLconnectBackup
+                For Each rowtobackup In genrelinkmovierowtobackup
+                    SLitecommand.Parameters.AddWithValue("@idGenre", rowtobackup.idgenre)
+                    SLitecommand.Parameters.AddWithValue("@idMovie", rowtobackup.idMovie)
+                    SLitecommand.ExecuteNonQuery()
+                    SLitecommand.Parameters.Clear()
+                Next
+                SLiteTrans.Commit()
+                SLiteTrans.Dispose()
+
+                SLiteTrans = SQLconnectBackup.BeginTransaction
+                SLitecommand.Transaction = SLiteTrans
+                SLitecommand.CommandText = "INSERT INTO bookmark (idBookmark,idFile,timeInSeconds,totalTimeInSeconds,player,playerState,type) VALUES (@idBookmark,@idFile,@timeInSeconds,@totalTimeInSeconds,@player,@playerState,@type)"
+                SLitecommand.Connection = SQLconnectBackup
+                For Each rowtobackup In bookmarkrowtobackup
+                    SLitecommand.Parameters.AddWithValue("@idBookmark", rowtobackup.idBookmark)
+                    SLitecommand.Parameters.AddWithValue("@idFile", rowtobackup.idFile)
+                    SLitecommand.Parameters.AddWithValue("@timeInSeconds", rowtobackup.timeInSeconds)
+                    SLitecommand.Parameters.AddWithValue("@totalTimeInSeconds", rowtobackup.totalTimeInSeconds)
+                    SLitecommand.Parameters.AddWithValue("@player", rowtobackup.player)
+                    SLitecommand.Parameters.AddWithValue("@playerState", rowtobackup.playerState)
+                    SLitecommand.Parameters.AddWithValue("@type", rowtobackup.type)
+                    SLitecommand.ExecuteNonQuery()
+                    SLitecommand.Parameters.Clear()
+                Next
+                SLiteTrans.Commit()
+                SLiteTrans.Dispose()
+
+
+                SLiteTrans = SQLconnectBackup.BeginTransaction
+                SLitecommand.Transaction = SLiteTrans
+                SLitecommand.CommandText = "INSERT INTO sets (idSet,strSet) VALUES (@idSet,@strSet)"
+                SLitecommand.Connection = SQLconnectBackup
+                For Each rowtobackup In setsrowtobackup
+                    SLitecommand.Parameters.AddWithValue("@idSet", rowtobackup.idset)
+                    SLitecommand.Parameters.AddWithValue("@strSet", rowtobackup.strSet)
+                    SLitecommand.ExecuteNonQuery()
+                    SLitecommand.Parameters.Clear()
+                Next
+                SLiteTrans.Commit()
+                SLiteTrans.Dispose()
+
+
+                SLiteTrans = SQLconnectBackup.BeginTransaction
+                SLitecommand.Transaction = SLiteTrans
+                SLitecommand.CommandText = "INSERT INTO movie (idMovie,idFile,c00,c07,c14,c18,c21,idSet) VALUES (@idMovie,@idFile,@c00,@c07,@c14,@c18,@c21,@idSet)"
+                SLitecommand.Connection = SQLconnectBackup
+                For Each rowtobackup In moviesrowtobackup
+                    SLitecommand.Parameters.AddWithValue("@idMovie", rowtobackup.idMovie)
+                    SLitecommand.Parameters.AddWithValue("@idFile", rowtobackup.idFile)
+                    SLitecommand.Parameters.AddWithValue("@c00", rowtobackup.c00)
+                    SLitecommand.Parameters.AddWithValue("@c07", rowtobackup.c07)
+                    SLitecommand.Parameters.AddWithValue("@c14", rowtobackup.c14)
+                    SLitecommand.Parameters.AddWithValue("@c18", rowtobackup.c18)
+                    SLitecommand.Parameters.AddWithValue("@c21", rowtobackup.c21)
+                    SLitecommand.Parameters.AddWithValue("@idSet", rowtobackup.idSet)
+                    SLitecommand.ExecuteNonQuery()
+                    SLitecommand.Parameters.Clear()
+                Next
+                SLiteTrans.Commit()
+                SLiteTrans.Dispose()
+
+
+                SLiteTrans = SQLconnectBackup.BeginTransaction
+                SLitecommand.Transaction = SLiteTrans
+                SLitecommand.CommandText = "INSERT INTO path (idPath,strPath) VALUES (@idPath,@strPath)"
+                SLitecommand.Connection = SQLconnectBackup
+                For Each rowtobackup In pathrowtobackup
+                    SLitecommand.Parameters.AddWithValue("@idPath", rowtobackup.idPath)
+                    SLitecommand.Parameters.AddWithValue("@strPath", rowtobackup.strPath)
+                    SLitecommand.ExecuteNonQuery()
+                    SLitecommand.Parameters.Clear()
+                Next
+                SLiteTrans.Commit()
+                SLiteTrans.Dispose()
+
+
+                SLiteTrans = SQLconnectBackup.BeginTransaction
+                SLitecommand.Transaction = SLiteTrans
+                SLitecommand.CommandText = "INSERT INTO files (idFile,idPath,strFilename,playCount,lastPlayed,fileCount) VALUES (@idFile,@idPath,@strFilename,@playCount,@lastPlayed,@fileCount)"
+                SLitecommand.Connection = SQLconnectBackup
+                For Each rowtobackup In filesrowtobackup
+                    SLitecommand.Parameters.AddWithValue("@idFile", rowtobackup.idFile)
+                    SLitecommand.Parameters.AddWithValue("@idPath", rowtobackup.idPath)
+                    SLitecommand.Parameters.AddWithValue("@strFilename", rowtobackup.strFilename)
+                    SLitecommand.Parameters.AddWithValue("@playCount", rowtobackup.playCount)
+                    SLitecommand.Parameters.AddWithValue("@lastPlayed", rowtobackup.lastPlayed)
+                    ' Every backed-up file row gets the literal "#" in fileCount.
+                    SLitecommand.Parameters.AddWithValue("@fileCount", "#")
+                    SLitecommand.ExecuteNonQuery()
+                    SLitecommand.Parameters.Clear()
+                Next
+                SLiteTrans.Commit()
+                SLiteTrans.Dispose()
+
+                SLiteTrans = SQLconnectBackup.BeginTransaction
+                SLitecommand.Transaction = SLiteTrans
+                SLitecommand.CommandText = "INSERT INTO episode (idEpisode,idFile,c00,c17) VALUES (@idEpisode,@idFile,@c00,@c17)"
+                SLitecommand.Connection = SQLconnectBackup
+                For Each rowtobackup In episoderowtobackup
+                    SLitecommand.Parameters.AddWithValue("@idEpisode", rowtobackup.idEpisode)
+                    SLitecommand.Parameters.AddWithValue("@idFile", rowtobackup.idFile)
+                    SLitecommand.Parameters.AddWithValue("@c00", rowtobackup.c00)
+                    SLitecommand.Parameters.AddWithValue("@c17", rowtobackup.c17)
+                    SLitecommand.ExecuteNonQuery()
+                    SLitecommand.Parameters.Clear()
+                Next
+                SLiteTrans.Commit()
+                SLiteTrans.Dispose()
+
+
+                ' The connection is closed and disposed before the commands created from it.
+                SQLconnectBackup.Close()
+                SQLconnectBackup.Dispose()
+                CmdBackup.Dispose()
+                CmdBackup2.Dispose()
+                CmdBackup3.Dispose()
+                CmdBackup4.Dispose()
+                CmdBackup5.Dispose()
+                CmdBackup6.Dispose()
+                CmdBackup7.Dispose()
+                CmdBackup8.Dispose()
+
+            Else
+                Exit Sub
+            End If
+        End If
+
+    End Sub
+    Private Sub Button4_Click_3(sender As System.Object, e As System.EventArgs) Handles Button4.Click
+
+        Try
+            createDB_xbmc2set_backup()
+        Catch ex As Exception
+            ' Shows the message and then the full exception text, including the stack trace. The
+            ' completion box below appears whether or not an exception was caught.
+            MsgBox(ex.Message & ex.ToString)
+        End Try
+        MsgBox("done")
+
+    End Sub
+    Private Sub Button14_Click_2(sender As System.Object, e As System.EventArgs) Handles Button14.Click
+
+        restoreGetTables()
+
+    End Sub
+    Private Sub Button15_Click(sender As System.Object, e As System.EventArgs) Handles Button15.Click
+
+        restoreImport_sqlite()
+
+    End Sub
+    Private Sub Button16_Click_1(sender As System.Object, e As System.EventArgs) Handles Button16.Click
+
+        ' Hides the tree and the first panel, then shows the destination box and its browse button
+        ' in place of Button1 and Button3.
+        Panel1.SendToBack()
+        TreeView1.SendToBack()
+        Panel4.BringToFront()
+        Panel5.BringToFront()
+        Panel5.Visible = True
+        Panel6.BringToFront()
+        Panel6.Visible = True
+        Button3.Visible = False
+        Button1.Visible = False
+        txtDestination.Visible = True
+        Button18.Visible = True
+    End Sub
+    Private Sub Label18_Click(sender As System.Object, e As System.EventArgs) Handles Label18.Click
+
+    End Sub
+    Private Sub Button25_Click(sender As System.Object, e As System.EventArgs) Handles Button25.Click
+
+        ProgressBar1.Value = 0
+        ' The order matters: fixUTF8 runs first, then restoreGetTables, then restoreGetNewTables,
+        ' and only after that the import for the chosen backend.
+        fixUTF8()
+        restoreGetTables()
+        restoreGetNewTables()
+
+        ' The setting must be exactly "SQLite" or "MySQL". Any other value skips the import and
+        ' reload, but "Job Completed" is still shown.
+        If My.Settings.Connection = "SQLite" Then
+
+            restoreImport_sqlite()
+            clearDataTables()
+            ' Drawing stays suspended while the library is reconnected and the combo is refilled.
+            ' ResumeDrawing runs only if those calls return normally.
+            SuspendDrawing(Me)
+            connectToSQLite_Frodo()
+            fillCombo()
+            ResumeDrawing(Me)
+        End If
+
+
+        If My.Settings.Connection = "MySQL" Then
+
+            restoreImport_mysql()
+            clearDataTables()
+            SuspendDrawing(Me)
+            ConnectToMySQL_Frodo()
+            fillCombo()
+            ResumeDrawing(Me)
+        End If
+
+
+        MsgBox("Job Completed")
+
+    End Sub
+    Private Sub Button18_Click_2(sender As System.Object, e As System.EventArgs) Handles Button18.Click
+
+        getOutputFolder()
+
+    End Sub
+    Private Sub getOutputFolder()
+
+        Dim FolderBrowserDialog2 As New FolderBrowserDialog
+
+        ' The text box is cleared before the dialog opens. If the dialog is cancelled, the box
+        ' stays empty, but My.Settings.BackupDestination keeps its previous value. The next backup
+        ' then still goes to that folder.
+        txtDestination.Clear()
+        FolderBrowserDialog2.Description = "Please select destination folder."
+        ' Without the new-folder button, only a folder that already exists can be chosen.
+        FolderBrowserDialog2.ShowNewFolderButton = False
+        FolderBrowserDialog2.RootFolder = System.Environment.SpecialFolder.Desktop
+        FolderBrowserDialog2.SelectedPath = My.Computer.FileSystem.SpecialDirectories.Desktop
+
+        If FolderBrowserDialog2.ShowDialog = DialogResult.OK Then
+            txtDestination.Text = FolderBrowserDialog2.SelectedPath
+            My.Settings.BackupDestination = FolderBrowserDialog2.SelectedPath
+            ' Saving persists the choice, so later sessions back up to the same folder without
+            ' asking.
+            My.Settings.Save()
+        End If
+
+    End Sub
+    Private Sub Button19_Click_1(sender As System.Object, e As System.EventArgs) Handles Button19.Click
+
+        getFolder()
+
+    End Sub
+    Private Sub Button23_Click_1(sender As System.Object, e As System.EventArgs) Handles Button23.Click
+
+        Try
+            createDB_xbmc2set_backup()
+        Catch ex As Exception
+            MsgBox(ex.Message & ex.ToString)
+        End Try
+        MsgBox("Job Completed")
+
+    End Sub
+    Private Sub Button26_Click(sender As System.Object, e As System.EventArgs) Handles Button26.Click
+
+        SuspendDrawing(Me)
+    End Sub
+
+    Private Sub dupes()
+
+        ' An Int32 used as the condition keeps only rows with a non-zero playCount. Field(Of
+        ' Int32) throws if playCount is DBNull.
+        Dim dupeslist =
+                From row As DataRow In MysqlDtFiles.Rows
+                Where row.Field(Of Int32)("playCount")
+                Select New With {
+                    .strName = row("strFilename")}
+
+        For Each row In dupeslist
+
+            Dim filename = row.strName.ToString.ToUpper
+
+            Dim dupesCount = (From rows As DataRow In MysqlDtFiles.Rows
+            Where rows.Field(Of String)("strFilename").ToUpper Is filename).Count
+
+            If dupesCount = 2 Then
+
+                MsgBox(filename & " Count: " & dupesCount)
+
+            End If
+
+        Next
+
+    End Sub
+
+
+End Class

@@ -1,0 +1,488 @@
+#Region " Imports "
+
+Imports MySql.Data
+Imports MySql.Data.MySqlClient
+
+
+#End Region 'Imports
+
+#Region " MenuStrip "
+
+Partial Public Class MenuStrip
+    Inherits Form
+
+
+#Region " MySql Datatypes "
+    Private MysqlDtMovies As DataTable
+
+    ' Table Sets
+    Private MysqlDtSets As DataTable
+    Private MysqlDtSetlinkmovie As DataTable
+
+    ' Table Genres
+    Private MysqlDtGenres As DataTable
+    Private MysqlDtGenreslinkmovie As DataTable
+    ' Table TvShows
+    Private MysqlDtTVShow As DataTable
+
+    ' Table Geners for Tv-Shows.
+    Private MysqlDtGenreslinktvshow As DataTable
+#End Region '   MySql Datatypes
+
+    ''' <summary>
+    ''' Shared by all fill routines and cleared at the start of each, so it only holds the top-level
+    ''' nodes of the last tree built. It must already exist before any fill routine runs.
+    ''' </summary>
+    Private myNodes As ArrayList
+    Friend WithEvents TreeView1 As TreeView
+
+#Region "     Treeview     fillTreeView_Eden()  "
+    ''' <summary>
+    ''' Builds the collection tree: one top node per row of MysqlDtSets, each holding its movies as
+    ''' child nodes. Top nodes are sorted, children keep link-table order.
+    ''' </summary>
+    Private Sub fillTreeView_Eden()
+
+        '========================================================
+        '===   GrabSetsForListBox      
+        '=== Has to be CTRL-h  17   mysqlDTsets
+        '========================================================
+
+        myNodes.Clear()
+
+
+        ' Based on Mysqldatatypes  created in FormInitiateMysqlDatatypes()
+
+        Dim myGenreNodes As New ArrayList
+        Dim myItemMovieNodes As New ArrayList
+
+        Dim desc As Boolean = True
+
+        If Not MysqlDtSets.Rows.Count = 0 Then
+            For i = 0 To MysqlDtSets.Rows.Count - 1
+
+                Dim treeNode As TreeNode = New TreeNode
+                ' The tag format is "idSet|SETS", for example "12|SETS". Step 3 depends on the bar
+                ' being there.
+                treeNode.Tag = CType(MysqlDtSets.Rows(i).Item("idSet").ToString() & "|SETS", String)
+                treeNode.Text = MysqlDtSets.Rows(i).Item("strSet").ToString()
+                myNodes.Add(treeNode)
+            Next
+        End If
+
+        If Not MysqlDtSetlinkmovie.Rows.Count = 0 Then
+            For i = 0 To MysqlDtSetlinkmovie.Rows.Count - 1
+
+                Dim movieID As String
+                movieID = MysqlDtSetlinkmovie.Rows(i).Item("idMovie").ToString()
+
+                Dim setID As String
+                setID = MysqlDtSetlinkmovie.Rows(i).Item("idSet").ToString()
+
+                ' This scans every movie for each link row, so the cost is links × movies. A movie
+                ' linked to several sets is added once per link.
+                For jj = 0 To MysqlDtMovies.Rows.Count - 1
+
+                    ' Ids are compared as text, so both tables must format them the same way.
+                    Dim idmovieX As String = MysqlDtMovies.Rows(jj).Item("idMovie").ToString() ' inner select
+
+                    If movieID = idmovieX Then
+                        Dim item As New ListViewItem
+
+                        Dim movieName As String = MysqlDtMovies.Rows(jj).Item("c00").ToString()
+                        Dim movieTitle As String = MysqlDtMovies.Rows(jj).Item("c10").ToString()
+                        ' The title in c10 is used when it is not empty; otherwise the name in c00
+                        ' is used.
+                        If movieTitle.Length = 0 Then
+                            item.Text = MysqlDtMovies.Rows(jj).Item("c00").ToString()
+                        Else
+                            item.Text = MysqlDtMovies.Rows(jj).Item("c10").ToString()
+                        End If
+                        item.Tag = CType(MysqlDtMovies.Rows(jj).Item("idMovie").ToString(), String)
+                        ' Name carries the set id so step 3 can match each item to its set. An
+                        ' item whose set is not in MysqlDtSets is never shown.
+                        item.Name = CType(MysqlDtSetlinkmovie.Rows(i).Item("idSet").ToString, String)
+
+                        ' 1. add them all to middle nodes 
+                        myItemMovieNodes.Add(item)
+
+                    End If
+                Next
+
+            Next
+        End If
+
+        '3. Add seperate list of tvitems to the proper set.
+        For Each Snodes As TreeNode In myNodes
+
+            Dim sNames As String = Snodes.Text
+            Dim str As String = CType(Snodes.Tag, String)
+            ' For "12|SETS" the bar is at index 2, so IDSet is "12". Every node here comes from
+            ' the loop above, so the bar is always present.
+            Dim index As Integer = str.IndexOf("|")
+            Dim IDSet As String = str.Substring(0, index)
+
+            For Each tvitem As Object In myItemMovieNodes
+                ' tvitem is typed Object, so these reads of the ListViewItem's Name, Tag and Text
+                ' are late-bound and need Option Strict Off.
+                Dim name As String = tvitem.name
+                Dim tag As String = tvitem.tag
+                Dim text As String = tvitem.text
+
+                If IDSet = name Then
+                    Dim treeNode As TreeNode = New TreeNode
+                    treeNode.Text = text
+                    treeNode.Tag = CType(tag & "|ITEMS", String)
+                    Snodes.Nodes.Add(treeNode)
+                End If
+            Next
+        Next
+        ' 4. sort all the nodes.
+        Dim sorter = New SortListArray(desc)
+        ' Only the top-level set nodes are reordered; their child nodes are not sorted.
+        myNodes.Sort(sorter)
+
+        ' 5. Transfer to TreeView1
+        Dim nodeArray(0 To myNodes.Count - 1) As TreeNode
+        ' Transform arraylist into a array.
+        myNodes.CopyTo(nodeArray)
+        ' Clearing first replaces the whole tree. With no nodes, nodeArray is declared 0 To -1, an
+        ' empty array, and the tree ends empty.
+        TreeView1.Nodes.Clear()
+
+        ' Add to TreeView1
+        TreeView1.Nodes.AddRange(nodeArray)
+
+    End Sub
+#End Region
+
+#Region "     FillTreeview Frodo     fillTreeView_Frodo_Genres()  "
+    ''' <summary>
+    ''' Builds a tree of movie genres. Each genre shows its movies as "( year ) title". Tables are
+    ''' read by column position, not by name.
+    ''' </summary>
+    Private Sub fillTreeView_Frodo_Genres()
+
+        myNodes.Clear()
+
+
+        ' Based on Mysqldatatypes  created in FormInitiateMysqlDatatypes()
+
+        Dim myNodes2 As New ArrayList
+        Dim myItemNodes2 As New ArrayList
+
+        Dim desc As Boolean = True
+        myNodes2.Clear()
+        myItemNodes2.Clear()
+
+
+        'Genres To Movieid
+        Dim p = _
+                From genreRow In MysqlDtGenres.Rows.Cast(Of DataRow)().OrderBy(Function(row) row.Item(1)) _
+                Select IDGenre = genreRow.Item(0), _
+                    ItemGenre = genreRow.Item(1)
+
+
+        ' Movieid to Genresid.
+        Dim q = _
+                From GenreLinkRow In MysqlDtGenreslinkmovie.Rows.Cast(Of DataRow)() _
+                Select IDGenre = GenreLinkRow.Item(1), _
+                    IDMovie = GenreLinkRow.Item(0)
+
+        ' MovieID and his tmbdData.
+        Dim r = _
+            From MovieRow In MysqlDtMovies.Rows.Cast(Of DataRow)().OrderBy(Function(row) row.Item(18)) _
+            Select IDMovie = MovieRow.Item(0), _
+                movieName = MovieRow.Item(2), _
+                movieThe = MovieRow.Item(18), _
+                movieYear = MovieRow.Item(16)
+
+
+        ' p is ordered by column 1, the genre text. In the link table, column 1 is the genre id
+        ' and column 0 the movie id.
+        Dim q2 = _
+                From ItemGM In p _
+                Join ItemsGL In q On ItemGM.IDGenre Equals ItemsGL.IDGenre _
+                Select ItemGM.IDGenre, _
+                    ItemGM.ItemGenre, _
+                    ItemsGL.IDMovie
+
+        ' Join keeps r's order, so q3 stays sorted by column 18. Join keys are compared as boxed
+        ' Objects, so the id columns must have the same type in both tables.
+        Dim q3 = _
+            From ItemsMV In r _
+            Join ItemGLMathER In q2 On ItemsMV.IDMovie Equals ItemGLMathER.IDMovie _
+            Select ItemGLMathER.IDGenre, _
+                ItemGLMathER.ItemGenre, _
+                ItemsMV.IDMovie, _
+                ItemsMV.movieName, _
+                ItemsMV.movieThe, _
+                year = ItemsMV.movieYear
+
+        Dim Group_Join = _
+            From GLItem In q2 _
+            Group Join MVItem In r On GLItem.IDMovie Equals MVItem.IDMovie Into groupjoin = Group _
+            Select itemID = GLItem.IDGenre, itemgenre = GLItem.ItemGenre, itemgroup = groupjoin
+
+
+
+        ' Genres come in p's name order and each group keeps q3's order, so no sort call is
+        ' needed. A movie in several genres appears under each one.
+        Dim Group_Join2 = _
+            From GM In p _
+            Group Join GLmMOVIE In q3 On GM.IDGenre Equals GLmMOVIE.IDGenre Into groupjoin = Group _
+            Select itemID = GM.IDGenre, itemgenre = GM.ItemGenre, itemgroup = groupjoin
+
+
+        For Each item In Group_Join2
+
+            Dim treeNodeGenres As New TreeNode()
+
+            treeNodeGenres.Text = item.itemgenre
+            treeNodeGenres.Tag = item.itemID & "|SETS"
+
+            For Each item2 In item.itemgroup
+
+                Dim treeMovieitem As New TreeNode
+
+                ' Column 18 is used when it is not empty, otherwise column 2. For example, year
+                ' 1999 gives "( 1999 ) Title".
+                If item2.movieThe.ToString.Length = 0 Then
+                    treeMovieitem.Text = "( " & item2.year & " ) " & item2.moviename
+                    treeMovieitem.Tag = item2.idMovie & "|ITEMS"
+                Else
+                    treeMovieitem.Text = "( " & item2.year & " ) " & item2.movieThe
+                    treeMovieitem.Tag = item2.idMovie & "|ITEMS"
+
+                End If
+
+                treeNodeGenres.Nodes.Add(treeMovieitem)
+            Next
+
+
+            ' Only genres with at least one movie are shown. A genre with exactly one movie gets a
+            ' suffix and blue text, for example "Drama (1 item)".
+            If treeNodeGenres.Nodes.Count > 0 Then
+                If treeNodeGenres.Nodes.Count = 1 Then
+                    treeNodeGenres.Text = treeNodeGenres.Text & " (" & treeNodeGenres.Nodes.Count & " item)"
+                    treeNodeGenres.ForeColor = Color.Blue
+                ElseIf treeNodeGenres.Nodes.Count = 0 Then
+                    treeNodeGenres.ForeColor = Color.Red
+                Else
+                    treeNodeGenres.Text = treeNodeGenres.Text
+                End If
+                myNodes.Add(treeNodeGenres)
+            End If
+
+        Next
+
+        ' 5. Transfer to TreeView1
+        Dim nodeArray(0 To myNodes.Count - 1) As TreeNode
+        ' Transform arraylist into a array.
+        myNodes.CopyTo(nodeArray)
+        'Clear both side 
+        TreeView1.Nodes.Clear()
+
+        ' Add to TreeView1
+        TreeView1.Nodes.AddRange(nodeArray)
+
+    End Sub
+#End Region
+
+#Region "     Treeview     fillTreeView_Frodo_Genres_TV()  "
+    ''' <summary>
+    ''' Same layout as the movie genre tree, but it uses the TV-show link table and shows each
+    ''' show's c15 text, or c00 when c15 is empty.
+    ''' </summary>
+    Private Sub fillTreeView_Frodo_Genres_TV()
+
+        myNodes.Clear()
+
+
+        ' Based on Mysqldatatypes  created in FormInitiateMysqlDatatypes()
+
+        Dim myNodes2 As New ArrayList
+        Dim myItemNodes2 As New ArrayList
+
+        Dim desc As Boolean = True
+        myNodes2.Clear()
+        myItemNodes2.Clear()
+
+
+        ' First Grab the idGenres to GenresText.
+        Dim p = _
+            From genreRow In MysqlDtGenres.Rows.Cast(Of DataRow)().OrderBy(Function(row) row.Item(1)) _
+            Select IDGenre = genreRow.Item(0), ItemGenre = genreRow.Item(1)
+
+        ' Link of idGenres and idShows
+        Dim q = _
+            From GenreLinkRow In MysqlDtGenreslinktvshow.Rows.Cast(Of DataRow)() _
+            Select IDGenre = GenreLinkRow.Item(1), IDShow = GenreLinkRow.Item(0)
+
+        ' Grab list with idshows and assign c00 or c15.
+        Dim r = _
+            From TVShowRow In MysqlDtTVShow.Rows.Cast(Of DataRow)() _
+            Select idShow = TVShowRow.Item(0), c00 = TVShowRow.Item(1), _
+                c01 = TVShowRow.Item(2), _
+                c06 = TVShowRow.Item(7), c08 = TVShowRow.Item(9), _
+                c15 = TVShowRow.Item(14)
+
+
+        ' Join Genretext to idShows.
+        Dim q2 = _
+            From ItemGM In p _
+            Join ItemsGC In q On ItemGM.IDGenre Equals ItemsGC.IDGenre _
+            Select ItemGM.IDGenre, ItemGM.ItemGenre, ItemsGC.IDShow
+
+        ' Add c00 to list.
+        Dim q3 = _
+            From ItemsTV In r _
+            Join ItemGCMathER In q2 On ItemsTV.idShow Equals ItemGCMathER.IDShow _
+            Order By ItemsTV.c15 _
+            Select ItemGCMathER.IDGenre, ItemGCMathER.ItemGenre, ItemsTV.idShow, ItemsTV.c00, ItemsTV.c15
+
+        Dim q2_r_Group_Join = _
+            From GCItem In q2 _
+            Group Join TVItem In r On GCItem.IDShow Equals TVItem.idShow Into groupjoin = Group _
+            Select itemID = GCItem.IDGenre, itemgenre = GCItem.ItemGenre, itemgroup = groupjoin
+
+        ' Genres keep p's name order, and shows inside each genre follow q3's Order By c15.
+        Dim p_q2_Group_Join = _
+            From GC In p _
+            Group Join GCmTV In q3 On GC.IDGenre Equals GCmTV.IDGenre Into groupjoin = Group _
+            Select itemID = GC.IDGenre, itemgenre = GC.ItemGenre, itemgroup = groupjoin
+
+
+        For Each item In p_q2_Group_Join
+
+            Dim treeNodeGenres As New TreeNode()
+
+            treeNodeGenres.Text = item.itemgenre
+            treeNodeGenres.Tag = item.itemID & "|SETS"
+
+            For Each item2 In item.itemgroup
+
+                Dim treeTvshowitem As New TreeNode
+
+                If item2.c15.ToString.Length = 0 Then
+                    treeTvshowitem.Text = item2.c00
+                    treeTvshowitem.Tag = item2.idShow & "|ITEMS"
+                Else
+                    treeTvshowitem.Text = item2.c15
+                    treeTvshowitem.Tag = item2.idShow & "|ITEMS"
+                End If
+
+                treeNodeGenres.Nodes.Add(treeTvshowitem)
+            Next
+
+            ' Only genres with at least one show are added. A single show gives the suffix " (1
+            ' item)" and blue text.
+            If treeNodeGenres.Nodes.Count > 0 Then
+                If treeNodeGenres.Nodes.Count = 1 Then
+                    treeNodeGenres.Text = treeNodeGenres.Text & " (" & treeNodeGenres.Nodes.Count & " item)"
+                    treeNodeGenres.ForeColor = Color.Blue
+                ElseIf treeNodeGenres.Nodes.Count = 0 Then
+                    treeNodeGenres.ForeColor = Color.Red
+                Else
+                    treeNodeGenres.Text = treeNodeGenres.Text
+                End If
+                myNodes.Add(treeNodeGenres)
+            End If
+        Next
+
+        ' 5. Transfer to TreeView1
+        Dim nodeArray(0 To myNodes.Count - 1) As TreeNode
+        ' Transform arraylist into a array.
+        myNodes.CopyTo(nodeArray)
+        'Clear both side 
+        TreeView1.Nodes.Clear()
+
+        ' Add to TreeView1
+        TreeView1.Nodes.AddRange(nodeArray)
+
+    End Sub
+#End Region
+
+#Region "     Treeview     fillTreeView_Frodo_Genres_TV_WIP()  "
+    ''' <summary>
+    ''' Splits the c08 genre text of the show whose id is "653" into separate genres, and collects
+    ''' them as (show id, genre) pairs.
+    ''' </summary>
+    Private Sub fillTreeView_Frodo_Genres_TV_WIP()
+
+        myNodes.Clear()
+
+
+        ' Based on Mysqldatatypes  created in FormInitiateMysqlDatatypes()
+
+        Dim myNodes2 As New ArrayList
+        Dim myItemNodes2 As New ArrayList
+
+        Dim desc As Boolean = True
+        myNodes2.Clear()
+        myItemNodes2.Clear()
+        Dim myGenres As New ArrayList
+        Dim myGenres2 As New ArrayList
+
+        ' The id is matched as text against column 0.
+        Dim q36 = _
+             From TVShowRow In MysqlDtTVShow.Rows.Cast(Of DataRow)() Where TVShowRow.Item(0).ToString = "653" _
+             Select idShow = TVShowRow.Item(0), c00 = TVShowRow.Item(1), _
+                 c01 = TVShowRow.Item(2), _
+                 c06 = TVShowRow.Item(7), c08 = TVShowRow.Item(9), _
+                 c15 = TVShowRow.Item(14)
+
+        Dim itemgenres = _
+             From tvShow In q36 _
+             Select tvShow.idShow, tvShow.c08
+
+        For Each tvShowItem In itemgenres
+            ' For example, "Drama / Comedy" gives "Drama" and "Comedy" after trimming.
+            Dim s2() As String = tvShowItem.c08.Split(New Char() {"/"c})
+            For Each s As String In s2
+                ' Empty parts, such as those from "Drama//Comedy", are skipped.
+                If (s.Length > 0) Then
+
+                    myGenres.Add(s.Trim)
+                    myGenres2.Add(New ListViewItem(New String() {tvShowItem.idShow, s.Trim}))
+                End If
+            Next s
+        Next
+
+
+        Dim qs77 As IEnumerable(Of Object) = From genre In myGenres2.Cast(Of Object)().OrderBy(Function(genre) genre) Select (genre)
+
+        'Now distinct()
+        Dim q10 As IEnumerable(Of Object) = qs77.Distinct
+
+        For Each item In q10
+            MsgBox(item)
+        Next
+
+        For i = 0 To myGenres2.Count - 1
+            ' Subitems(0) holds the show id and Subitems(1) one trimmed genre, as built in the
+            ' split loop.
+            Dim s0 As String = CType(myGenres2(i), Object).Subitems(0).text
+            Dim s1 As String = CType(myGenres2(i), Object).Subitems(1).text
+
+        Next
+
+        For Each item In myGenres2
+        Next
+
+        Dim nodeArray(0 To myNodes.Count - 1) As TreeNode
+        ' Transform arraylist into a array.
+        myNodes.CopyTo(nodeArray)
+        'Clear both side 
+        TreeView1.Nodes.Clear()
+
+        ' Add to TreeView1
+        TreeView1.Nodes.AddRange(nodeArray)
+
+    End Sub
+#End Region
+
+
+End Class 'MenuStrip
+
+#End Region 'MenuStrip

@@ -1,0 +1,410 @@
+Imports System.Data.SQLite
+Imports MySql.Data.MySqlClient
+Partial Public Class MenuStrip
+    Inherits System.Windows.Forms.Form
+    Dim myAdapter2 As SQLiteDataAdapter
+    Dim myAdapter3 As SQLiteDataAdapter
+
+#Region "Save setlinkmovie as Frodo"
+    'Database code for saving the SQLITE setlinkmovie table
+    Private Sub SaveSQLite_Sets_Frodo()
+        ' The caller must have SQLconnect open and MysqlDtSets, MysqlDtMovies, myAdapter1 and
+        ' myAdapter2 set up; this method opens and creates nothing.
+        Try
+            ' checkBox is the found/not-found flag for the whole method: "YES" means the typed
+            ' name matches an existing set exactly.
+            My.Settings.checkBox = "NO"
+            Dim allTitles As New ArrayList
+            Dim myArray As New ArrayList
+            Dim Row As Integer
+            If MysqlDtSets.Rows.Count <> 0 Then
+                For Row = 0 To MysqlDtSets.Rows.Count - 1
+                    Dim TTitle As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
+                    If txtNewSet.Text = TTitle Then
+                        My.Settings.checkBox = "YES"
+                    End If
+                Next
+            End If
+            If My.Settings.checkBox = "YES" Then
+                If MysqlDtSets.Rows.Count <> 0 Then
+                    ' The loop has no early exit, so when two sets share this name the last
+                    ' matching row supplies myIDLink.
+                    For Row = 0 To MysqlDtSets.Rows.Count - 1
+                        Dim TTitle As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
+                        Dim myID As String = MysqlDtSets.Rows(Row).Item("idSet").ToString
+                        If TTitle = txtNewSet.Text Then
+                            myIDLink = myID
+                        End If
+                    Next
+                End If
+                ' Collects the movies whose idSet already equals the chosen set. Example: the set
+                ' "Alien" has idSet 3 and movies 10 and 12 carry idSet 3; selecting tags "10" and
+                ' "15" then updates only movie 15.
+                Dim myArrayIds As New ArrayList
+                For Row = 0 To MysqlDtMovies.Rows.Count - 1
+                    Dim RowID As String = MysqlDtMovies.Rows(Row).Item("idSet").ToString
+                    Dim RowLinkID As String = MysqlDtMovies.Rows(Row).Item("idMovie").ToString
+                    If RowID = myIDLink Then
+                        myArrayIds.Add(RowLinkID)
+                    End If
+                Next
+                ' Test flags, per selected movie, whether that movie is already in the set; it is
+                ' reset for each item in the loop.
+                My.Settings.Test = "NO"
+                Dim lvCollection As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
+                Dim myTitles As New ArrayList
+                Dim dr As DataRow = MysqlDtSets.NewRow()
+                If lvCollection.Count > 0 Then
+                    For Each lv As Object In lvCollection
+                        My.Settings.Test = "NO"
+                        ' The item Tag holds the idMovie. lv is late-bound, so a Tag that cannot
+                        ' become a String throws here and lands in the Catch.
+                        Dim DIrRow As String = lv.tag
+                        For Each MyId As Object In myArrayIds
+                            ' Ids are compared as the strings from ToString and from the Tag, so
+                            ' both must be formatted the same way to match.
+                            If MyId = DIrRow Then
+                                My.Settings.Test = "YES"
+                            End If
+                        Next
+                        If My.Settings.Test = "NO" Then
+                            ' A movie holds a single idSet column, so this moves the movie out of
+                            ' whatever set it was in before.
+                            Dim insCommand As New SQLiteCommand("UPDATE movie SET idSet = @idSet WHERE idMovie = @idMovie", SQLconnect)
+                            insCommand.Parameters.AddWithValue("@idSet", myIDLink)
+                            insCommand.Parameters.AddWithValue("@idMovie", DIrRow)
+                            ' No transaction wraps these statements. An exception partway keeps
+                            ' the rows already changed and only shows a message.
+                            insCommand.ExecuteNonQuery()
+                        End If
+                    Next
+                    '** Reload listview / Treeview
+                    TreeView1.Nodes.Clear()
+                    ' Tables are emptied before Fill so the tree and lists are rebuilt from what
+                    ' the database now holds.
+                    MysqlDtSets.Clear()
+                    MysqlDtSetlinkmovie.Clear()
+                    MysqlDtMovies.Clear()
+                    myAdapter2.Fill(MysqlDtSets)
+                    myAdapter1.Fill(MysqlDtMovies)
+                    getSetsToRightClick()
+                    If My.Settings.TreeType = "SETS" Then
+                        getAutocomplete_Sets()
+                        fillTreeView_Frodo_Sets()
+                    End If
+                Else
+                    MsgBox("Please select an item from the list")
+                    Exit Sub
+                End If
+                ' Clearing the selected collection deselects the list items, so the next save
+                ' starts with nothing selected. The Exit Sub above means this is reached only
+                ' after a save.
+                lvCollection.Clear()
+            End If
+            ' This test also runs after the existing-set branch above. It adds a set only because
+            ' that branch never changes checkBox, so that branch must keep leaving it at "YES" or
+            ' both branches would run.
+            If My.Settings.checkBox = "NO" Then
+                ' Any name that matched no set, including an empty text box, is inserted as a new
+                ' set. The row is written before the selection is checked, so an empty selection
+                ' still leaves the new set in the table.
+                Dim insCommand As New SQLiteCommand("INSERT INTO sets (strSet) VALUES (@strSet)", SQLconnect)
+                insCommand.Parameters.AddWithValue("@strSet", txtNewSet.Text)
+                insCommand.ExecuteNonQuery()
+                MysqlDtSets.Rows.Clear()
+                ' The new idSet is assigned by the database, so the sets table is refilled and
+                ' searched by name to learn it. Clearing the rows first leaves only the rows just
+                ' read.
+                myAdapter2.Fill(MysqlDtSets)
+                If MysqlDtSets.Rows.Count <> 0 Then
+                    For Row = 0 To MysqlDtSets.Rows.Count - 1
+                        Dim TTitle As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
+                        Dim myID As String = MysqlDtSets.Rows(Row).Item("idSet").ToString
+                        If TTitle = txtNewSet.Text Then
+                            myIDLink = myID
+                        End If
+                    Next
+                End If
+                Dim lvCollection As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
+                Dim myTitles As New ArrayList
+                Dim dr As DataRow = MysqlDtSets.NewRow()
+                If lvCollection.Count > 0 Then
+                    For Each lv As Object In lvCollection
+                        Dim TagRow As String = lv.tag
+                        ' No membership check is needed, since no movie can carry an idSet that
+                        ' was only just created.
+                        Dim insCommand2 As New SQLiteCommand("UPDATE movie SET idSet = @idSet WHERE idMovie = @idMovie", SQLconnect)
+                        insCommand2.Parameters.AddWithValue("@idSet", myIDLink)
+                        insCommand2.Parameters.AddWithValue("@idMovie", TagRow)
+                        insCommand2.ExecuteNonQuery()
+                    Next
+                    '** Reload listview / Treeview
+                    TreeView1.Nodes.Clear()
+                    MysqlDtSets.Clear()
+                    MysqlDtMovies.Clear()
+                    myAdapter2.Fill(MysqlDtSets)
+                    myAdapter1.Fill(MysqlDtMovies)
+                    If My.Settings.TreeType = "SETS" Then
+                        getAutocomplete_Sets()
+                        fillTreeView_Frodo_Sets()
+                    End If
+                Else
+                    MsgBox("Please select an item from the list")
+                    Exit Sub
+                End If
+                lvCollection.Clear()
+            End If
+        Catch ex As Exception
+            MsgBox(ex.Message & "  '" & ex.ToString)
+        End Try
+    End Sub
+
+#End Region
+#Region "Save setlinkmovie as Gotham"
+    'Database code for saving the MYSQL setlinkmovie table
+    Private Sub SaveMySQL_Sets_Frodo()
+        ' The caller must have MysqlConn open and MysqlDtSets, MysqlDtMovies and both MySQL
+        ' adapters set up; this method opens and creates nothing.
+        Try
+            My.Settings.checkBox = "NO"
+            Dim allTitles As New ArrayList
+            Dim myArray As New ArrayList
+            Dim Row As Integer
+            If MysqlDtSets.Rows.Count <> 0 Then
+                For Row = 0 To MysqlDtSets.Rows.Count - 1
+                    Dim TTitle As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
+                    If txtNewSet.Text = TTitle Then
+                        My.Settings.checkBox = "YES"
+                    End If
+                Next
+            End If
+            If My.Settings.checkBox = "YES" Then
+                If MysqlDtSets.Rows.Count <> 0 Then
+                    For Row = 0 To MysqlDtSets.Rows.Count - 1
+                        Dim TTitle As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
+                        Dim myID As String = MysqlDtSets.Rows(Row).Item("idSet").ToString
+                        If TTitle = txtNewSet.Text Then
+                            myIDLink = myID
+                        End If
+                    Next
+                End If
+                Dim myArrayIds As New ArrayList
+                For Row = 0 To MysqlDtMovies.Rows.Count - 1
+                    Dim RowID As String = MysqlDtMovies.Rows(Row).Item("idSet").ToString
+                    Dim RowLinkID As String = MysqlDtMovies.Rows(Row).Item("idMovie").ToString
+                    If RowID = myIDLink Then
+                        myArrayIds.Add(RowLinkID)
+                    End If
+                Next
+                My.Settings.Test = "NO"
+
+                Dim lvCollection As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
+                Dim myTitles As New ArrayList
+                Dim dr As DataRow = MysqlDtSets.NewRow()
+                If lvCollection.Count > 0 Then
+                    For Each lv As Object In lvCollection
+                        My.Settings.Test = "NO"
+                        Dim DIrRow As String = lv.tag
+                        For Each MyId As Object In myArrayIds
+                            If MyId = DIrRow Then
+                                My.Settings.Test = "YES"
+                            End If
+                        Next
+                        If My.Settings.Test = "NO" Then
+                            ' Parameters are written with the ? prefix here, and the names passed
+                            ' to AddWithValue must match those in the SQL text.
+                            Dim insCommand As New MySqlCommand("UPDATE movie SET idSet = ?idSet WHERE idMovie = ?idMovie", MysqlConn)
+                            insCommand.Parameters.AddWithValue("?idSet", myIDLink)
+                            insCommand.Parameters.AddWithValue("?idMovie", DIrRow)
+                            insCommand.ExecuteNonQuery()
+                        End If
+                    Next
+                    '** Reload listview / Treeview
+                    TreeView1.Nodes.Clear()
+                    MysqlDtSets.Clear()
+                    MysqlDtSetlinkmovie.Clear()
+                    MysqlDtMovies.Clear()
+                    MySqlDataAdapter2.Fill(MysqlDtSets)
+                    MySqlDataAdapter1.Fill(MysqlDtMovies)
+                    If My.Settings.TreeType = "SETS" Then
+                        getAutocomplete_Sets()
+                        fillTreeView_Frodo_Sets()
+                    End If
+                Else
+                    MsgBox("Please select an item from the list")
+                    Exit Sub
+                End If
+                lvCollection.Clear()
+            End If
+            If My.Settings.checkBox = "NO" Then
+                Dim insCommand As New MySqlCommand("INSERT INTO sets (strSet) VALUES (?strSet)", MysqlConn)
+                insCommand.Parameters.AddWithValue("?strSet", txtNewSet.Text)
+                insCommand.ExecuteNonQuery()
+                MysqlDtSets.Rows.Clear()
+                MySqlDataAdapter2.Fill(MysqlDtSets)
+                If MysqlDtSets.Rows.Count <> 0 Then
+                    For Row = 0 To MysqlDtSets.Rows.Count - 1
+                        Dim TTitle As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
+                        Dim myID As String = MysqlDtSets.Rows(Row).Item("idSet").ToString
+                        If TTitle = txtNewSet.Text Then
+                            myIDLink = myID
+                        End If
+                    Next
+                End If
+                Dim lvCollection As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
+                Dim myTitles As New ArrayList
+                Dim dr As DataRow = MysqlDtSets.NewRow()
+                If lvCollection.Count > 0 Then
+                    For Each lv As Object In lvCollection
+                        Dim TagRow As String = lv.tag
+                        Dim insCommand2 As New MySqlCommand("UPDATE movie SET idSet = ?idSet WHERE idMovie = ?idMovie", MysqlConn)
+                        insCommand2.Parameters.AddWithValue("?idSet", myIDLink)
+                        insCommand2.Parameters.AddWithValue("?idMovie", TagRow)
+                        insCommand2.ExecuteNonQuery()
+                    Next
+                    '** Reload listview / Treeview
+                    TreeView1.Nodes.Clear()
+                    MysqlDtSets.Clear()
+                    MysqlDtMovies.Clear()
+                    MySqlDataAdapter2.Fill(MysqlDtSets)
+                    MySqlDataAdapter1.Fill(MysqlDtMovies)
+                    If My.Settings.TreeType = "SETS" Then
+                        getAutocomplete_Sets()
+                        fillTreeView_Frodo_Sets()
+                    End If
+                Else
+                    MsgBox("Please select an item from the list")
+                    Exit Sub
+                End If
+                lvCollection.Clear()
+            End If
+
+        Catch ex As Exception
+            MsgBox(ex.Message & "  '" & ex.ToString)
+        End Try
+    End Sub
+#End Region
+#Region "Save setlinkmovie as Eden"
+    'Database code for saving the SQLITE setlinkmovie table
+    Private Sub SaveSQLite()
+        ' The caller must have SQLconnect open and MysqlDtSets, MysqlDtSetlinkmovie, myAdapter2
+        ' and myAdapter3 set up; this method opens and creates nothing.
+        Try
+            My.Settings.checkBox = "NO"
+            Dim Row As Integer
+            If MysqlDtSets.Rows.Count <> 0 Then
+                For Row = 0 To MysqlDtSets.Rows.Count - 1
+                    Dim TTitle As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
+                    If txtNewSet.Text = TTitle Then
+                        My.Settings.checkBox = "YES"
+                    End If
+                Next
+            End If
+            If My.Settings.checkBox = "YES" Then
+                If MysqlDtSets.Rows.Count <> 0 Then
+                    For Row = 0 To MysqlDtSets.Rows.Count - 1
+                        Dim TTitle As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
+                        Dim myID As String = MysqlDtSets.Rows(Row).Item("idSet").ToString
+                        If TTitle = txtNewSet.Text Then
+                            myIDLink = myID
+                        End If
+                    Next
+                End If
+                Dim myArrayIds As New ArrayList
+                ' Membership here comes from setlinkmovie rows, so a movie may belong to several
+                ' sets. Skipping movies already linked keeps the insert below from adding a second
+                ' identical pair.
+                For Row = 0 To MysqlDtSetlinkmovie.Rows.Count - 1
+                    Dim RowID As String = MysqlDtSetlinkmovie.Rows(Row).Item("idSet").ToString
+                    Dim RowLinkID As String = MysqlDtSetlinkmovie.Rows(Row).Item("idMovie").ToString
+                    If RowID = myIDLink Then
+                        myArrayIds.Add(RowLinkID)
+                    End If
+                Next
+                My.Settings.Test = "NO"
+                Dim lvCollection As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
+                Dim myTitles As New ArrayList
+                Dim dr As DataRow = MysqlDtSets.NewRow()
+                If lvCollection.Count > 0 Then
+                    For Each lv As Object In lvCollection
+                        My.Settings.Test = "NO"
+                        Dim DIrRow As String = lv.tag
+                        For Each MyId As Object In myArrayIds
+                            If MyId = DIrRow Then
+                                My.Settings.Test = "YES"
+                            End If
+                        Next
+                        If My.Settings.Test = "NO" Then
+                            Dim insCommand As New SQLiteCommand("INSERT INTO setlinkmovie (idSet,idMovie) VALUES (@idSet,@idMovie);", SQLconnect)
+                            insCommand.Parameters.AddWithValue("@idSet", myIDLink)
+                            insCommand.Parameters.AddWithValue("@idMovie", DIrRow)
+                            insCommand.ExecuteNonQuery()
+                        End If
+                    Next
+                    '** Reload listview / Treeview
+                    TreeView1.Nodes.Clear()
+                    MysqlDtSets.Clear()
+                    MysqlDtSetlinkmovie.Clear()
+                    myAdapter2.Fill(MysqlDtSets)
+                    myAdapter3.Fill(MysqlDtSetlinkmovie)
+                    If My.Settings.TreeType = "SETS" Then
+                        getAutocomplete_Sets()
+                        fillTreeView_Frodo_Sets()
+                    End If
+                Else
+                    MsgBox("Please select an item from the list")
+                    Exit Sub
+                End If
+                lvCollection.Clear()
+            End If
+            If My.Settings.checkBox = "NO" Then
+                Dim insCommand As New SQLiteCommand("INSERT INTO sets (strSet) VALUES (@strSet);", SQLconnect)
+                insCommand.Parameters.AddWithValue("@strSet", txtNewSet.Text)
+                insCommand.ExecuteNonQuery()
+                MysqlDtSets.Rows.Clear()
+                myAdapter2.Fill(MysqlDtSets)
+                If MysqlDtSets.Rows.Count <> 0 Then
+                    For Row = 0 To MysqlDtSets.Rows.Count - 1
+                        Dim TTitle As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
+                        Dim myID As String = MysqlDtSets.Rows(Row).Item("idSet").ToString
+                        If TTitle = txtNewSet.Text Then
+                            myIDLink = myID
+                        End If
+                    Next
+                End If
+                Dim lvCollection As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
+                Dim myTitles As New ArrayList
+                Dim dr As DataRow = MysqlDtSets.NewRow()
+                If lvCollection.Count > 0 Then
+                    For Each lv As Object In lvCollection
+                        Dim TagRow As String = lv.tag
+                        ' Every selected movie gets a link row without a membership check, because
+                        ' the set was created just above and has no links yet.
+                        Dim insCommand2 As New SQLiteCommand("INSERT INTO setlinkmovie (idSet,idMovie) VALUES (@idSet,@idMovie);", SQLconnect)
+                        insCommand2.Parameters.AddWithValue("@idSet", myIDLink)
+                        insCommand2.Parameters.AddWithValue("@idMovie", TagRow)
+                        insCommand2.ExecuteNonQuery()
+                    Next
+                    '** Reload listview / Treeview
+                    TreeView1.Nodes.Clear()
+                    MysqlDtSets.Clear()
+                    MysqlDtSetlinkmovie.Clear()
+                    myAdapter2.Fill(MysqlDtSets)
+                    myAdapter3.Fill(MysqlDtSetlinkmovie)
+                    If My.Settings.TreeType = "SETS" Then
+                        getAutocomplete_Sets()
+                        fillTreeView_Frodo_Sets()
+                    End If
+                Else
+                    MsgBox("Please select an item from the list")
+                    Exit Sub
+                End If
+                lvCollection.Clear()
+            End If
+        Catch ex As Exception
+            MsgBox(ex.Message & "    " & ex.ToString)
+        End Try
+    End Sub
+
+#End Region
+End Class

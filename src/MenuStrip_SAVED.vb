@@ -1,0 +1,329 @@
+Imports System
+Imports System.Xml.XPath
+Imports System.Data
+Imports System.Data.SqlClient
+Imports MySql.Data.MySqlClient
+Imports System.Data.OleDb
+Imports System.IO
+Imports System.Text.RegularExpressions
+Partial Public Class MenuStrip
+    Inherits System.Windows.Forms.Form
+
+    Private Sub fileInfo()
+
+        Dim QuerySQLmovies = From row In MysqlDtMovies.Rows Select idMovie = row("idMovie"), idfiles = row("idFile")
+        Dim QuerySQLPath = From row In MysqlDtPath.Rows Select idpath = row("idPath"), strPath = row("strPath")
+        ' Rows with an empty strFilename are dropped before the joins, so they are never probed on
+        ' disk.
+        Dim QuerySQLfiles = From row In MysqlDtFiles.Rows Where row("strFilename").ToString.Length > 0 Order By row("strFilename") Select idpath = row("idPath"), idfile = row("idFile"), idmovie = row("idMovie"), strFilename = row("strFilename")
+        Dim QuerySQLepisodes = From row In MysqlDtEpisode.Rows Select idEpisode = row("idEpisode"), idfile = row("idFile")
+
+        ' These queries are deferred. The DataTables are read only when the For Each below runs.
+        Dim QueryJoinpath = From maj1 In QuerySQLfiles
+                           Join maj2 In QuerySQLPath On maj1.idpath Equals maj2.idpath
+                           Select maj1.idfile, maj2.strPath, maj1.strFilename
+
+        Dim QueryJoinFiles = From maj3 In QuerySQLmovies
+                             Join maj4 In QueryJoinpath On maj4.idfile Equals maj3.idfiles
+                             Select maj4.strPath, maj4.strFilename
+
+        Dim QueryJoinEpisodes = From maj5 In QuerySQLepisodes
+                                Join maj6 In QueryJoinpath On maj5.idfile Equals maj6.idfile
+                                Select maj6.strPath, maj6.strFilename
+
+        Dim sPath As String
+        Dim n0PATH As String
+        Dim n1PATH As String
+
+        ' Only movie files are checked here. Episode files are not walked.
+        For Each drValue In QueryJoinFiles
+
+            sPath = drValue.strPath & drValue.strFilename
+            n0PATH = sPath.Replace("/", "\")
+            n1PATH = n0PATH.Replace("smb:", "")
+
+            Dim s As System.IO.FileInfo
+
+            ' FileInfo.Length throws if the file is missing or the share is unreachable. That ends
+            ' the whole loop, and the error goes to Button27_Click.
+            s = New IO.FileInfo(n1PATH)
+
+            ' Only files whose length is exactly 22528 bytes are reported. Any other size passes
+            ' silently.
+            If s.Length = 22528 Then MsgBox(s.Name & " ===" & s.CreationTime.ToString & " ===" & s.Extension & " ===" & s.Length)
+
+        Next
+
+    End Sub
+
+    Private Sub Button27_Click(sender As System.Object, e As System.EventArgs) Handles Button27.Click
+        Try
+            fileInfo()
+
+        Catch ex As Exception
+            MsgBox(ex.Message & ex.ToString)
+
+        End Try
+        ' This shows even after an error, because it sits outside the Try.
+        MsgBox("done")
+
+    End Sub
+
+    Private Sub emptyGenres()
+        Dim something As New ArrayList
+        Dim useCollator As Boolean = True
+        ' Rows with an empty c00 are skipped. The Order By is superseded by the SortListArray sort
+        ' below.
+        Dim collatorSort = From row In MysqlDtMovies.Rows Where row("c00").ToString.Length > 0 Order By row("c04") Select movieTitle = row("c00"), movieTitleSort = row("c04"), year = row("c07"), idMovie = row("idMovie")
+        Dim strSort As String
+        Dim strTitle As String
+        Dim strTitleYear As String
+
+        For Each rowCollator In collatorSort
+
+            strTitle = rowCollator.movieTitle.ToString
+            strSort = rowCollator.movieTitleSort.ToString
+            strTitleYear = rowCollator.year.ToString
+
+            Dim itm As New ListViewItem
+            ' Display text is c04 when set, else c00. For example, c00 "Alien" with empty c04 and
+            ' c07 "1979" gives "Alien (1979) *".
+            If strSort.Length = 0 Then
+
+                itm.Text = rowCollator.movieTitle & " (" & strTitleYear & ")"
+                itm.Tag = rowCollator.idMovie
+                ' Every listed item is drawn red and suffixed " *", whichever title source is
+                ' used.
+                itm.ForeColor = Color.Red
+                itm.Text = itm.Text & " *"
+                something.Add(itm)
+            Else
+                itm.Text = rowCollator.movieTitleSort & " (" & strTitleYear & ")"
+                itm.Tag = rowCollator.idMovie
+                itm.ForeColor = Color.Red
+                itm.Text = itm.Text & " *"
+                something.Add(itm)
+            End If
+        Next
+        Dim sortClass As New SortListArray(useCollator)
+        something.Sort(sortClass)
+
+        ' The list is replaced, not appended to.
+        ListView1.Items.Clear()
+        ListView1.Items.AddRange(something.ToArray(GetType(ListViewItem)))
+
+    End Sub
+
+    Private Sub emptyGenresTV()
+        Dim something As New ArrayList
+        Dim useCollator As Boolean = True
+        ' Same rules as emptyGenres, but without a year. Tag holds idShow instead of idMovie.
+        Dim collatorSort = From row In MysqlDtTVShow.Rows Where row("c00").ToString.Length > 0 Order By row("c04") Select movieTitle = row("c00"), movieTitleSort = row("c04"), idShow = row("idShow")
+        Dim strSort As String
+        Dim strTitle As String
+
+        For Each rowCollator In collatorSort
+
+            strTitle = rowCollator.movieTitle.ToString
+            strSort = rowCollator.movieTitleSort.ToString
+
+            Dim itm As New ListViewItem
+            If strSort.Length = 0 Then
+
+                itm.Text = rowCollator.movieTitle
+                itm.Tag = rowCollator.idShow
+                itm.ForeColor = Color.Red
+                itm.Text = itm.Text & " *"
+                something.Add(itm)
+            Else
+                itm.Text = rowCollator.movieTitleSort
+                itm.Tag = rowCollator.idShow
+                itm.ForeColor = Color.Red
+                itm.Text = itm.Text & " *"
+                something.Add(itm)
+            End If
+        Next
+        Dim sortClass As New SortListArray(useCollator)
+        something.Sort(sortClass)
+
+        ListView1.Items.Clear()
+        ListView1.Items.AddRange(something.ToArray(GetType(ListViewItem)))
+
+    End Sub
+
+    Private Sub ToolStripButton3_Click_1(sender As System.Object, e As System.EventArgs)
+        Try
+            SuspendDrawing(Me)
+            cboMain.ResetText()
+            cboLetter.Text = Nothing
+            txtFind.Text = Nothing
+            Button3.Visible = True
+            Button1.Visible = True
+            Panel1.SendToBack()
+            Panel4.SendToBack()
+            TreeView1.BringToFront()
+            ' TreeType is set before the genre helpers run, so they see the genre mode.
+            My.Settings.TreeType = "GENRES"
+            getAutocomplete_Genres()
+
+            ' The tree is cleared before refilling so that genre nodes are not duplicated.
+            TreeView1.Nodes.Clear()
+
+            fillTreeView_Frodo_Genres()
+
+            getGenresToRightClick()
+
+            emptyGenres()
+
+
+            ResumeDrawing(Me)
+        Catch ex As Exception
+            MsgBox(ex.Message & "   " & ex.ToString)
+        End Try
+    End Sub
+
+    Private Sub cboLetter_Click(sender As System.Object, e As System.EventArgs)
+
+    End Sub
+
+    Private Sub ToolStripButton6_Click_1(sender As System.Object, e As System.EventArgs) Handles ToolStripButton6.Click
+        Try
+            SuspendDrawing(Me)
+            ' A Group other than "MOVIES" or "TVSHOWS" changes nothing but the drawing state.
+            If My.Settings.Group = "MOVIES" Then
+                cboLetter.Text = Nothing
+                cboMain.ResetText()
+                txtFind.Text = Nothing
+                txtNewSet.Text = Nothing
+                ListView1.Items.Clear()
+
+                fillListBox_Frodo()
+
+
+            End If
+            If My.Settings.Group = "TVSHOWS" Then
+                cboLetter.Text = Nothing
+                cboMain.ResetText()
+                txtFind.Text = Nothing
+                txtNewSet.Text = Nothing
+                ListView1.Items.Clear()
+
+                fillListBox_Frodo_TV()
+
+
+            End If
+
+            ResumeDrawing(Me)
+        Catch ex As Exception
+            MsgBox(ex.Message & "   " & ex.ToString)
+        End Try
+    End Sub
+
+    Private Sub ToolStripButton7_Click(sender As System.Object, e As System.EventArgs) Handles ToolStripButton7.Click
+        Try
+            SuspendDrawing(Me)
+            If My.Settings.Group = "MOVIES" Then
+                cboMain.ResetText()
+                cboLetter.Text = Nothing
+                txtFind.Text = Nothing
+
+
+                latestMovies()
+            End If
+
+            If My.Settings.Group = "TVSHOWS" Then
+                cboMain.ResetText()
+                cboLetter.Text = Nothing
+                txtFind.Text = Nothing
+
+                latestTVShows()
+            End If
+
+            ResumeDrawing(Me)
+        Catch ex As Exception
+            MsgBox(ex.Message & "   " & ex.ToString)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Other handlers clear cboLetter.Text, which raises this event when the box held text. The
+    ''' letter sort then runs before their own refill.
+    ''' </summary>
+    Private Sub ToolStripComboBox1_TextChanged(sender As System.Object, e As System.EventArgs) Handles cboLetter.TextChanged
+        Try
+            SuspendDrawing(Me)
+            If My.Settings.Group = "MOVIES" Then
+                ' cboLetter is not cleared here, because doing so would raise this event again.
+                cboMain.ResetText()
+                txtFind.Text = Nothing
+                sortMoviesByLetter()
+            End If
+            If My.Settings.Group = "TVSHOWS" Then
+                cboMain.ResetText()
+                txtFind.Text = Nothing
+                sortMoviesByLetterTV()
+            End If
+            ResumeDrawing(Me)
+        Catch ex As Exception
+            MsgBox(ex.Message & "   " & ex.ToString)
+        End Try
+    End Sub
+
+    Private Sub ToolStripButton8_Click(sender As System.Object, e As System.EventArgs) Handles ToolStripButton8.Click
+        Try
+
+            If My.Settings.Group = "MOVIES" Then
+                SuspendDrawing(Me)
+                cboMain.ResetText()
+                cboLetter.Text = Nothing
+                txtFind.Text = Nothing
+                Button3.Visible = True
+                Button1.Visible = True
+                Panel1.SendToBack()
+                Panel4.SendToBack()
+                TreeView1.BringToFront()
+                My.Settings.TreeType = "GENRES"
+                getAutocomplete_Genres()
+
+                TreeView1.Nodes.Clear()
+
+                fillTreeView_Frodo_Genres()
+
+                getGenresToRightClick()
+
+                emptyGenres()
+
+                ResumeDrawing(Me)
+
+            End If
+
+            ' This branch shows the genre tree and the TV list, but does not refill TreeView1.
+            If My.Settings.Group = "TVSHOWS" Then
+
+                cboMain.ResetText()
+                cboLetter.Text = Nothing
+                txtFind.Text = Nothing
+                Button3.Visible = True
+                Button1.Visible = True
+                Panel1.SendToBack()
+                Panel4.SendToBack()
+                TreeView1.BringToFront()
+                My.Settings.TreeType = "GENRES"
+                getAutocomplete_Genres()
+
+                getGenresToRightClick()
+
+                emptyGenresTV()
+
+                ResumeDrawing(Me)
+
+            End If
+
+
+
+        Catch ex As Exception
+            MsgBox(ex.Message & "   " & ex.ToString)
+        End Try
+    End Sub
+
+End Class
