@@ -41,7 +41,7 @@ Partial Public Class MenuStrip
                 End If
             Next
         End If
-        For x = 0 To myList.Count - 1
+        For x As Integer = 0 To myList.Count - 1
             Dim strPath As String = myList.Item(x).SubItems(0).Text
             If MysqlDtPath.Rows.Count <> 0 Then
                 For count = 0 To MysqlDtPath.Rows.Count - 1
@@ -75,7 +75,7 @@ Partial Public Class MenuStrip
             Next
         End If
 
-        For x = 0 To myList2.Count - 1
+        For x As Integer = 0 To myList2.Count - 1
             Dim idPath As String = myList2.Item(x).SubItems(1).Text
             If MysqlDtPath.Rows.Count <> 0 Then
                 For count = 0 To MysqlDtPath.Rows.Count - 1

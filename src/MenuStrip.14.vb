@@ -5,7 +5,6 @@ Imports System.Xml
 Partial Public Class MenuStrip
     Inherits System.Windows.Forms.Form
 
-    Private Const WM_SETREDRAW As Integer = 11 'api for redrawing listview
 
     'declare the connection 
 

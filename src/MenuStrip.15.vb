@@ -9,7 +9,6 @@ Imports MySql.Data.MySqlClient
 Partial Public Class MenuStrip
     Inherits System.Windows.Forms.Form
 
- Private Const WM_SETREDRAW As Integer = 11
 
 ''' <summary>
 ''' Reads the bookmark XML, resolves each entry to an idFile, replaces its bookmark rows and updates

@@ -5,7 +5,6 @@ Imports System.IO.Path
 Partial Public Class MenuStrip
     Inherits System.Windows.Forms.Form
 
-    Private Const WM_SETREDRAW As Integer = 11
 
     Private myArrayProfiles As ArrayList
     Private myArray As ArrayList

@@ -7,10 +7,6 @@ Imports System.Data.SQLite
 Partial Public Class MenuStrip
     Inherits System.Windows.Forms.Form
 
-    ''' <summary>
-    ''' This is the Win32 message that switches a window's redrawing off and on.
-    ''' </summary>
-    Private Const WM_SETREDRAW As Integer = 11
 
 
     ''' <summary>

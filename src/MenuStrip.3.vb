@@ -27,6 +27,7 @@ Partial Public Class MenuStrip
 
     ' Table Geners for Tv-Shows.
     Private MysqlDtGenreslinktvshow As DataTable
+    Private MysqlDtTemp As DataTable
 #End Region '   MySql Datatypes
 
     ''' <summary>

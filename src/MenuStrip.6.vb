@@ -8,6 +8,9 @@ Partial Public Class MenuStrip
     Dim MySqlDataAdapter11 As MySqlDataAdapter
     Dim MySqlDataAdapter12 As MySqlDataAdapter
     Dim MySqlDataAdapter15 As MySqlDataAdapter
+    Dim MySqlDataAdapter4, MySqlDataAdapter5, MySqlDataAdapter6, MySqlDataAdapter7, MySqlDataAdapter8, MySqlDataAdapter9 As MySqlDataAdapter
+    Dim MySqlDataAdapter13, MySqlDataAdapter14, MySqlDataAdapter16 As MySqlDataAdapter
+    Dim MysqlCommandBuilder As MySqlCommandBuilder
     Dim trans As MySqlTransaction
     Dim command As MySqlCommand
 

@@ -252,9 +252,9 @@ Partial Public Class MenuStrip
     ''' Autocomplete controls must be touched on the UI thread, so calls from other threads are
     ''' re-sent through Invoke.
     ''' </summary>
-    Private Sub fillAutocomplete()
+    Private Sub getAutocomplete_Sets()
         If Me.InvokeRequired Then
-            Me.Invoke(New delegate_fillAutocomplete(AddressOf fillAutocomplete))
+            Me.Invoke(New delegate_fillAutocomplete(AddressOf getAutocomplete_Sets))
         Else
             Dim myAutoCompleteSource As New ArrayList
 
