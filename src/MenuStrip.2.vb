@@ -145,9 +145,6 @@ Partial Public Class MenuStrip
                 fillCombo()
             End If
 
-            ' Runs for any Connection value, including one that matches neither branch.
-            fillCombo()
-
         Catch ex As Exception
             ' Shows the message followed by the full exception text, including the stack trace.
             MsgBox(ex.Message + "   " + ex.ToString)

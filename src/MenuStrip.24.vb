@@ -493,8 +493,8 @@ Partial Public Class MenuStrip
         cboMain.Items.AddRange(( _
         From row As DataRow In MysqlDtPath.Rows _
         Where CType(row.Item("type"), String) = "movie" _
-        Order By row.Item("Path") _
-        Select CType(row.Item("Path"), String)).ToArray() _
+        Order By row.Item("strPath") _
+        Select CType(row.Item("strPath"), String)).ToArray() _
             )
 
     End Sub

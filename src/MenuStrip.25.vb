@@ -389,8 +389,8 @@ Partial Public Class MenuStrip
         Dim cmd11 As New SQLiteCommand
 
         Dim FixTitle1 = (From CC In MysqlDtMovies.Rows.Cast(Of DataRow)()
-                         Where CC.Field(Of Integer?)("idMovie") IsNot Nothing
-                         Select movieTitle = CC("movieTitle"), _
+                         Where CC.Field(Of Long?)("idMovie") IsNot Nothing
+                         Select movieTitle = CC("c00"), _
                          idMovie = CC("idMovie"))
 
         Dim trans1 As SQLiteTransaction
@@ -471,7 +471,6 @@ Partial Public Class MenuStrip
                 If anIndex = gotIt.ToUpper.IndexOf("AN ") Then
                     ' For example, "An Education" becomes "Education, An".
                     Dim myNewTitle As String = myTitle.Substring(Len("AN "), mystringlength - Len("AN ")).Trim & ", " & ("An")
-                    MsgBox(myNewTitle)
                     cmd10.Parameters.AddWithValue("@c10", myNewTitle)
                     cmd10.Parameters.AddWithValue("@idMovie", SD.idMovie)
                     cmd10.ExecuteNonQuery()
@@ -482,14 +481,13 @@ Partial Public Class MenuStrip
         trans3.Commit()
         trans3.Dispose()
 
-        ' Reload so the last pass reads the movieTitle values the adapter returns after the three
-        ' article passes.
+        ' Reload so the last pass sees the sort titles the three article passes wrote.
         MysqlDtMovies.Rows.Clear()
         myAdapter1.Fill(MysqlDtMovies)
 
         Dim FixTitle4 = (From CC In MysqlDtMovies.Rows.Cast(Of DataRow)()
-                         Where CC.Field(Of Integer?)("idMovie") IsNot Nothing
-                         Select movieTitle = CC("movieTitle"), _
+                         Where IsDBNull(CC("c10"))
+                         Select movieTitle = CC("c00"), _
                          idMovie = CC("idMovie"))
 
         Dim trans4 As SQLiteTransaction
@@ -497,8 +495,7 @@ Partial Public Class MenuStrip
         cmd10.Transaction = trans4
         cmd10.CommandText = "UPDATE movie SET c10 = @c10 WHERE idMovie = @idMovie"
         cmd10.Connection = SQLconnect
-        ' This writes the reloaded movieTitle into c10 for every movie, so each row's final c10 is
-        ' whatever the adapter's movieTitle column yields at this point.
+        ' Movies that no article pass rewrote get their plain title as sort title.
         For Each SD In FixTitle4
             cmd10.Parameters.AddWithValue("@c10", SD.movieTitle)
             cmd10.Parameters.AddWithValue("@idMovie", SD.idMovie)

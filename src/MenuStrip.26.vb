@@ -28,7 +28,7 @@ Partial Public Class MenuStrip
 
         ' This query is deferred, so each For Each below runs it again over the in-memory table.
         ' That table is not reloaded between the three article passes.
-        Dim resultTV = (From myRows2 As DataRow In MysqlDtTVShow.Rows Where myRows2("c15") Is Nothing Select idShow = myRows2!idShow, movieTitle = myRows2!movieTitle)
+        Dim resultTV = (From myRows2 As DataRow In MysqlDtTVShow.Rows Where IsDBNull(myRows2("c15")) Select idShow = myRows2!idShow, movieTitle = myRows2!c00)
 
 #Region "Fix the Sort Title for The"
         Dim trans3 As SQLite.SQLiteTransaction
@@ -115,7 +115,6 @@ Partial Public Class MenuStrip
                     ' For example, "An Island" has length 9, so Substring(3, 6) gives "Island" and
                     ' the result is "Island, An".
                     Dim newTitle As String = str.Substring(3, theLength - 3).Trim + ", An"
-                    MsgBox(newTitle)
                     command.Parameters.AddWithValue("@c15", newTitle)
                     command.Parameters.AddWithValue("@idShow", row.idShow)
                     command.ExecuteNonQuery()
@@ -134,7 +133,7 @@ Partial Public Class MenuStrip
 #Region "Copy Title to Sort Title"
         ' This pass is meant to fill each remaining show without an article sort title with its
         ' unchanged title.
-        Dim resultCopyTitle = (From myRows2 As DataRow In MysqlDtTVShow.Rows Where myRows2("c15") Is Nothing Select idShow = myRows2!idShow, movieTitle = myRows2!movieTitle)
+        Dim resultCopyTitle = (From myRows2 As DataRow In MysqlDtTVShow.Rows Where IsDBNull(myRows2("c15")) Select idShow = myRows2!idShow, movieTitle = myRows2!c00)
 
         trans = SQLconnect.BeginTransaction()
         command.Transaction = trans
@@ -176,8 +175,8 @@ Partial Public Class MenuStrip
         MysqlDtMovies.Rows.Clear()
         MySqlDataAdapter1.Fill(MysqlDtMovies)
 
-        Dim resultMovies = (From myRows2 As DataRow In MysqlDtMovies.Rows Where myRows2("c10") Is Nothing _
-                            Select idMovie = myRows2!idMovie, movieTitle = myRows2!movieTitle)
+        Dim resultMovies = (From myRows2 As DataRow In MysqlDtMovies.Rows Where IsDBNull(myRows2("c10")) _
+                            Select idMovie = myRows2!idMovie, movieTitle = myRows2!c00)
 
 #Region "Fix the Sort Title for The"
         ' The class-level transaction fields are reused here and in the other MySQL methods, so
@@ -261,7 +260,7 @@ Partial Public Class MenuStrip
 #End Region
 
 #Region "Copy Title to Sort Title"
-        Dim resultCopyTitle = (From myRows2 As DataRow In MysqlDtMovies.Rows Where myRows2("c10") Is Nothing Select idMovie = myRows2!idMovie, movieTitle = myRows2!movieTitle)
+        Dim resultCopyTitle = (From myRows2 As DataRow In MysqlDtMovies.Rows Where IsDBNull(myRows2("c10")) Select idMovie = myRows2!idMovie, movieTitle = myRows2!c00)
 
         trans = MysqlConn.BeginTransaction()
         command1.Transaction = trans
@@ -302,7 +301,7 @@ Partial Public Class MenuStrip
         ' myAdapter12 instead.
         MySqlDataAdapter12.Fill(MysqlDtTVShow)
 
-        Dim resultTV = (From myRows2 As DataRow In MysqlDtTVShow.Rows Where myRows2("c15") Is Nothing Select idShow = myRows2!idShow, movieTitle = myRows2!movieTitle)
+        Dim resultTV = (From myRows2 As DataRow In MysqlDtTVShow.Rows Where IsDBNull(myRows2("c15")) Select idShow = myRows2!idShow, movieTitle = myRows2!c00)
 
 #Region "Fix the Sort Title for The"
         trans = MysqlConn.BeginTransaction()
@@ -380,7 +379,7 @@ Partial Public Class MenuStrip
 #End Region
 
 #Region "Copy Title to Sort Title"
-        Dim resultCopyTitle = (From myRows2 As DataRow In MysqlDtTVShow.Rows Where myRows2("c15") Is Nothing Select idShow = myRows2!idShow, movieTitle = myRows2!movieTitle)
+        Dim resultCopyTitle = (From myRows2 As DataRow In MysqlDtTVShow.Rows Where IsDBNull(myRows2("c15")) Select idShow = myRows2!idShow, movieTitle = myRows2!c00)
 
         trans = MysqlConn.BeginTransaction()
         command1.Transaction = trans
@@ -414,12 +413,11 @@ Partial Public Class MenuStrip
         If MysqlConn.State = ConnectionState.Closed Then MysqlConn.Open()
 
         ' The Group Join followed by From over the group works as an inner join, so a movie whose
-        ' c15 matches no strSet produces no row. A movie matching several sets with the same name
-        ' gives several rows, but setting idSet to Null again has no further effect.
+        ' idSet matches no set produces no row.
         Dim resultEmptySet = From myRows2 As DataRow In MysqlDtMovies.Rows _
-                             Group Join myRows3 As DataRow In MysqlDtSets.Rows On myRows2("c15") Equals myRows3("strSet") Into SetRows = Group _
+                             Group Join myRows3 As DataRow In MysqlDtSets.Rows On myRows2("idSet") Equals myRows3("idSet") Into SetRows = Group _
                              From setRow In SetRows _
-                             Select movieTitle = myRows2!movieTitle, idMovie = myRows2!idMovie, Mos = setRow!strSet
+                             Select movieTitle = myRows2!c00, idMovie = myRows2!idMovie, Mos = setRow!strSet
 
         trans = MysqlConn.BeginTransaction()
         command.Transaction = trans
@@ -453,9 +451,9 @@ Partial Public Class MenuStrip
         Dim command2 As New SQLite.SQLiteCommand
 
         Dim resultEmptySet = From myRows2 As DataRow In MysqlDtMovies.Rows _
-                             Group Join myRows3 As DataRow In MysqlDtSets.Rows On myRows2("c15") Equals myRows3("strSet") Into SetRows = Group _
+                             Group Join myRows3 As DataRow In MysqlDtSets.Rows On myRows2("idSet") Equals myRows3("idSet") Into SetRows = Group _
                              From setRow In SetRows _
-                             Select idMovie = myRows2!idMovie, movieTitle = myRows2!movieTitle, Mos = setRow!strSet
+                             Select idMovie = myRows2!idMovie, movieTitle = myRows2!c00, Mos = setRow!strSet
 
         Dim trans As SQLite.SQLiteTransaction
 

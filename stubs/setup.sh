@@ -1,0 +1,66 @@
+#!/bin/bash
+# Sets up the stand-in for the media center's databases (written from what this program's code
+# reads and writes): MariaDB database MyVideos75 (user xbmc/xbmc), the SQLite files under
+# $HOME/.config/XBMC/userdata, the cached thumbnails, and placeholder media under /srv/media.
+# Run as root; re-runnable from any directory.
+set -euo pipefail
+DIR="$(cd "$(dirname "${BASH_SOURCE[0]}")" && pwd)"
+DB=${TEST_DATABASE:-MyVideos75}
+
+# (a) MariaDB
+if ! mysqladmin ping --silent >/dev/null 2>&1; then
+    service mariadb start
+    for _ in $(seq 1 30); do
+        mysqladmin ping --silent >/dev/null 2>&1 && break
+        sleep 1
+    done
+fi
+
+# (b) database, user, schema + data
+mysql -e "CREATE DATABASE IF NOT EXISTS $DB CHARACTER SET utf8mb4;
+CREATE USER IF NOT EXISTS 'xbmc'@'localhost' IDENTIFIED BY 'xbmc';
+CREATE USER IF NOT EXISTS 'xbmc'@'127.0.0.1' IDENTIFIED BY 'xbmc';
+GRANT ALL PRIVILEGES ON $DB.* TO 'xbmc'@'localhost';
+GRANT ALL PRIVILEGES ON $DB.* TO 'xbmc'@'127.0.0.1';
+FLUSH PRIVILEGES;"
+mysql "$DB" < "$DIR/mysql.sql"
+
+# (c) SQLite files and cached thumbnails
+USERDATA="$HOME/.config/XBMC/userdata"
+mkdir -p "$USERDATA/Database" "$USERDATA/Thumbnails/a" "$USERDATA/Thumbnails/b"
+rm -f "$USERDATA/Database/MyVideos75.db" "$USERDATA/Database/Textures13.db"
+load_sqlite() {  # load_sqlite DBFILE SQLFILE
+    if command -v sqlite3 >/dev/null 2>&1; then
+        sqlite3 "$1" < "$2"
+    else
+        python3 -c 'import sqlite3,sys; c=sqlite3.connect(sys.argv[1]); c.executescript(open(sys.argv[2], encoding="utf-8").read()); c.commit()' "$1" "$2"
+    fi
+}
+load_sqlite "$USERDATA/Database/MyVideos75.db" "$DIR/sqlite.sql"
+load_sqlite "$USERDATA/Database/Textures13.db" "$DIR/textures.sql"
+cp "$DIR/thumb.png" "$USERDATA/Thumbnails/a/a1b2c3d4.png"
+cp "$DIR/thumb.png" "$USERDATA/Thumbnails/b/b5e6f7a8.png"
+
+# Placeholder media files (path.strPath + files.strFilename) and .tbn art
+M=/srv/media
+make_file() { mkdir -p "$(dirname "$1")"; : > "$1"; }
+make_file "$M/Movies/The Long Harbor (2004)/The Long Harbor (2004).mkv"
+make_file "$M/Movies/A Quiet Field (2011)/A Quiet Field.mkv"
+make_file "$M/Movies/An Open Window (2015)/An Open Window.avi"
+make_file "$M/Movies/Harbor Lights (2006)/Harbor Lights.mkv"
+make_file "$M/Movies/Harbor Lights Returns (2009)/Harbor Lights Returns.mp4"
+make_file "$M/Movies2/Midnight Orchard (1998)/Midnight Orchard.mkv"
+make_file "$M/Movies2/Copper Sky (2019)/Copper Sky.mkv"
+make_file "$M/Movies2/The Last Lantern (2008)/The Last Lantern.avi"
+for ep in 01 02; do
+    make_file "$M/TV/The Night Desk/The Night Desk S01E$ep.mkv"
+    make_file "$M/TV/Garden Street/Garden Street S01E$ep.mkv"
+    make_file "$M/TV/Signal Hill/Signal Hill S01E$ep.mkv"
+done
+# <file name without extension>.tbn beside the video (Form3); for the first movie this is also
+# <folder>/<folder name>.tbn, the url in textures.sql.
+cp "$DIR/thumb.png" "$M/Movies/The Long Harbor (2004)/The Long Harbor (2004).tbn"
+cp "$DIR/thumb.png" "$M/Movies2/Midnight Orchard (1998)/Midnight Orchard.tbn"
+cp "$DIR/thumb.png" "$M/TV/The Night Desk/The Night Desk.tbn"
+
+echo "stub databases ready: MySQL $DB (xbmc/xbmc), $USERDATA/Database/MyVideos75.db, Textures13.db"
