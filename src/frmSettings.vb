@@ -8,8 +8,6 @@ Public Class frmSettings
         getFolder()
     End Sub
     Private Sub getFolder()
-        ' A cancelled dialog leaves the box empty. FileOk refills it only when a file is chosen.
-        txtLocalDatabase.Clear()
         OpenFileDialog1.Title = "Please Select a File"
         OpenFileDialog1.InitialDirectory = "C:\"
         OpenFileDialog1.FileName = Nothing
@@ -18,6 +16,7 @@ Public Class frmSettings
 
     Private Sub OpenFileDialog1_FileOk(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles OpenFileDialog1.FileOk
         Dim myStream As Stream = OpenFileDialog1.OpenFile()
+        myStream.Close()
         txtLocalDatabase.Text = OpenFileDialog1.FileName.ToString()
         ' The local path is saved immediately, without waiting for btnSave.
         My.Settings.LocalDatabase = txtLocalDatabase.Text
@@ -223,8 +222,8 @@ Public Class frmSettings
         Dim result2 As String
         result2 = String.Join("", myArray2)
 
-        ' This updates My.Settings in memory only. Nothing in this method calls Save.
         My.Settings.Profiles = "|" & result2
+        My.Settings.Save()
 
     End Sub
 
