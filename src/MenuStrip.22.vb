@@ -104,14 +104,14 @@ Partial Public Class MenuStrip
                 '// CREATE LIST OF REQUIRED RECORD (MOVIES IN SET)
 
                 Dim films = From row1 As DataRow In MysqlDtMovies.Rows
-                            Select idSet = row1.Item(24), idMovie = row1.Item(2)
+                            Select idSet = row1.Item("idSet"), idMovie = row1.Item("idMovie")
 
                 Dim sets = From row As DataRow In MysqlDtSets.Rows
-                           Select idMovie = row.Item(0), idSet = row.Item(1)
+                           Select idSet = row.Item("idSet"), strSet = row.Item("strSet")
 
                 Dim query = From set1 In sets
                             Join film In films
-                            On set1.idMovie Equals film.idMovie
+                            On set1.idSet Equals film.idSet
                             Where film.idSet = myText
                             Select film.idMovie
 
@@ -151,8 +151,6 @@ Partial Public Class MenuStrip
                 cmd3.Parameters.AddWithValue("@idSet", myText)
                 cmd3.ExecuteNonQuery()
 
-                cxTree.Items.Clear()
-
                 ' Rows are cleared before Fill so the reload replaces the old rows rather than
                 ' adding to them.
                 MysqlDtMovies.Rows.Clear()
@@ -160,6 +158,7 @@ Partial Public Class MenuStrip
                 myAdapter1.Fill(MysqlDtMovies)
                 myAdapter2.Fill(MysqlDtSets)
                 getAutocomplete_Sets()
+                getSetsToRightClick()
 
                 TreeView1.Nodes.Clear()
                 fillTreeView_Frodo_Sets()
@@ -248,14 +247,14 @@ Partial Public Class MenuStrip
                 '// CREATE LIST OF REQUIRED RECORD (MOVIES IN SET)
 
                 Dim films = From row1 As DataRow In MysqlDtMovies.Rows
-                            Select idSet = row1.Item(24), idMovie = row1.Item(2)
+                            Select idSet = row1.Item("idSet"), idMovie = row1.Item("idMovie")
 
                 Dim sets = From row As DataRow In MysqlDtSets.Rows
-                           Select idMovie = row.Item(0), idSet = row.Item(1)
+                           Select idSet = row.Item("idSet"), strSet = row.Item("strSet")
 
                 Dim query = From set1 In sets
                             Join film In films
-                            On set1.idMovie Equals film.idMovie
+                            On set1.idSet Equals film.idSet
                             Where film.idSet = myText
                             Select film.idMovie
 
@@ -292,6 +291,7 @@ Partial Public Class MenuStrip
                 MySqlDataAdapter1.Fill(MysqlDtMovies)
                 MySqlDataAdapter2.Fill(MysqlDtSets)
                 getAutocomplete_Sets()
+                getSetsToRightClick()
 
                 TreeView1.Nodes.Clear()
                 fillTreeView_Frodo_Sets()

@@ -348,10 +348,11 @@ Partial Public Class MenuStrip
                     Dim intposition = strNodeTag.IndexOf("|")
                     Dim strSetNumber = strNodeTag.Substring(0, intposition)
 
-                    ' Only the set row is deleted here. Movies that still reference it are left
-                    ' for fixOrphanedSets_SQLite after the reload.
+                    ' The set row is deleted and its movies leave it.
                     Dim deleteCommand As New SQLiteCommand("DELETE FROM sets WHERE idSet = @idSet", SQLconnect)
                     deleteCommand.Parameters.AddWithValue("@idSet", strSetNumber)
+                    deleteCommand.ExecuteNonQuery()
+                    deleteCommand.CommandText = "UPDATE movie SET idSet = NULL WHERE idSet = @idSet"
                     deleteCommand.ExecuteNonQuery()
 
                 End If
@@ -389,6 +390,7 @@ Partial Public Class MenuStrip
 
             If My.Settings.TreeType = "SETS" Then
                 getAutocomplete_Sets()
+                getSetsToRightClick()
                 fillTreeView_Frodo_Sets()
             End If
 
@@ -408,10 +410,11 @@ Partial Public Class MenuStrip
                     Dim intposition = strNodeTag.IndexOf("|")
                     Dim strSetNumber = strNodeTag.Substring(0, intposition)
 
-                    ' Only the set row is deleted here. Movies still pointing at it are left for
-                    ' fixOrphanedSets after the reload below.
+                    ' The set row is deleted and its movies leave it.
                     Dim deleteCommand As New MySqlCommand("DELETE FROM sets WHERE idSet = ?idSet", MysqlConn)
                     deleteCommand.Parameters.AddWithValue("?idSet", strSetNumber)
+                    deleteCommand.ExecuteNonQuery()
+                    deleteCommand.CommandText = "UPDATE movie SET idSet = NULL WHERE idSet = ?idSet"
                     deleteCommand.ExecuteNonQuery()
 
                 End If
@@ -446,6 +449,7 @@ Partial Public Class MenuStrip
 
             If My.Settings.TreeType = "SETS" Then
                 getAutocomplete_Sets()
+                getSetsToRightClick()
                 fillTreeView_Frodo_Sets()
             End If
 
