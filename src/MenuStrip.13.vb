@@ -193,14 +193,14 @@ Partial Public Class MenuStrip
                                                                             New XAttribute("LastPlayedWatched", CType(a, ListViewItem).SubItems(9).Text),
                                                                             New XAttribute("playCountWatched", CType(a, ListViewItem).SubItems(8).Text),
                                                                              New XElement("idPath", CType(a, ListViewItem).SubItems(0).Text),
-                                                                             New XElement("idFilename", CType(a, ListViewItem).SubItems(2).Text),
-                                                                             New XElement("lastPlayedWatchedTemp", CType(a, ListViewItem).SubItems(3).Text),
-                                                                             New XElement("playCountWatchedTemp", CType(a, ListViewItem).SubItems(4).Text),
-                                                                             New XElement("Filename", CType(a, ListViewItem).SubItems(6).Text),
-                                                                             New XElement("PathName", CType(a, ListViewItem).SubItems(1).Text),
-                                                                             New XElement("ActorName", CType(a, ListViewItem).SubItems(8).Text),
-                                                                             New XElement("timeInSecondsBookmark", CType(a, ListViewItem).SubItems(7).Text),
-                                                                             New XElement("idFile", CType(a, ListViewItem).SubItems(5).Text))))
+                                                                             New XElement("timeInSeconds", CType(a, ListViewItem).SubItems(2).Text),
+                                                                             New XElement("totalTimeInSeconds", CType(a, ListViewItem).SubItems(3).Text),
+                                                                             New XElement("player", CType(a, ListViewItem).SubItems(4).Text),
+                                                                             New XElement("Filename", CType(a, ListViewItem).SubItems(1).Text),
+                                                                             New XElement("PathName", CType(a, ListViewItem).SubItems(6).Text),
+                                                                             New XElement("playCount", CType(a, ListViewItem).SubItems(8).Text),
+                                                                             New XElement("idFile", CType(a, ListViewItem).SubItems(7).Text),
+                                                                             New XElement("type", CType(a, ListViewItem).SubItems(5).Text))))
 
         Dim now As DateTime = DateTime.Now
         ' Dots and an underscore are used because ':' is not allowed in Windows file names. "d"

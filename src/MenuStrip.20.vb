@@ -119,7 +119,7 @@ Partial Public Class MenuStrip
         CreateMySqlCommand("DELETE FROM tvshowlinkepisode", MysqlConn)
         CreateMySqlCommand("DELETE FROM tvshowlinkpath", MysqlConn)
         CreateMySqlCommand("DELETE FROM writerlinkepisode", MysqlConn)
-        CreateMySqlCommand("DELETE FROM writerlinkepisode", MysqlConn)
+        CreateMySqlCommand("DELETE FROM directorlinkmovie", MysqlConn)
         CreateMySqlCommand("DELETE FROM writerlinkmovie", MysqlConn)
         MsgBox("done")
     End Sub

@@ -15,7 +15,7 @@ Partial Public Class MenuStrip
         Dim QuerySQLPath = From row In MysqlDtPath.Rows Select idpath = row("idPath"), strPath = row("strPath")
         ' Rows with an empty strFilename are dropped before the joins, so they are never probed on
         ' disk.
-        Dim QuerySQLfiles = From row In MysqlDtFiles.Rows Where row("strFilename").ToString.Length > 0 Order By row("strFilename") Select idpath = row("idPath"), idfile = row("idFile"), idmovie = row("idMovie"), strFilename = row("strFilename")
+        Dim QuerySQLfiles = From row In MysqlDtFiles.Rows Where row("strFilename").ToString.Length > 0 Order By row("strFilename") Select idpath = row("idPath"), idfile = row("idFile"), strFilename = row("strFilename")
         Dim QuerySQLepisodes = From row In MysqlDtEpisode.Rows Select idEpisode = row("idEpisode"), idfile = row("idFile")
 
         ' These queries are deferred. The DataTables are read only when the For Each below runs.

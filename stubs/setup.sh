@@ -63,4 +63,13 @@ cp "$DIR/thumb.png" "$M/Movies/The Long Harbor (2004)/The Long Harbor (2004).tbn
 cp "$DIR/thumb.png" "$M/Movies2/Midnight Orchard (1998)/Midnight Orchard.tbn"
 cp "$DIR/thumb.png" "$M/TV/The Night Desk/The Night Desk.tbn"
 
+# The program's fixed Windows paths (C:\...), for a start from the project folder: Mono turns \
+# into / and keeps "C:", so the bookmark XML files are read and written in ./C:/; SQLite takes
+# the name as written, a file in . (Button9's MyVideos60.db).
+ROOT="$(dirname "$DIR")"
+mkdir -p "$ROOT/C:"
+cp "$DIR/bookmarks_2013.07.10_10.08.06.xml" "$ROOT/C:/"
+rm -f "$ROOT/"'C:\Users\BELREZO\AppData\Roaming\XBMC\userdata\Database\MyVideos60.db'
+load_sqlite "$ROOT/"'C:\Users\BELREZO\AppData\Roaming\XBMC\userdata\Database\MyVideos60.db' "$DIR/sqlite.sql"
+
 echo "stub databases ready: MySQL $DB (xbmc/xbmc), $USERDATA/Database/MyVideos75.db, Textures13.db"

@@ -133,6 +133,8 @@ INSERT INTO movie (idMovie, idFile, c00, c01, c05, c06, c07, c09, c10, c11, c12,
 
 INSERT INTO setlinkmovie (idSet, idMovie) VALUES (1, 1), (1, 4), (1, 5), (2, 6);
 
+INSERT INTO directorlinkmovie (idDirector, idMovie) VALUES (1, 1);
+
 INSERT INTO genre (idGenre, strGenre) VALUES (1, 'Action'), (2, 'Comedy'), (3, 'Drama');
 
 INSERT INTO genrelinkmovie (idGenre, idMovie) VALUES
