@@ -22,6 +22,8 @@ Partial Public Class MenuStrip
             SQLconnect.Close()
         End If
 
+        ' The local file of the settings, also when the library in use is MySQL (Button15).
+        SQLconnect.ConnectionString = "Data Source=" & My.Settings.LocalDatabase & ";"
         SQLconnect.Open()
 
         Label19.Text = "Status: Importing changes"
@@ -31,23 +33,24 @@ Partial Public Class MenuStrip
         ProgressBar1.Value += 1
 
         ' These queries are deferred, so the DataTables are read only when each For Each runs.
-        ' Rows marked Deleted are skipped because reading Item on them throws.
+        ' Rows marked Deleted are skipped because reading Item on them throws. File and movie ids
+        ' are the current ones restoreGetTables matched (idFileNew, idMovieNew).
         Dim bookmark = From row As DataRow In DtBookmark.Rows
                        Where Not row.RowState = DataRowState.Deleted
-                       Select New With {.bidBookmark = row.Item("idBookmark"), .bidFile = row.Item("idFile"), .btimeInSeconds = row.Item("timeInSeconds"), .btotalTimeInSeconds = row.Item("totalTimeInSeconds"),
+                       Select New With {.bidBookmark = row.Item("idBookmark"), .bidFile = row.Item("idFileNew"), .btimeInSeconds = row.Item("timeInSeconds"), .btotalTimeInSeconds = row.Item("totalTimeInSeconds"),
                                         .bplayer = row.Item("player"), .bplayerState = row.Item("playerState"), .btype = row.Item("type")}
         Dim episode = From row As DataRow In DtEpisode.Rows
                       Where Not row.RowState = DataRowState.Deleted
-                      Select New With {.bc17 = row.Item("c17"), .bidFile = row.Item("idFile")}
+                      Select New With {.bc17 = row.Item("c17"), .bidFile = row.Item("idFileNew")}
         Dim files = From row As DataRow In DtFiles.Rows
                     Where Not row.RowState = DataRowState.Deleted
-                    Select New With {.bplayCount = row.Item("playCount"), .blastPlayed = row.Item("lastPlayed"), .bidFile = row.Item("idFile")}
+                    Select New With {.bplayCount = row.Item("playCount"), .blastPlayed = row.Item("lastPlayed"), .bidFile = row.Item("idFileNew")}
         Dim genres = From row As DataRow In DtGenres.Rows
                     Select New With {.bidgenre = row.Item("idGenre"), .bstrGenre = row.Item("strGenre")}
 
         Dim genreLinkMovie = From row As DataRow In DtGenreLinkMovie.Rows
                              Where Not row.RowState = DataRowState.Deleted
-                             Select New With {.bidgenre = row.Item("idGenre"), .bidMovie = row.Item("idMovie")}
+                             Select New With {.bidgenre = row.Item("idGenre"), .bidMovie = row.Item("idMovieNew")}
         Dim genreLinkMovie1 = From g In genreLinkMovie
                               Select New With {.bidgenre = g.bidgenre, .bidMovie = g.bidMovie}
         ' The join yields one row per link, so Distinct is needed. It compares only the Key
@@ -61,7 +64,7 @@ Partial Public Class MenuStrip
 
         Dim moviecurated = From row As DataRow In DtMovies.Rows
                            Where Not row.RowState = DataRowState.Deleted
-                           Select New With {.bc14 = row.Item("c14"), .bc18 = row.Item("c18"), .bc21 = row.Item("c21"), .bidSet = row.Item("idSet"), .bidMovie = row.Item("idMovie")}
+                           Select New With {.bc14 = row.Item("c14"), .bc18 = row.Item("c18"), .bc21 = row.Item("c21"), .bidSet = row.Item("idSet"), .bidMovie = row.Item("idMovieNew")}
         Dim setcurated = From row As DataRow In DtSets.Rows
                          Select New With {.bidSet = row.Item("idSet"), .bstrSet = row.Item("strSet")}
 
@@ -268,20 +271,20 @@ Partial Public Class MenuStrip
         ' read.
         Dim bookmark = From row As DataRow In DtBookmark.Rows
                    Where Not row.RowState = DataRowState.Deleted
-                   Select New With {.bidBookmark = row.Item("idBookmark"), .bidFile = row.Item("idFile"), .btimeInSeconds = row.Item("timeInSeconds"), .btotalTimeInSeconds = row.Item("totalTimeInSeconds"),
+                   Select New With {.bidBookmark = row.Item("idBookmark"), .bidFile = row.Item("idFileNew"), .btimeInSeconds = row.Item("timeInSeconds"), .btotalTimeInSeconds = row.Item("totalTimeInSeconds"),
                                     .bplayer = row.Item("player"), .bplayerState = row.Item("playerState"), .btype = row.Item("type")}
         Dim episode = From row As DataRow In DtEpisode.Rows
                       Where Not row.RowState = DataRowState.Deleted
-                      Select New With {.bc17 = row.Item("c17"), .bidFile = row.Item("idFile")}
+                      Select New With {.bc17 = row.Item("c17"), .bidFile = row.Item("idFileNew")}
         Dim files = From row As DataRow In DtFiles.Rows
                     Where Not row.RowState = DataRowState.Deleted
-                    Select New With {.bplayCount = row.Item("playCount"), .blastPlayed = row.Item("lastPlayed"), .bidFile = row.Item("idFile")}
+                    Select New With {.bplayCount = row.Item("playCount"), .blastPlayed = row.Item("lastPlayed"), .bidFile = row.Item("idFileNew")}
         Dim genres = From row As DataRow In DtGenres.Rows
                     Select New With {.bidgenre = row.Item("idGenre"), .bstrGenre = row.Item("strGenre")}
 
         Dim genreLinkMovie = From row As DataRow In DtGenreLinkMovie.Rows
                              Where Not row.RowState = DataRowState.Deleted
-                             Select New With {.bidgenre = row.Item("idGenre"), .bidMovie = row.Item("idMovie")}
+                             Select New With {.bidgenre = row.Item("idGenre"), .bidMovie = row.Item("idMovieNew")}
         Dim genreLinkMovie1 = From g In genreLinkMovie
                               Select New With {.bidgenre = g.bidgenre, .bidMovie = g.bidMovie}
         Dim genreLinkMovie2 = From g In genres
@@ -292,7 +295,7 @@ Partial Public Class MenuStrip
 
         Dim moviecurated = From row As DataRow In DtMovies.Rows
                            Where Not row.RowState = DataRowState.Deleted
-                           Select New With {.bc14 = row.Item("c14"), .bc18 = row.Item("c18"), .bc21 = row.Item("c21"), .bidSet = row.Item("idSet"), .bidMovie = row.Item("idMovie")}
+                           Select New With {.bc14 = row.Item("c14"), .bc18 = row.Item("c18"), .bc21 = row.Item("c21"), .bidSet = row.Item("idSet"), .bidMovie = row.Item("idMovieNew")}
         Dim setcurated = From row As DataRow In DtSets.Rows
                          Select New With {.bidSet = row.Item("idSet"), .bstrSet = row.Item("strSet")}
 

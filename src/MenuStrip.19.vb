@@ -84,8 +84,9 @@ Partial Public Class MenuStrip
         Dim JoinMysqlFiles = From catalog As DataRow In MysqlDtFiles.Rows Where catalog("idPath") < 1000 Select idFileNew = catalog("idFile"), idPath = catalog("idPath"), strFilename = catalog("strFilename")
 
         ' Files with idPath below 1000 keep their id: a backup file maps to the current file whose
-        ' idFile is equal, and path and filename are not compared.
-        Dim InnerJoinFiles = From catalog In JoinEntireFiles Join catalogMysql In JoinMysqlFiles On catalog.idFile Equals catalogMysql.idFileNew _
+        ' idFile is equal, and path and filename are not compared. The backup's ids are TEXT, so
+        ' both sides are compared as strings.
+        Dim InnerJoinFiles = From catalog In JoinEntireFiles Join catalogMysql In JoinMysqlFiles On catalog.idFile.ToString Equals catalogMysql.idFileNew.ToString _
                              Select idFile = catalogMysql.idFileNew, bidFile = catalog.idFileOld, catalog.idPath
 
         Dim JoinEntirePath = From catalog As DataRow In DtFiles.Rows Where catalog("idPath") >= 1000 Select idFileOld = catalog("idFile"), idFile = catalog("idFile"), idPath = catalog("idPath")

@@ -135,12 +135,10 @@ Partial Public Class MenuStrip
                         .idPath = pathrowbackuprow("idPath"),
                         .strPath = pathrowbackuprow("strPath")}
 
-                ' Only file rows whose strPath is not "?" are kept, so the files table must carry
-                ' a strPath column even though it is not stored in the backup. The rows are sorted
-                ' by strFilename, so the backup's autoincrement id follows filename order, not
-                ' idFile.
+                ' The rows are sorted by strFilename, so the backup's autoincrement id follows
+                ' filename order, not idFile.
                 Dim filesrowtobackup =
-                From filesrowbackuprow As DataRow In MysqlDtFiles.Rows.Cast(Of DataRow)().Where(Function(x) x("strPath") <> "?")
+                From filesrowbackuprow As DataRow In MysqlDtFiles.Rows
                 Order By filesrowbackuprow("strFilename")
                 Select New With {
                     .idFile = filesrowbackuprow("idFile"),
@@ -293,9 +291,8 @@ Partial Public Class MenuStrip
                 SLiteTrans.Dispose()
 
 
-                ' The connection is closed and disposed before the commands created from it.
+                ' The connection is closed, not disposed: the next backup and the restore reuse it.
                 SQLconnectBackup.Close()
-                SQLconnectBackup.Dispose()
                 CmdBackup.Dispose()
                 CmdBackup2.Dispose()
                 CmdBackup3.Dispose()
@@ -325,11 +322,15 @@ Partial Public Class MenuStrip
     End Sub
     Private Sub Button14_Click_2(sender As System.Object, e As System.EventArgs) Handles Button14.Click
 
+        ProgressBar1.Value = 0
         restoreGetTables()
 
     End Sub
     Private Sub Button15_Click(sender As System.Object, e As System.EventArgs) Handles Button15.Click
 
+        ProgressBar1.Value = 0
+        ' Reads the backup again with the ids Button14 matched.
+        restoreGetNewTables()
         restoreImport_sqlite()
 
     End Sub
@@ -355,9 +356,9 @@ Partial Public Class MenuStrip
     Private Sub Button25_Click(sender As System.Object, e As System.EventArgs) Handles Button25.Click
 
         ProgressBar1.Value = 0
-        ' The order matters: fixUTF8 runs first, then restoreGetTables, then restoreGetNewTables,
-        ' and only after that the import for the chosen backend.
-        fixUTF8()
+        ' The order matters: fixUTF8 (MySQL only) runs first, then restoreGetTables, then
+        ' restoreGetNewTables, and only after that the import for the chosen backend.
+        If My.Settings.Connection = "MySQL" Then fixUTF8()
         restoreGetTables()
         restoreGetNewTables()
 
@@ -371,6 +372,7 @@ Partial Public Class MenuStrip
             ' ResumeDrawing runs only if those calls return normally.
             SuspendDrawing(Me)
             connectToSQLite_Frodo()
+            cboMain.Items.Clear()
             fillCombo()
             ResumeDrawing(Me)
         End If
@@ -382,10 +384,14 @@ Partial Public Class MenuStrip
             clearDataTables()
             SuspendDrawing(Me)
             ConnectToMySQL_Frodo()
+            cboMain.Items.Clear()
             fillCombo()
             ResumeDrawing(Me)
         End If
 
+        ' clearDataTables emptied the list and tree: they show the restored library again.
+        fillListBox_Frodo()
+        If My.Settings.TreeType = "SETS" Then fillTreeView_Frodo_Sets()
 
         MsgBox("Job Completed")
 
