@@ -181,17 +181,17 @@ Partial Public Class MenuStrip
 
         ' Cleared so a file picked on an earlier call is not returned again.
         OpenFileDialog1.FileName = vbNullString
-        OpenFileDialog1.ShowDialog()
-        mySourceFile.Text = OpenFileDialog1.FileName
-        ' ShowDialog's result is not checked. After a cancel, FileName is still empty, so an empty
-        ' path is stored and saved.
-        My.Settings.BackupRestore = mySourceFile.Text
-        My.Settings.Save()
+        ' A cancelled dialog keeps the backup chosen before.
+        If OpenFileDialog1.ShowDialog() = DialogResult.OK Then
+            mySourceFile.Text = OpenFileDialog1.FileName
+            My.Settings.BackupRestore = mySourceFile.Text
+            My.Settings.Save()
+        End If
     End Sub
     Private Sub OpenFileDialog1_FileOk(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles OpenFileDialog1.FileOk
         Dim myStream As Stream
         myStream = OpenFileDialog1.OpenFile()
-
+        myStream.Close()
     End Sub
     Private Sub Label2_Click(sender As Object, e As EventArgs)
 

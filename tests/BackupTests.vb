@@ -39,6 +39,24 @@ Public Class BackupTests
         Close(f)
     End Sub
 
+    <Fact>
+    Public Sub J34_CancelledChoiceKeepsBackup()
+        Dim f = Connect("SQLite")
+        f.Button16.PerformClick()
+        Settings.BackupRestore = "/tmp/chosen.db"
+        Settings.Save()
+        f.mySourceFile.Text = Settings.BackupRestore
+        Dim t As New Timer With {.Interval = 100}
+        AddHandler t.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType().Name = "DialogForm").ToList().ForEach(Sub(x) x.Close())
+        t.Start()
+        f.Button19.PerformClick()
+        t.Dispose()
+        Assert.Equal("/tmp/chosen.db", f.mySourceFile.Text)
+        Settings.Reload()
+        Assert.Equal("/tmp/chosen.db", Settings.BackupRestore)
+        Close(f)
+    End Sub
+
     <Theory>
     <InlineData("MySQL")>
     <InlineData("SQLite")>
