@@ -216,8 +216,8 @@ Partial Public Class MenuStrip
             Dim genreMovieList0 = From DbRow As DataRow In MysqlDtGenreslinkmovie.Rows Select idgenre = DbRow("idgenre"), idmovie = DbRow("idmovie")
             Dim genremovieleftjoin = From g In genreList0 Group Join gm In genreMovieList0 On gm.idgenre Equals g.idgenre Into g1 = Group From g2 In g1.DefaultIfEmpty
             ' g2 is Nothing for a genre with no link, so the null-conditional yields Nothing and
-            ' the genre is selected.
-            Dim emptygenreList = From l In genremovieleftjoin Where String.IsNullOrWhiteSpace(l?.g2?.idgenre) Select l.g
+            ' the genre is selected unless a TV show uses it.
+            Dim emptygenreList = From l In genremovieleftjoin Where String.IsNullOrWhiteSpace(l?.g2?.idgenre) AndAlso MysqlDtGenreslinktvshow.Select("idGenre = " & l.g.idgenre).Length = 0 Select l.g
 
             Dim moviegenreleftjoin = From h In genreMovieList0 Group Join gn In genreList0 On h.idgenre Equals gn.idgenre Into h1 = Group From g2 In h1.DefaultIfEmpty
             Dim emptygenremovieList = From l In moviegenreleftjoin Where String.IsNullOrWhiteSpace(l?.g2?.idgenre) Select l.h
@@ -254,7 +254,7 @@ Partial Public Class MenuStrip
 
     ''' <summary>
     ''' This works the same way as the movie version, but against genrelinktvshow. The field named
-    ''' idmovie is filled from idshow.
+    ''' idmovie is filled from idshow. Genres that movies use are kept.
     ''' </summary>
     Private Sub cleanOrphans_genres_Frodo_SQLite_TV()
         Try
@@ -262,7 +262,7 @@ Partial Public Class MenuStrip
             Dim genreList0 = From DBRow As DataRow In MysqlDtGenres.Rows Order By DBRow("idgenre") Select idgenre = DBRow("idgenre"), value = DBRow("strGenre")
             Dim genreMovieList0 = From DbRow As DataRow In MysqlDtGenreslinktvshow.Rows Select idgenre = DbRow("idgenre"), idmovie = DbRow("idshow")
             Dim genremovieleftjoin = From g In genreList0 Group Join gm In genreMovieList0 On gm.idgenre Equals g.idgenre Into g1 = Group From g2 In g1.DefaultIfEmpty
-            Dim emptygenreList = From l In genremovieleftjoin Where String.IsNullOrWhiteSpace(l?.g2?.idgenre) Select l.g
+            Dim emptygenreList = From l In genremovieleftjoin Where String.IsNullOrWhiteSpace(l?.g2?.idgenre) AndAlso MysqlDtGenreslinkmovie.Select("idGenre = " & l.g.idgenre).Length = 0 Select l.g
 
             Dim moviegenreleftjoin = From h In genreMovieList0 Group Join gn In genreList0 On h.idgenre Equals gn.idgenre Into h1 = Group From g2 In h1.DefaultIfEmpty
             Dim emptygenremovieList = From l In moviegenreleftjoin Where String.IsNullOrWhiteSpace(l?.g2?.idgenre) Select l.h

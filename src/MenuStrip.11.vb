@@ -38,14 +38,14 @@ Partial Public Class MenuStrip
                                        Select New With {.idgenre = j("idGenre")}
 
 
-            ' Left anti-join: keeps genres that no genrelinkmovie row points to. DefaultIfEmpty
+            ' Left anti-join: keeps genres that no link row points to. DefaultIfEmpty
             ' yields Nothing for a genre without links, and only those pass the filter. The key is
             ' the boxed column value compared with Equals, so both tables must return idGenre as
             ' the same .NET type, or no ids match.
             Dim query3 = From i In query
                          Group Join j In query2 On i.idgenre Equals j.idgenre Into grp = Group
                          From p In grp.DefaultIfEmpty()
-                         Where p Is Nothing
+                         Where p Is Nothing AndAlso MysqlDtGenreslinktvshow.Select("idGenre = " & i.idgenre).Length = 0
                          Select i
 
 
@@ -103,7 +103,7 @@ Partial Public Class MenuStrip
 
     ''' <summary>
     ''' Same as the movie version but against genrelinktvshow. A genre counts as unused here when no
-    ''' tvshow link refers to it, and movie links are not consulted.
+    ''' tvshow link and no movie link refers to it.
     ''' </summary>
     Private Sub cleanOrphans_genres_Frodo_TV()
 
@@ -121,7 +121,7 @@ Partial Public Class MenuStrip
             Dim query3 = From i In query
                          Group Join j In query2 On i.idgenre Equals j.idgenre Into grp = Group
                          From p In grp.DefaultIfEmpty()
-                         Where p Is Nothing
+                         Where p Is Nothing AndAlso MysqlDtGenreslinkmovie.Select("idGenre = " & i.idgenre).Length = 0
                          Select i
 
 

@@ -390,12 +390,12 @@ Partial Public Class MenuStrip
                 ' holds the source genre's rows removed by the DELETE above until the refill
                 ' below; enumerating it after that refill would find nothing to move.
                 For Each item In genres
-                    ' A movie already linked to the destination genre is skipped, so no duplicate
-                    ' link is inserted and it is not queued for a c14 rebuild.
+                    ' A movie already linked to the destination genre gets no duplicate link, but
+                    ' its c14 is rebuilt too.
                     Dim existing = (From row As DataRow In MysqlDtGenreslinkmovie.Rows
                                     Where row.Item(0) = name AndAlso row.Item(1) = item.idMovie).Count
+                    MyarrayList.Add(item.idMovie)
                     If existing = 0 Then
-                        MyarrayList.Add(item.idMovie)
                         cmd2.Parameters _
                            .AddWithValue("@idGenre", name)
                         cmd2.Parameters _

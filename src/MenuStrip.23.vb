@@ -46,7 +46,7 @@ Partial Public Class MenuStrip
                 ' This query is deferred. It runs in the loop below, after the DELETE, but over
                 ' the in-memory table, which still holds the old links until it is refilled.
                 Dim myrow = (From row As DataRow In MysqlDtGenreslinktvshow.Rows
-                            Where row("idGenre").ToString.Contains(myText)
+                            Where row("idGenre").ToString = myText
                             Select New With {.idShow = row("idShow")})
 
                 ' Every link to the source genre is removed at once, and the shows are re-linked
@@ -62,17 +62,14 @@ Partial Public Class MenuStrip
                 For Each row1 In myrow
                     Dim mynumberShow As String = row1.idShow
 
-                    ' A show already linked to the target genre is skipped, so no duplicate link
-                    ' row is inserted and its genre text is left as it is.
+                    ' A show already linked to the target genre gets no duplicate link row.
                     Dim mynewloopshow = (From row2 As DataRow In MysqlDtGenreslinktvshow.Rows
-                        Where row2("idGenre").ToString.Contains(idgenrerecup) AndAlso row2("idShow").ToString.Contains(mynumberShow)
+                        Where row2("idGenre").ToString = idgenrerecup AndAlso row2("idShow").ToString = mynumberShow
                         Select New With {.idShow = row2("idShow")})
 
+                    Myarray.Add(row1.idShow)
                     If mynewloopshow.Count = 0 Then
 
-                        ' Only shows that received a new link are collected, and only their c08
-                        ' text is rebuilt.
-                        Myarray.Add(row1.idShow)
                         ' AddWithValue appends rather than replaces, so the parameters are cleared
                         ' after each row and the same names can be added again.
                         SQLcommand.Parameters.AddWithValue("@idGenre", idgenrerecup)
@@ -103,7 +100,7 @@ Partial Public Class MenuStrip
                     Dim mynumbershow = row.ToString
 
                     Dim myrow2 = (From row1 As DataRow In MysqlDtGenreslinktvshow.Rows
-                                  Where row1("idShow").ToString.Contains(mynumbershow)
+                                  Where row1("idShow").ToString = mynumbershow
                                   Select New With {.idGenre = row1("idgenre")})
 
                     Dim myrow3 = (From row1 As DataRow In MysqlDtGenres.Rows
@@ -147,7 +144,7 @@ Partial Public Class MenuStrip
                 myText = mystring.Substring(0, index)
 
                 Dim myrow = (From row As DataRow In MysqlDtGenreslinktvshow.Rows
-                            Where row("idShow").ToString.Contains(myText) AndAlso row("idGenre").ToString.Contains(idgenrerecup)
+                            Where row("idShow").ToString = myText AndAlso row("idGenre").ToString = idgenrerecup
                             Select New With {.idShow = row("idShow")})
 
                 ' If the show already has the target genre, nothing is changed and the handler
@@ -176,7 +173,7 @@ Partial Public Class MenuStrip
                 myAdapter15.Fill(MysqlDtGenreslinktvshow)
 
                 Dim myrow2 = (From row1 As DataRow In MysqlDtGenreslinktvshow.Rows
-                              Where row1("idshow").ToString.Contains(myText)
+                              Where row1("idshow").ToString = myText
                               Select New With {.idGenre = row1("idgenre")})
 
                 Dim myrow3 = (From row1 As DataRow In MysqlDtGenres.Rows
@@ -233,7 +230,7 @@ Partial Public Class MenuStrip
                 ' This is deferred like the TV version. It is evaluated after the DELETE, against
                 ' the table that still holds the old links.
                 Dim myrow1 = (From row As DataRow In MysqlDtGenreslinkmovie.Rows
-                            Where row("idGenre").ToString.Contains(myText)
+                            Where row("idGenre").ToString = myText
                             Select New With {.idMovie = row("idMovie")})
 
                 ' All links of the source genre are deleted, and the movies are re-linked to the
@@ -252,12 +249,12 @@ Partial Public Class MenuStrip
                     ' Movies that already carry the target genre are skipped, which avoids
                     ' duplicate links.
                     Dim mynewloopmovie = (From row As DataRow In MysqlDtGenreslinkmovie.Rows
-                        Where row("idGenre").ToString.Contains(idgenrerecup) AndAlso row("idMovie").ToString.Contains(mynumbermovie)
+                        Where row("idGenre").ToString = idgenrerecup AndAlso row("idMovie").ToString = mynumbermovie
                         Select New With {.idMovie = row("idMovie")})
 
 
+                    Myarray.Add(rowkeep.idMovie)
                     If mynewloopmovie.Count = 0 Then
-                        Myarray.Add(rowkeep.idMovie)
 
                         ' MySQL Connector/NET takes "?name" parameters. They are cleared after
                         ' each row because AddWithValue adds rather than replaces.
@@ -286,7 +283,7 @@ Partial Public Class MenuStrip
                     Dim mynumbermovie = rowc14.ToString
 
                     Dim myrow2 = (From row As DataRow In MysqlDtGenreslinkmovie.Rows
-                                  Where row("idMovie").ToString.Contains(mynumbermovie)
+                                  Where row("idMovie").ToString = mynumbermovie
                                   Select New With {.idGenre = row("idgenre")})
 
                     Dim myrow3 = (From row As DataRow In MysqlDtGenres.Rows
@@ -324,7 +321,7 @@ Partial Public Class MenuStrip
 
 
                 Dim myrow9 = (From row As DataRow In MysqlDtGenreslinkmovie.Rows
-                              Where row("idMovie").ToString.Contains(myText) AndAlso row("idGenre").ToString.Contains(idgenrerecup)
+                              Where row("idMovie").ToString = myText AndAlso row("idGenre").ToString = idgenrerecup
                               Select New With {.idMovie = row("idMovie")})
                 ' A movie already linked to the target genre is left unchanged and a message is
                 ' shown.
@@ -348,7 +345,7 @@ Partial Public Class MenuStrip
                     MySqlDataAdapter11.Fill(MysqlDtGenreslinkmovie)
 
                     Dim myrow2 = (From row As DataRow In MysqlDtGenreslinkmovie.Rows
-                              Where row("idMovie").ToString.Contains(myText)
+                              Where row("idMovie").ToString = myText
                               Select New With {.idGenre = row("idgenre")})
 
                     Dim myrow3 = (From row As DataRow In MysqlDtGenres.Rows

@@ -46,13 +46,12 @@ Partial Public Class MenuStrip
                 command.Connection = MysqlConn
                 For Each number In numbers
                     Dim choice As String = number.idShow
-                    ' Shows already linked to the target genre get no second link and are left out
-                    ' of the list whose c08 is rebuilt.
+                    ' Shows already linked to the target genre get no second link.
                     Dim myResult = From row As DataRow In MysqlDtGenreslinktvshow.Rows _
                                                      Where row.Item("idGenre") = mysender And row.Item("idShow") = choice _
                                                      Select idShow = row.Item("idShow"), idGenre = row.Item("idGenre")
+                    _listshows.Add(number.idShow)
                     If (myResult.Count = 0) Then
-                        _listshows.Add(number.idShow)
                         command.Parameters.AddWithValue("?idGenre", mysender)
                         command.Parameters.AddWithValue("?idShow", number.idShow)
                         command.ExecuteNonQuery()

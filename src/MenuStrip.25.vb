@@ -19,7 +19,7 @@ Partial Public Class MenuStrip
         'get the season
         '------------------------------------------------------------------------------------------------------------------------------------------
         Dim joinSeasonNew = From daTVShow In MysqlDtTVShow.Rows.Cast(Of DataRow)()
-                         Where daTVShow.Field(Of Integer?)("idShow") IsNot Nothing
+                         Where daTVShow.Field(Of Object)("idShow") IsNot Nothing
                          Select c00 = daTVShow("c00"),
                             c01 = daTVShow("c01"),
                             c02 = daTVShow("c02"),

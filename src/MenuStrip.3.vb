@@ -159,8 +159,7 @@ Partial Public Class MenuStrip
 
 #Region "     FillTreeview Frodo     fillTreeView_Frodo_Genres()  "
     ''' <summary>
-    ''' Builds a tree of movie genres. Each genre shows its movies as "( year ) title". Tables are
-    ''' read by column position, not by name.
+    ''' Builds a tree of movie genres. Each genre shows its movies as "( year ) title".
     ''' </summary>
     Private Sub fillTreeView_Frodo_Genres()
 
@@ -187,20 +186,19 @@ Partial Public Class MenuStrip
         ' Movieid to Genresid.
         Dim q = _
                 From GenreLinkRow In MysqlDtGenreslinkmovie.Rows.Cast(Of DataRow)() _
-                Select IDGenre = GenreLinkRow.Item(1), _
-                    IDMovie = GenreLinkRow.Item(0)
+                Select IDGenre = GenreLinkRow.Item("idGenre"), _
+                    IDMovie = GenreLinkRow.Item("idMovie")
 
         ' MovieID and his tmbdData.
         Dim r = _
-            From MovieRow In MysqlDtMovies.Rows.Cast(Of DataRow)().OrderBy(Function(row) row.Item(18)) _
+            From MovieRow In MysqlDtMovies.Rows.Cast(Of DataRow)().OrderBy(Function(row) row.Item("c10")) _
             Select IDMovie = MovieRow.Item(0), _
                 movieName = MovieRow.Item(2), _
-                movieThe = MovieRow.Item(18), _
-                movieYear = MovieRow.Item(16)
+                movieThe = MovieRow.Item("c10"), _
+                movieYear = MovieRow.Item("c07")
 
 
-        ' p is ordered by column 1, the genre text. In the link table, column 1 is the genre id
-        ' and column 0 the movie id.
+        ' p is ordered by column 1, the genre text.
         Dim q2 = _
                 From ItemGM In p _
                 Join ItemsGL In q On ItemGM.IDGenre Equals ItemsGL.IDGenre _
@@ -208,7 +206,7 @@ Partial Public Class MenuStrip
                     ItemGM.ItemGenre, _
                     ItemsGL.IDMovie
 
-        ' Join keeps r's order, so q3 stays sorted by column 18. Join keys are compared as boxed
+        ' Join keeps r's order, so q3 stays sorted by c10. Join keys are compared as boxed
         ' Objects, so the id columns must have the same type in both tables.
         Dim q3 = _
             From ItemsMV In r _
@@ -246,7 +244,7 @@ Partial Public Class MenuStrip
 
                 Dim treeMovieitem As New TreeNode
 
-                ' Column 18 is used when it is not empty, otherwise column 2. For example, year
+                ' c10 is used when it is not empty, otherwise c00. For example, year
                 ' 1999 gives "( 1999 ) Title".
                 If item2.movieThe.ToString.Length = 0 Then
                     treeMovieitem.Text = "( " & item2.year & " ) " & item2.moviename
@@ -318,7 +316,7 @@ Partial Public Class MenuStrip
         ' Link of idGenres and idShows
         Dim q = _
             From GenreLinkRow In MysqlDtGenreslinktvshow.Rows.Cast(Of DataRow)() _
-            Select IDGenre = GenreLinkRow.Item(1), IDShow = GenreLinkRow.Item(0)
+            Select IDGenre = GenreLinkRow.Item("idGenre"), IDShow = GenreLinkRow.Item("idShow")
 
         ' Grab list with idshows and assign c00 or c15.
         Dim r = _
@@ -326,7 +324,7 @@ Partial Public Class MenuStrip
             Select idShow = TVShowRow.Item(0), c00 = TVShowRow.Item(1), _
                 c01 = TVShowRow.Item(2), _
                 c06 = TVShowRow.Item(7), c08 = TVShowRow.Item(9), _
-                c15 = TVShowRow.Item(14)
+                c15 = TVShowRow.Item("c15")
 
 
         ' Join Genretext to idShows.

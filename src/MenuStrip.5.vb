@@ -56,7 +56,7 @@ Partial Public Class MenuStrip
             myAdapter10.Fill(MysqlDtGenres)
 
             Dim query1 = From row In MysqlDtGenres.Rows().Cast(Of DataRow)
-                        Where row("strGenre") Like txtNewSet.Text
+                        Where row("strGenre") = txtNewSet.Text
                         Select New With {
                             .idGenre = row("idGenre")
                             }
@@ -136,10 +136,9 @@ Partial Public Class MenuStrip
                 Dim myitem11 As String = i3.tag
                 Dim myitem12 As String = i3.text
 
-                ' This filters only on idMovie. A title that is already linked to any genre, even
-                ' a different one, is skipped, and its c14 is left unchanged.
+                ' A title already linked to this genre is skipped, and its c14 is left unchanged.
                 Dim query As IEnumerable(Of Object) = From row2 In MysqlDtGenreslinkmovie.Rows().Cast(Of DataRow)
-                                Where row2("idMovie") Like myitem11
+                                Where row2("idMovie") Like myitem11 AndAlso row2("idGenre").ToString = myIdGenre
                                 Select New With {
                                     .idMovie = row2("idMovie")
                                     }
@@ -241,7 +240,7 @@ Partial Public Class MenuStrip
             myAdapter10.Fill(MysqlDtGenres)
 
             Dim query1 = From row In MysqlDtGenres.Rows().Cast(Of DataRow)
-                        Where row("strGenre") Like txtNewSet.Text
+                        Where row("strGenre") = txtNewSet.Text
                         Select New With {
                             .idGenre = row("idGenre")
                             }
@@ -316,10 +315,9 @@ Partial Public Class MenuStrip
                 Dim myitem11 As String = i3.tag
                 Dim myitem12 As String = i3.text
 
-                ' A show that has any genre link at all is skipped. Only shows with no link in the
-                ' cached table are linked and rewritten.
+                ' A show already linked to this genre is skipped.
                 Dim query = From row2 In MysqlDtGenreslinktvshow.Rows().Cast(Of DataRow)
-                                Where row2("idShow") Like myitem11
+                                Where row2("idShow") Like myitem11 AndAlso row2("idGenre").ToString = myIdGenre
                                 Select New With {
                                     .idShow = row2("idShow")
                                     }

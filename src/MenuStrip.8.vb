@@ -149,7 +149,7 @@ Partial Public Class MenuStrip
                     End If
                     If SQLconnect.State = ConnectionState.Closed Then
                         If txtNewSet.Text = Nothing Then
-                            MsgBox("Please type in a set name")
+                            MsgBox(If(My.Settings.TreeType = "GENRES", "Please type in a genre name", "Please type in a set name"))
                             Exit Sub
                         End If
                         If My.Settings.TreeType = "SETS" Then

@@ -34,23 +34,21 @@ Partial Public Class MenuStrip
                 Dim Index As Integer
 
                 ' The query is lazy and reads only the cached DataTable, so the updates below do
-                ' not change what it returns. It takes idShow from column 0 and the genre text
-                ' from column 8.
+                ' not change what it returns.
                 Dim extractTvshow = From info In MysqlDtTVShow.Rows
                                     Select idShow = info(0),
-                                           strGenreTVShow = info(8)
+                                           strGenreTVShow = info("c08")
 
                 If strGenre.Contains("|SETS") = True Then
 
                     Index = strGenre.IndexOf("|")
                     strIdGenre = strGenre.Substring(0, Index)
 
-                    ' Column 1 of the link table is the genre id and column 0 is the show id.
                     ' Every show linked to the genre gets its genre text rewritten.
                     Dim query = From genre In MysqlDtGenreslinktvshow.Rows
-                                Where genre(1) = strIdGenre
-                                Select idShow = genre(0),
-                                       idGenre = genre(1)
+                                Where genre("idGenre") = strIdGenre
+                                Select idShow = genre("idShow"),
+                                       idGenre = genre("idGenre")
 
                     Dim transaction As SQLiteTransaction = SQLconnect.BeginTransaction()
                     command.Transaction = transaction
@@ -151,7 +149,7 @@ Partial Public Class MenuStrip
                     Dim query = From idshow In MysqlDtTVShow.Rows
                                 Where CInt(idshow(0)) = strIdGenre
                                 Select idMovie = idshow(0),
-                                       genremovie = idshow(8)
+                                       genremovie = idshow("c08")
 
                     Dim transaction As SQLiteTransaction = SQLconnect.BeginTransaction()
                     command.Transaction = transaction
@@ -250,8 +248,7 @@ Partial Public Class MenuStrip
 
     ''' <summary>
     ''' This is the MySQL movie version of the SQLite TV routine above. It works the same way on the
-    ''' movie table, using its c14 column, column 14 of the cached table, and the genrelinkmovie
-    ''' table.
+    ''' movie table, using its c14 column and the genrelinkmovie table.
     ''' </summary>
     Private Sub DeleteMySQL_Frodo_Genres()
 
@@ -266,7 +263,7 @@ Partial Public Class MenuStrip
 
                 Dim extractMovie = From info In MysqlDtMovies.Rows
                                     Select idMovie = info(0),
-                                           strGenreMovie = info(14)
+                                           strGenreMovie = info("c14")
 
 
                 If strGenre.Contains("|SETS") = True Then
@@ -276,9 +273,9 @@ Partial Public Class MenuStrip
                     strIdGenre = strGenre.Substring(0, Index)
 
                     Dim query = From genre In MysqlDtGenreslinkmovie.Rows
-                                Where genre(1) = strIdGenre
-                                Select idMovie = genre(0),
-                                       idGenre = genre(1)
+                                Where genre("idGenre") = strIdGenre
+                                Select idMovie = genre("idMovie"),
+                                       idGenre = genre("idGenre")
 
                     trans = MysqlConn.BeginTransaction()
                     command.Transaction = trans
@@ -370,7 +367,7 @@ Partial Public Class MenuStrip
                     Dim query = From movieRow In MysqlDtMovies.Rows
                                 Where CInt(movieRow(0)) = strIdGenre
                                 Select idMovie = movieRow(0),
-                                       genremovie = movieRow(14)
+                                       genremovie = movieRow("c14")
 
                     trans = MysqlConn.BeginTransaction()
                     command.Transaction = trans

@@ -291,13 +291,12 @@ Partial Public Class MenuStrip
 
                 getGenresToRightClick()
 
-                emptyGenres()
+                fillListBox_Frodo()
 
                 ResumeDrawing(Me)
 
             End If
 
-            ' This branch shows the genre tree and the TV list, but does not refill TreeView1.
             If My.Settings.Group = "TVSHOWS" Then
 
                 cboMain.ResetText()
@@ -311,9 +310,11 @@ Partial Public Class MenuStrip
                 My.Settings.TreeType = "GENRES"
                 getAutocomplete_Genres()
 
-                getGenresToRightClick()
+                fillTreeView_Frodo_Genres_TV()
 
-                emptyGenresTV()
+                getGenresToRightClick_TV()
+
+                fillListBox_Frodo_TV()
 
                 ResumeDrawing(Me)
 
