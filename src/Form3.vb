@@ -16,7 +16,8 @@ Public Class Form3
         Label4.Update()
         Label5.Text = My.Settings.Genres
         Label5.Update()
-        Label7.Text = My.Settings.Runtime & " minutes"
+        ' The runtime (c11) is in seconds.
+        Label7.Text = CInt(Val(My.Settings.Runtime) / 60) & " minutes"
         Label7.Update()
         Label9.Text = My.Settings.Cast
         Label9.Update()
@@ -116,10 +117,10 @@ Public Class Form3
                 temp1 = My.Settings.FileWithExt.Substring(0, index)
                 temp2 = temp1 & ".tbn"
                 Dim index1 As Int32
-                index1 = My.Settings.FilePath.LastIndexOf("\")
+                index1 = My.Settings.FilePath.LastIndexOfAny({"\"c, "/"c})
                 Dim sub1 As String
                 sub1 = My.Settings.FilePath.Substring(0, index1)
-                path = sub1 & "\" & temp2
+                path = IO.Path.Combine(sub1, temp2)
                 If System.IO.File.Exists(path) Then
                     AutosizeImage(path, PictureBox1, PictureBoxSizeMode.CenterImage)
                 End If

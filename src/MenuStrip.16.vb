@@ -206,11 +206,13 @@ Partial Public Class MenuStrip
     ''' the idMovie.
     ''' </summary>
     Private Sub getMovieInfo()
-        ' The c00, c11 and c22 columns are read as title, runtime in seconds and file path.
+        ' The c00, c11 and c22 columns are read as title, runtime in seconds and file path;
+        ' play count and last played come from the movie's files row.
         Dim ms = From dtMovies As DataRow In MysqlDtMovies.Rows
+                 Join dtFiles As DataRow In MysqlDtFiles.Rows On dtMovies("idFile").ToString Equals dtFiles("idFile").ToString
                  Select idMovie = dtMovies("idMovie"), _
-                 playcount = dtMovies("playcount"), _
-                 lastPlayed = dtMovies("lastPlayed"), _
+                 playcount = dtFiles("playCount").ToString, _
+                 lastPlayed = dtFiles("lastPlayed").ToString, _
                  idFile = dtMovies("idFile"), _
                  strTitle = dtMovies("c00"), _
                  runtime = dtMovies("c11"), _
@@ -380,9 +382,9 @@ Partial Public Class MenuStrip
 
                     If imgSTR.Length > 0 Then
                         Dim ApplicationDataFolder As String = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData)
-                        ' The cached url uses "/" and is turned into a Windows path under the
-                        ' roaming AppData Thumbnails folder.
-                        Dim MainFolder As String = ApplicationDataFolder & "\XBMC\userdata\Thumbnails\" & imgSTR.ToString().Replace("/", "\")
+                        ' The cached url uses "/" and is turned into a path under the Thumbnails
+                        ' folder of the media center's userdata.
+                        Dim MainFolder As String = Path.Combine(xbmcUserdataFolder(), "Thumbnails", imgSTR.ToString().Replace("/", Path.DirectorySeparatorChar))
 
                         ' If the cached file is missing, the picture stays cleared.
                         If File.Exists(MainFolder) Then

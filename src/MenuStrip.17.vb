@@ -29,10 +29,10 @@ Partial Public Class MenuStrip
 
     'Gets the TV Show infomation
     Private Sub getTVInfo()
-        Dim actorimage = From row As DataRow In MysqlDtTVShow.Rows Where row("c00") = "Futurama" Select New With {.tag = row.Item("idShow"), .path = row.Item("c17").ToString, .desc = row.Item("c01").ToString, .title = row.Item("c00"), .year = row.Item("c12").ToString, .mpaa = row.Item("c13").ToString, .genre = row.Item("c08").ToString, .runtime = row.Item("c16").ToString, .studio = row.Item("c18").ToString, .status = row.Item("c19").ToString}
+        Dim actorimage = From row As DataRow In MysqlDtTVShow.Rows Select New With {.tag = row.Item("idShow"), .path = row.Item("c17").ToString, .desc = row.Item("c01").ToString, .title = row.Item("c00"), .year = row.Item("c12").ToString, .mpaa = row.Item("c13").ToString, .genre = row.Item("c08").ToString, .runtime = row.Item("c16").ToString, .studio = row.Item("c18").ToString, .status = row.Item("c19").ToString}
         Dim actorname = From row As DataRow In MysqlDtActors.Rows Select New With {.idActor = row.Item("idActor"), .Actorname = row.Item("strActor").ToString}
         Dim actorIdLink = From row As DataRow In MysqlDtActorLinkTVShow.Rows Select New With {.idActor = row.Item("idActor"), .idTVShow = row.Item("idShow")}
-        Dim imgArray = From row As DataRow In imgDtTextures.Rows Select New With {.url = row.Item("url")}
+        Dim imgArray = From row As DataRow In imgDtTextures.Rows Select New With {.url = row.Item("url"), .cachedurl = row.Item("cachedurl")}
 
         Dim TvIdCollection As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
         ' Each selected item clears and refills the same labels, so with several selected the last
@@ -121,7 +121,7 @@ Partial Public Class MenuStrip
             End If
 
 
-            ShowTitle = CStr((From c In actorimage Where c.tag = TvId Select c.title).SingleOrDefault)
+            ShowTitle = CStr((From c In actorimage Where c.tag = TvId Select showPath = c.path).SingleOrDefault)
             Label1.Text = ShowTitle
             Label1.Update()
 
@@ -140,12 +140,12 @@ Partial Public Class MenuStrip
             For Each Item In imgArray
                 If Item.url.ToString.Contains(thumb) Then
                     ' Single throws if the same url appears more than once in the textures table.
-                    Dim img As String = (From c In imgArray Where c.URL = Item.URL Select c.url).Single
+                    Dim img As String = (From c In imgArray Where c.URL = Item.URL Select c.cachedurl).Single
                     If img.Length > 0 Then
-                        ' The stored url is relative with forward slashes. It is turned into a
-                        ' Windows path under the user's roaming application data folder.
-                        Dim thumbImg = img.ToString.Replace("/", "\")
-                        Dim realImage As String = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\XBMC\userdata\Thumbnails\" + thumbImg
+                        ' The cached url is relative with forward slashes. It is turned into a
+                        ' path under the Thumbnails folder of the media center's userdata.
+                        Dim thumbImg = img.ToString.Replace("/", IO.Path.DirectorySeparatorChar)
+                        Dim realImage As String = IO.Path.Combine(xbmcUserdataFolder(), "Thumbnails", thumbImg)
                         If (File.Exists(realImage)) Then
                             AutosizeImage(realImage, PictureBox1, PictureBoxSizeMode.CenterImage)
                         End If

@@ -138,14 +138,16 @@ Partial Public Class MenuStrip
         Dim y As Boolean = True
 
         ' StartsWith with an empty cboLetter.Text is true for every row, so a blank letter lists
-        ' the whole table. The match is case- and culture-sensitive.
+        ' the whole table. The match is case- and culture-sensitive. The title must also contain
+        ' the text in txtFind, in any case.
         Dim sets = From row As DataRow In MysqlDtMovies.Rows _
-        Where DirectCast(row, DataRow).Item("movieTitleSort").ToString().StartsWith(cboLetter.Text) _
-       Select movieTitle = DirectCast(row, DataRow).Item("movieTitle").ToString(),
-              movieTitleSort = DirectCast(row, DataRow).Item("movieTitleSort").ToString(),
-              year = DirectCast(row, DataRow).Item("year").ToString(),
+        Where DirectCast(row, DataRow).Item("c10").ToString().StartsWith(cboLetter.Text) _
+        AndAlso DirectCast(row, DataRow).Item("c00").ToString().ToUpper.Contains(txtFind.Text.ToUpper) _
+       Select movieTitle = DirectCast(row, DataRow).Item("c00").ToString(),
+              movieTitleSort = DirectCast(row, DataRow).Item("c10").ToString(),
+              year = DirectCast(row, DataRow).Item("c07").ToString(),
               idSet = DirectCast(row, DataRow).Item("idSet").ToString(),
-              genres = DirectCast(row, DataRow).Item("genres").ToString(),
+              genres = DirectCast(row, DataRow).Item("c14").ToString(),
               idMovie = DirectCast(row, DataRow).Item("idMovie")
 
         Dim movietitle1, movietitlesort1, year1 As String
@@ -291,12 +293,13 @@ Partial Public Class MenuStrip
 
         ' This has the same letter filter and colouring as findItemNo.
         Dim sets = From row As DataRow In MysqlDtMovies.Rows _
-        Where DirectCast(row, DataRow).Item("movieTitleSort").ToString().StartsWith(cboLetter.Text) _
-        Select movieTitle = DirectCast(row, DataRow).Item("movieTitle").ToString(),
-           movieTitleSort = DirectCast(row, DataRow).Item("movieTitleSort").ToString(),
-           year = DirectCast(row, DataRow).Item("year").ToString(),
+        Where DirectCast(row, DataRow).Item("c10").ToString().StartsWith(cboLetter.Text) _
+        AndAlso DirectCast(row, DataRow).Item("c00").ToString().ToUpper.Contains(txtFind.Text.ToUpper) _
+        Select movieTitle = DirectCast(row, DataRow).Item("c00").ToString(),
+           movieTitleSort = DirectCast(row, DataRow).Item("c10").ToString(),
+           year = DirectCast(row, DataRow).Item("c07").ToString(),
            idSet = DirectCast(row, DataRow).Item("idSet").ToString(),
-           genres = DirectCast(row, DataRow).Item("genres").ToString(),
+           genres = DirectCast(row, DataRow).Item("c14").ToString(),
            idMovie = DirectCast(row, DataRow).Item("idMovie")
 
         Dim year1 As String
@@ -536,8 +539,8 @@ Partial Public Class MenuStrip
         Try
 
             ' Only Enter starts a refresh, and cboLetter keeps its current value, so the letter
-            ' filter still applies.
-            If e.KeyCode = Keys.Enter Then
+            ' filter still applies. As with Button17, only the MOVIES group is handled.
+            If e.KeyCode = Keys.Enter And My.Settings.Group = "MOVIES" Then
 
                     If My.Settings.Search = "YES" Then
 

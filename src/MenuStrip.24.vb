@@ -496,6 +496,7 @@ Partial Public Class MenuStrip
         Order By row.Item("strPath") _
         Select CType(row.Item("strPath"), String)).ToArray() _
             )
+        cboMain.Items.Add("Reset")
 
     End Sub
 

@@ -19,7 +19,7 @@ Partial Public Class MenuStrip
         'get the season
         '------------------------------------------------------------------------------------------------------------------------------------------
         Dim joinSeasonNew = From daTVShow In MysqlDtTVShow.Rows.Cast(Of DataRow)()
-                         Where daTVShow.Field(Of Integer?)("idShow") IsNot Nothing
+                         Where Not IsDBNull(daTVShow("idShow"))
                          Select c00 = daTVShow("c00"),
                             c01 = daTVShow("c01"),
                             c02 = daTVShow("c02"),
@@ -55,6 +55,7 @@ Partial Public Class MenuStrip
         ' The deferred query runs again here. AddRange appends to whatever cboMain already holds,
         ' and CStr throws on a null strPath.
         cboMain.Items.AddRange((From a In getTVSeasonNew Order By a.strPath Select CStr(a.strPath)).ToArray())
+        cboMain.Items.Add("Reset")
 
     End Sub
 
@@ -154,18 +155,17 @@ Partial Public Class MenuStrip
 
             Dim item As ListViewItem
 
-            ' Field(Of String) returns Nothing for a null movieTitle, so .Length throws on such a
-            ' row. Rows with empty titles are left out.
+            ' Field(Of String) returns Nothing for a null title, so .Length throws on such a
+            ' row. Rows with empty titles and files outside the chosen path are left out.
             Dim getMovieBySet = From DaMovies In MysqlDtMovies.Rows.Cast(Of DataRow)() _
-            Where DaMovies.Field(Of String)("movieTitle").Length > 0 _
+            Where DaMovies.Field(Of String)("c00").Length > 0 AndAlso DaMovies("c22").ToString.StartsWith(cboMain.Text) _
             Select _
-            movieTitle = DaMovies("movieTitle"), _
-            movieTitleSort = DaMovies("movieTitleSort"), _
-            year = DaMovies("year"), _
-            idShow = DaMovies("idShow"), _
+            movieTitle = DaMovies("c00"), _
+            movieTitleSort = DaMovies("c10"), _
+            year = DaMovies("c07"), _
             idSet = DaMovies("idSet"), _
-            genres = DaMovies("genres"), _
-            Writer = DaMovies("Writer"), _
+            genres = DaMovies("c14"), _
+            Writer = DaMovies("c06"), _
             idMovie = DaMovies("idMovie")
             For Each Mov In getMovieBySet
 
@@ -271,7 +271,7 @@ Partial Public Class MenuStrip
 
             ListView1.Items.Clear()
 
-            fillListBox_Frodo()
+            fillListBox_Frodo_TV()
 
         Else
 
@@ -286,12 +286,11 @@ Partial Public Class MenuStrip
             Dim item As ListViewItem
 
             Dim getMovieBySet = From DaMovies In MysqlDtTVShow.Rows.Cast(Of DataRow)() _
-            Where DaMovies.Field(Of String)("movieTitle").Length > 0 _
+            Where DaMovies.Field(Of String)("c00").Length > 0 AndAlso DaMovies("c17").ToString.StartsWith(cboMain.Text) _
             Select _
-            movieTitle = DaMovies("movieTitle"), _
-            movieTitleSort = DaMovies("movieTitleSort"), _
-            genres = DaMovies("genres"), _
-            idMovie = DaMovies("idMovie"), _
+            movieTitle = DaMovies("c00"), _
+            movieTitleSort = DaMovies("c15").ToString, _
+            genres = DaMovies("c08"), _
             idShow = DaMovies("idShow")
             For Each Mov In getMovieBySet
 
@@ -309,11 +308,11 @@ Partial Public Class MenuStrip
                         If Mov.genres.ToString.Length = 0 Then
                             item.Tag = Mov.idShow
                             item.ForeColor = Color.Red
-                            item.Text = Mov.movieTitleSort & " " & "*"
+                            item.Text = Mov.movieTitle & " " & "*"
                         Else
                             item.Tag = Mov.idShow
                             item.ForeColor = Color.Black
-                            item.Text = Mov.movieTitleSort
+                            item.Text = Mov.movieTitle
                         End If
 
                         myList.Add(item)

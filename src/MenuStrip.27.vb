@@ -22,16 +22,15 @@ Partial Public Class MenuStrip
         ' Every column named here must exist in MysqlDtMovies, because the DataRow indexer throws
         ' for an unknown column name.
         Dim movies = From s In MysqlDtMovies.Rows.Cast(Of System.Data.DataRow)() _
-            Where s("Title").ToString.StartsWith(cboLetter.Text, True, Nothing)
+            Where s("c00").ToString.StartsWith(cboLetter.Text, True, Nothing)
         Select _
-            movieTitle = s("Title"), _
-            movieTitleSort = s("CompareTitle"), _
-            year = s("Year"), _
+            movieTitle = s("c00"), _
+            movieTitleSort = s("c10"), _
+            year = s("c07"), _
             idMovie = s("idMovie"), _
             idSet = s("idSet"), _
-            sortTitle = s("SortTitle"), _
-            Watched = s("Watched"), _
-            genres = s("Genres")
+            sortTitle = s("c10"), _
+            genres = s("c14")
 
         Dim SortedListComparer As SortListArray
 
@@ -121,13 +120,13 @@ Partial Public Class MenuStrip
         Dim SortedListComparer As SortListArray
 
         Dim movies = From s In MysqlDtTVShow.Rows.Cast(Of System.Data.DataRow)() _
-        Where s("Title").ToString.StartsWith(cboLetter.Text, True, Nothing)
+        Where s("c00").ToString.StartsWith(cboLetter.Text, True, Nothing)
         Select _
-            movieTitle = s("Title"), _
-            movieTitleSort = s("CompareTitle"), _
+            movieTitle = s("c00"), _
+            movieTitleSort = s("c15").ToString, _
             idShow = s("idShow"), _
-            sortTitle = s("SortTitle"), _
-            genres = s("Genres")
+            sortTitle = s("c15"), _
+            genres = s("c08")
 
         For Each Row In movies
 
@@ -140,11 +139,11 @@ Partial Public Class MenuStrip
                     If Row.genres.ToString.Length = 0 Then
                         lvi.Tag = Row.idShow
                         lvi.ForeColor = Color.Red
-                        lvi.Text = Row.movieTitleSort & " *"
+                        lvi.Text = Row.movieTitle & " *"
                     Else
                         lvi.Tag = Row.idShow
                         lvi.ForeColor = Color.Black
-                        lvi.Text = Row.movieTitleSort
+                        lvi.Text = Row.movieTitle
                     End If
                     al.Add(lvi)
                 Else
@@ -197,18 +196,15 @@ Partial Public Class MenuStrip
 
         Dim lastID As Integer = (Aggregate q In MysqlDtMovies Into Max(CInt(q("idMovie")))) - 10
 
-        ' The select reads a movieTitle column as well as Title, so the table must contain both.
         Dim movies = From s In MysqlDtMovies.Rows.Cast(Of System.Data.DataRow)() _
          Where s("idMovie") > lastID
         Select _
-            movieTitleSort = s("SortTitle"), _
-            movieTitle = s("Title"), _
-            year = s("Year"), _
+            movieTitleSort = s("c10").ToString, _
+            movieTitle = s("c00"), _
+            year = s("c07"), _
             idMovie = s("idMovie"), _
             idSet = s("idSet"), _
-            x = s("movieTitle"), _
-            Watched = s("Watched"), _
-            genres = s("Genres")
+            genres = s("c14").ToString
 
         For Each Row In movies
 
@@ -293,11 +289,11 @@ Partial Public Class MenuStrip
         Dim movies = From s In MysqlDtTVShow.Rows.Cast(Of System.Data.DataRow)() _
         Where s("idShow") > lastID
         Select _
-            movieTitle = s("Title"), _
-            movieTitleSort = s("CompareTitle"), _
+            movieTitle = s("c00"), _
+            movieTitleSort = s("c15").ToString, _
             idShow = s("idShow"), _
-            sortTitle = s("SortTitle"), _
-            genres = s("Genres")
+            sortTitle = s("c15"), _
+            genres = s("c08").ToString
 
         For Each Row In movies
 

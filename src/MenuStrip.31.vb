@@ -119,7 +119,8 @@ Partial Public Class MenuStrip
     End Sub
 
     ''' <summary>
-    ''' Hands the selected movie's file (c22) to the system's default player.
+    ''' Hands the selected movie's file (c22) to the system's default player. Mono's Process.Start
+    ''' does not pass a data file on to the desktop's opener, so on Unix xdg-open is started.
     ''' </summary>
     Private Sub playFile()
         If ListView1.SelectedItems.Count = 0 Then
@@ -128,7 +129,11 @@ Partial Public Class MenuStrip
         End If
         Dim idMovie As String = ListView1.SelectedItems(0).Tag
         For Each row As DataRow In MysqlDtMovies.Select("idMovie = " & CInt(idMovie))
-            Process.Start(row("c22").ToString)
+            If Environment.OSVersion.Platform = PlatformID.Unix Then
+                Process.Start("xdg-open", """" & row("c22").ToString & """")
+            Else
+                Process.Start(row("c22").ToString)
+            End If
         Next
     End Sub
 

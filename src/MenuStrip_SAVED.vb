@@ -253,13 +253,14 @@ Partial Public Class MenuStrip
         Try
             SuspendDrawing(Me)
             If My.Settings.Group = "MOVIES" Then
-                ' cboLetter is not cleared here, because doing so would raise this event again.
-                cboMain.ResetText()
+                ' cboLetter is not cleared here, because doing so would raise this event again. A
+                ' cleared letter keeps cboMain's path, which cboMain's own handler then lists.
+                If cboLetter.Text <> "" Then cboMain.ResetText()
                 txtFind.Text = Nothing
                 sortMoviesByLetter()
             End If
             If My.Settings.Group = "TVSHOWS" Then
-                cboMain.ResetText()
+                If cboLetter.Text <> "" Then cboMain.ResetText()
                 txtFind.Text = Nothing
                 sortMoviesByLetterTV()
             End If

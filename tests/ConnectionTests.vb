@@ -13,7 +13,7 @@ Public Class ConnectionTests
         Assert.Equal(Drawing.Color.DarkGreen, f.ListView1.Items.Cast(Of ListViewItem).First(Function(i) i.Text.StartsWith("Long Harbor")).ForeColor)
         Assert.Equal("Long Harbor, The", Scalar("SELECT c10 FROM movie WHERE c00 = 'The Long Harbor'"))
         Assert.NotEmpty(f.TreeView1.Nodes)
-        Assert.Equal(New String() {"/srv/media/Movies/", "/srv/media/Movies2/"}, f.cboMain.Items.Cast(Of String).ToArray())
+        Assert.Equal(New String() {"/srv/media/Movies/", "/srv/media/Movies2/", "Reset"}, f.cboMain.Items.Cast(Of String).ToArray())
         Assert.NotEmpty(f.txtNewSet.AutoCompleteCustomSource)
         Assert.Equal(f.TreeView1.Nodes.Count, f.cxTree.Items.Count)
         Close(f)
