@@ -495,6 +495,7 @@ Partial Public Class MenuStrip
         Order By row.Item("strPath") _
         Select CType(row.Item("strPath"), String)).ToArray() _
             )
+        cboMain.Items.Add("Reset")
 
     End Sub
 
