@@ -128,7 +128,7 @@ Public Class BackupTests
         Assert.Equal("600", Scalar("SELECT timeInSeconds FROM bookmark WHERE idBookmark = 2"))
         Assert.Equal("2", Scalar("SELECT playCount FROM files WHERE idFile = 1"))
         Assert.Equal(New String() {"Harbor Collection", "Orchard Saga (1 item)"}, TreeTexts(f).ToArray())
-        Assert.Equal(2, f.cboMain.Items.Count)
+        Assert.Equal(3, f.cboMain.Items.Count)
         Assert.Equal("Job Completed", Messages.Last())
         Close(f)
     End Sub

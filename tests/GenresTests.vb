@@ -26,7 +26,7 @@ Public Class GenresTests
         Assert.Contains("Garden Street", Children(f, "Comedy"))
         Assert.Equal(3, f.cxTree.Items.Count)
         Assert.Contains("Comedy", f.txtNewSet.AutoCompleteCustomSource.Cast(Of String))
-        Assert.Equal(New String() {"/srv/media/TV/Garden Street/", "/srv/media/TV/Signal Hill/", "/srv/media/TV/The Night Desk/"}, f.cboMain.Items.Cast(Of String).ToArray())
+        Assert.Equal(New String() {"/srv/media/TV/Garden Street/", "/srv/media/TV/Signal Hill/", "/srv/media/TV/The Night Desk/", "Reset"}, f.cboMain.Items.Cast(Of String).ToArray())
         Close(f)
     End Sub
 
@@ -41,7 +41,7 @@ Public Class GenresTests
         SelectTitles(f, "Quiet Field, A")
         f.txtNewSet.Text = "Comedy"
         f.Button1.PerformClick()
-        Assert.Empty(Boxes())
+        Assert.Empty(Messages.ToArray())
         Assert.Equal("Film [Noir]", Scalar("SELECT c14 FROM movie WHERE idMovie = 7"))
         Assert.Equal("Drama / Film [Noir] / Comedy", Scalar("SELECT c14 FROM movie WHERE idMovie = 2"))
         Assert.Equal("3", Scalar("SELECT COUNT(*) FROM genrelinkmovie l JOIN genre g ON g.idGenre = l.idGenre WHERE l.idMovie = 2"))
@@ -59,7 +59,7 @@ Public Class GenresTests
         Dim f = View(backend, tv)
         SelectTitles(f, "Signal Hill", "Copper Sky")
         f.Button1.PerformClick()
-        Assert.Equal(New String() {"Please type in a genre name"}, Boxes())
+        Assert.Equal(New String() {"Please type in a genre name"}, Messages.ToArray())
         Close(f)
     End Sub
 
@@ -72,7 +72,7 @@ Public Class GenresTests
         f.Button3.PerformClick()
         Pick(f, "Drama", "Long Harbor, The")
         f.Button3.PerformClick()
-        Assert.Empty(Boxes())
+        Assert.Empty(Messages.ToArray())
         Assert.Null(Scalar("SELECT strGenre FROM genre WHERE idGenre = 2"))
         Assert.Equal("Western", Scalar("SELECT strGenre FROM genre WHERE idGenre = 11"))
         Assert.Equal("0", Scalar("SELECT COUNT(*) FROM genrelinkmovie WHERE idGenre = 2 OR (idGenre = 3 AND idMovie = 1)"))
@@ -91,7 +91,7 @@ Public Class GenresTests
         Dim f = View(backend, tv)
         f.TreeView1.SelectedNode = Nothing
         f.Button3.PerformClick()
-        Assert.Equal(New String() {"Please select an item from the list"}, Boxes())
+        Assert.Equal(New String() {"Please select an item from the list"}, Messages.ToArray())
         Close(f)
     End Sub
 
@@ -106,9 +106,9 @@ Public Class GenresTests
         MenuClick(f, "Comedy")
         Pick(f, "Drama")
         MenuClick(f, "Action")
-        Assert.Empty(Boxes())
+        Assert.Empty(Messages.ToArray())
         f.Button1.PerformClick()
-        Assert.Equal(New String() {"Please type in a genre name"}, Boxes())
+        Assert.Equal(New String() {"Please type in a genre name"}, Messages.ToArray())
         Assert.Equal("Action", Scalar("SELECT c14 FROM movie WHERE idMovie = 7"))
         Assert.Equal("Comedy", Scalar("SELECT c14 FROM movie WHERE idMovie = 4"))
         Assert.Equal("Comedy / Action", Scalar("SELECT c14 FROM movie WHERE idMovie = 3"))
@@ -129,7 +129,7 @@ Public Class GenresTests
         SelectTitles(f, "Garden Street")
         f.txtNewSet.Text = "Drama"
         f.Button1.PerformClick()
-        Assert.Empty(Boxes())
+        Assert.Empty(Messages.ToArray())
         Assert.Equal("Drama / Mystery", Scalar("SELECT c08 FROM tvshow WHERE idShow = 3"))
         Assert.Equal("Comedy / Drama", Scalar("SELECT c08 FROM tvshow WHERE idShow = 2"))
         Assert.Equal(New String() {"Comedy", "Drama", "Mystery"}, TreeTexts(f).Select(Function(t) t.Split(" "c)(0)).ToArray())
@@ -146,7 +146,7 @@ Public Class GenresTests
         Assert.Equal("Comedy", Scalar("SELECT c08 FROM tvshow WHERE idShow = 1"))
         Pick(f, "Comedy")
         f.Button3.PerformClick()
-        Assert.Empty(Boxes())
+        Assert.Empty(Messages.ToArray())
         Assert.Equal("0", Scalar("SELECT COUNT(*) FROM genrelinktvshow WHERE idGenre = 2 OR idShow = 1"))
         Assert.Equal("Action,Drama", String.Join(",", Query("SELECT strGenre FROM genre ORDER BY strGenre").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
         Assert.True(String.IsNullOrEmpty(Scalar("SELECT c08 FROM tvshow WHERE idShow = 1")))
@@ -164,7 +164,7 @@ Public Class GenresTests
         MenuClick(f, "Action")
         Pick(f, "Drama")
         MenuClick(f, "Comedy")
-        Assert.Empty(Boxes())
+        Assert.Empty(Messages.ToArray())
         Assert.Equal("Western / Action", Scalar("SELECT c08 FROM tvshow WHERE idShow = 2"))
         Assert.Equal("Comedy", Scalar("SELECT c08 FROM tvshow WHERE idShow = 3"))
         Assert.Equal("Comedy", Scalar("SELECT c08 FROM tvshow WHERE idShow = 1"))
@@ -182,11 +182,6 @@ Public Class GenresTests
         Application.DoEvents()
         Messages.Clear()
         Return f
-    End Function
-
-    ''' <summary>Message boxes, less those of the details pane and the letter filter (J18, J22).</summary>
-    Private Function Boxes() As String()
-        Return Messages.Where(Function(m) Not (m.Contains("getMovieInfo") OrElse m.Contains("getTVInfo") OrElse m.Contains("sortMoviesByLetter"))).ToArray()
     End Function
 
     Private Function Children(ByVal f As MainWindow, ByVal genre As String) As String()

@@ -26,7 +26,6 @@ Public Class SetsTests
     Public Sub J06_AddMoviesToNewAndExistingSet(ByVal backend As String)
         Dim f = Start(backend)
         SelectTitles(f, "Copper Sky", "Last Lantern")
-        Messages.Clear()
         f.txtNewSet.Text = "Night Lights"
         f.Button1.PerformClick()
         Assert.Equal("Night Lights", SetOf(7))
@@ -36,7 +35,6 @@ Public Class SetsTests
         Assert.Contains("Night Lights", f.txtNewSet.AutoCompleteCustomSource.Cast(Of String))
         Assert.Contains("Night Lights", MenuTexts(f))
         SelectTitles(f, "Quiet Field")
-        Messages.Clear()
         f.txtNewSet.Text = "Orchard Saga"
         f.Button1.PerformClick()
         Assert.Equal("Orchard Saga", SetOf(2))
@@ -53,7 +51,6 @@ Public Class SetsTests
     Public Sub J06_EmptyNameOrNoSelectionShowsMessage(ByVal backend As String)
         Dim f = Start(backend)
         SelectTitles(f, "Copper Sky")
-        Messages.Clear()
         f.Button1.PerformClick()
         f.ListView1.SelectedItems.Clear()
         f.txtNewSet.Text = "Orchard Saga"
@@ -131,13 +128,12 @@ Public Class SetsTests
     Public Sub J09_MoviesSetsViewFillsAll(ByVal backend As String)
         Dim f = Start(backend)
         f.ToolStripButton2.PerformClick()
-        Messages.Clear()
         f.ToolStripButton1.PerformClick()
         Assert.Contains("Long Harbor, The (2004) *", ListTexts(f))
         Assert.Equal(New String() {"Harbor Collection", "Orchard Saga (1 item)"}, TreeTexts(f).ToArray())
         Assert.Equal(New String() {"Harbor Collection", "Orchard Saga"}, MenuTexts(f).ToArray())
         Assert.Contains("Orchard Saga", f.txtNewSet.AutoCompleteCustomSource.Cast(Of String))
-        Assert.Equal(New String() {"/srv/media/Movies/", "/srv/media/Movies2/"}, f.cboMain.Items.Cast(Of String).ToArray())
+        Assert.Equal(New String() {"/srv/media/Movies/", "/srv/media/Movies2/", "Reset"}, f.cboMain.Items.Cast(Of String).ToArray())
         Assert.Empty(Messages)
         Close(f)
     End Sub
