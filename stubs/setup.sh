@@ -23,20 +23,21 @@ CREATE USER IF NOT EXISTS 'xbmc'@'127.0.0.1' IDENTIFIED BY 'xbmc';
 GRANT ALL PRIVILEGES ON $DB.* TO 'xbmc'@'localhost';
 GRANT ALL PRIVILEGES ON $DB.* TO 'xbmc'@'127.0.0.1';
 FLUSH PRIVILEGES;"
-mysql "$DB" < "$DIR/mysql.sql"
+cat "$DIR/mysql.sql" "$DIR/data.sql" | mysql "$DB"
 
 # (c) SQLite files and cached thumbnails
 USERDATA="$HOME/.config/XBMC/userdata"
 mkdir -p "$USERDATA/Database" "$USERDATA/Thumbnails/a" "$USERDATA/Thumbnails/b"
 rm -f "$USERDATA/Database/MyVideos75.db" "$USERDATA/Database/Textures13.db"
-load_sqlite() {  # load_sqlite DBFILE SQLFILE
+load_sqlite() {  # load_sqlite DBFILE SQLFILE...
+    local db="$1"; shift
     if command -v sqlite3 >/dev/null 2>&1; then
-        sqlite3 "$1" < "$2"
+        cat "$@" | sqlite3 "$db"
     else
-        python3 -c 'import sqlite3,sys; c=sqlite3.connect(sys.argv[1]); c.executescript(open(sys.argv[2], encoding="utf-8").read()); c.commit()' "$1" "$2"
+        cat "$@" | python3 -c 'import sqlite3,sys; c=sqlite3.connect(sys.argv[1]); c.executescript(sys.stdin.read()); c.commit()' "$db"
     fi
 }
-load_sqlite "$USERDATA/Database/MyVideos75.db" "$DIR/sqlite.sql"
+load_sqlite "$USERDATA/Database/MyVideos75.db" "$DIR/sqlite.sql" "$DIR/data.sql"
 load_sqlite "$USERDATA/Database/Textures13.db" "$DIR/textures.sql"
 cp "$DIR/thumb.png" "$USERDATA/Thumbnails/a/a1b2c3d4.png"
 cp "$DIR/thumb.png" "$USERDATA/Thumbnails/b/b5e6f7a8.png"
@@ -70,6 +71,6 @@ ROOT="$(dirname "$DIR")"
 mkdir -p "$ROOT/C:"
 cp "$DIR/bookmarks_2013.07.10_10.08.06.xml" "$ROOT/C:/"
 rm -f "$ROOT/"'C:\Users\BELREZO\AppData\Roaming\XBMC\userdata\Database\MyVideos60.db'
-load_sqlite "$ROOT/"'C:\Users\BELREZO\AppData\Roaming\XBMC\userdata\Database\MyVideos60.db' "$DIR/sqlite.sql"
+load_sqlite "$ROOT/"'C:\Users\BELREZO\AppData\Roaming\XBMC\userdata\Database\MyVideos60.db' "$DIR/sqlite.sql" "$DIR/data.sql"
 
 echo "stub databases ready: MySQL $DB (xbmc/xbmc), $USERDATA/Database/MyVideos75.db, Textures13.db"

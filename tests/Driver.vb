@@ -33,23 +33,28 @@ Friend Module Driver
         End Get
     End Property
 
-    ''' <summary>Loads the stand-in MariaDB database anew from stubs/mysql.sql.</summary>
+    ''' <summary>Loads the stand-in MariaDB database anew from stubs/mysql.sql and stubs/data.sql.</summary>
     Public Sub ResetMySql()
-        Dim p = Process.Start(New ProcessStartInfo("bash", "-c ""mysql -uxbmc -pxbmc " & MySqlDatabase & " < '" & Path.Combine(RepoFolder(), "stubs", "mysql.sql") & "'""") With {.UseShellExecute = False})
+        Dim p = Process.Start(New ProcessStartInfo("bash", "-c ""cd '" & Path.Combine(RepoFolder(), "stubs") & "' && cat mysql.sql data.sql | mysql -uxbmc -pxbmc " & MySqlDatabase & """") With {.UseShellExecute = False})
         p.WaitForExit()
         Assert.Equal(0, p.ExitCode)
     End Sub
 
-    ''' <summary>Makes a new local SQLite file from stubs/sqlite.sql and returns its path.</summary>
+    ''' <summary>Makes a new local SQLite file from stubs/sqlite.sql and stubs/data.sql and returns its path.</summary>
     Public Function NewSqliteFile() As String
         Dim file = Path.Combine(Path.GetTempPath(), "videos-" & Guid.NewGuid().ToString("N") & ".db")
         Using conn As New SQLiteConnection("Data Source=" & file & ";")
             conn.Open()
-            Using cmd As New SQLiteCommand(IO.File.ReadAllText(Path.Combine(RepoFolder(), "stubs", "sqlite.sql")), conn)
+            Using cmd As New SQLiteCommand(StandInSqlite(), conn)
                 cmd.ExecuteNonQuery()
             End Using
         End Using
         Return file
+    End Function
+
+    ''' <summary>The SQLite schema and sample data of the stand-in library.</summary>
+    Public Function StandInSqlite() As String
+        Return IO.File.ReadAllText(Path.Combine(RepoFolder(), "stubs", "sqlite.sql")) & IO.File.ReadAllText(Path.Combine(RepoFolder(), "stubs", "data.sql"))
     End Function
 
     ''' <summary>Sets the settings for one backend and opens the main window on fresh stand-in data.</summary>

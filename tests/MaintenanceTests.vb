@@ -109,7 +109,7 @@ Public Class MaintenanceTests
 
     <Fact>
     Public Sub J31_Button9LoadsFixedSqliteFile()
-        OnFixedSqlite(File.ReadAllText(Path.Combine(RepoFolder(), "stubs", "sqlite.sql")))
+        OnFixedSqlite(StandInSqlite())
         Dim f = Open("MySQL")
         f.Button9.PerformClick()
         Assert.Equal(New String() {"Connection to Database has been opened."}, Messages.ToArray())
