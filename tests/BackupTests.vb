@@ -46,11 +46,7 @@ Public Class BackupTests
         Settings.BackupRestore = "/tmp/chosen.db"
         Settings.Save()
         f.mySourceFile.Text = Settings.BackupRestore
-        Dim t As New Timer With {.Interval = 100}
-        AddHandler t.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType().Name = "DialogForm").ToList().ForEach(Sub(x) x.Close())
-        t.Start()
         f.Button19.PerformClick()
-        t.Dispose()
         Assert.Equal("/tmp/chosen.db", f.mySourceFile.Text)
         Settings.Reload()
         Assert.Equal("/tmp/chosen.db", Settings.BackupRestore)

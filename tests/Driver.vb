@@ -6,7 +6,7 @@ Imports System.Data.SQLite
 
 ''' <summary>
 ''' Drives the program's forms as a user does: sets the settings, opens the main window, clicks, and
-''' closes every message box it shows, keeping its text in Messages.
+''' closes every message box it shows, keeping its text in Messages; file dialogs are cancelled.
 ''' </summary>
 Friend Module Driver
 
@@ -94,6 +94,8 @@ Friend Module Driver
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
             If f.GetType().Name = "MessageBoxForm" Then
                 Messages.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
+                f.Close()
+            ElseIf f.GetType().Name = "DialogForm" Then
                 f.Close()
             End If
         Next

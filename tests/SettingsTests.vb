@@ -34,11 +34,7 @@ Public Class SettingsTests
         Dim f = Open("SQLite")
         Dim s = OpenSettings(f)
         Dim old = s.txtLocalDatabase.Text
-        Dim t As New Timer With {.Interval = 100}
-        AddHandler t.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType().Name = "DialogForm").ToList().ForEach(Sub(x) x.Close())
-        t.Start()
         s.Button14.PerformClick()
-        t.Dispose()
         Assert.Equal(old, s.txtLocalDatabase.Text)
         Dim file = NewSqliteFile()
         s.OpenFileDialog1.FileName = file
