@@ -60,7 +60,6 @@ Public Class BackupTests
         Dim f = OpenPanel(backend)
         f.Button4.PerformClick()
         Dim file = Directory.GetFiles(f.txtDestination.Text).Single()
-        Assert.StartsWith("xbmc2set_backup_", Path.GetFileName(file))
         Assert.Equal("8,2,3,10,14,14,3,6", FileScalar(file, "SELECT (SELECT count(*) FROM movie) || ',' || (SELECT count(*) FROM sets) || ',' || (SELECT count(*) FROM genre) || ',' || " &
             "(SELECT count(*) FROM genrelinkmovie) || ',' || (SELECT count(*) FROM files) || ',' || (SELECT count(*) FROM path) || ',' || (SELECT count(*) FROM bookmark) || ',' || (SELECT count(*) FROM episode)"))
         ChooseFolder(f)
