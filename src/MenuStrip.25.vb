@@ -388,7 +388,7 @@ Partial Public Class MenuStrip
         Dim cmd11 As New SQLiteCommand
 
         Dim FixTitle1 = (From CC In MysqlDtMovies.Rows.Cast(Of DataRow)()
-                         Where CC.Field(Of Long?)("idMovie") IsNot Nothing
+                         Where Not IsDBNull(CC("idMovie"))
                          Select movieTitle = CC("c00"), _
                          idMovie = CC("idMovie"))
 

@@ -49,6 +49,23 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
+    Public Sub J35_J36_SwitchFromMySqlToLocalFileAndConnect()
+        Dim f = Connect("MySQL")
+        f.DisconnectToolStripMenuItem.PerformClick()
+        Dim s = OpenSettings(f)
+        s.CheckBox1.Checked = False
+        s.OpenFileDialog1.FileName = NewSqliteFile()
+        CallPrivate(s, "OpenFileDialog1_FileOk", s.OpenFileDialog1, New ComponentModel.CancelEventArgs)
+        s.btnSave.PerformClick()
+        s.btnClose.PerformClick()
+        f.ConnectToolStripMenuItem.PerformClick()
+        Assert.Equal("SQLite", Settings.Connection)
+        Assert.Contains("Copper Sky (2019)", ListTexts(f))
+        Assert.NotEmpty(f.TreeView1.Nodes)
+        Close(f)
+    End Sub
+
+    <Fact>
     Public Sub J37_AddSelectDeleteProfiles()
         Dim f = Open("MySQL")
         Dim s = OpenSettings(f)
