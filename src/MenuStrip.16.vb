@@ -215,7 +215,7 @@ Partial Public Class MenuStrip
                  lastPlayed = dtFiles("lastPlayed").ToString, _
                  idFile = dtMovies("idFile"), _
                  strTitle = dtMovies("c00"), _
-                 runtime = dtMovies("c11"), _
+                 runtime = dtMovies("c11").ToString, _
                  strPath = dtMovies("c22"), _
                  idSet = dtMovies("idSet")
         Dim actors = From dtActors As DataRow In MysqlDtActors.Rows
@@ -310,13 +310,13 @@ Partial Public Class MenuStrip
             Dim minutes As Integer = 60
             ' Runtime is in seconds and is rounded, not truncated. 5400 shows "90 minutes", and
             ' 5490 (91.5) rounds to even and shows "92 minutes".
-            Dim Minutesleft As Integer = CInt(tt / minutes)
+            Dim Minutesleft As Integer = CInt(Val(tt) / minutes)
             Dim hoursLeft As Integer = Minutesleft / 60
             Dim minutesShow As Integer = hoursLeft * 60
             Dim SecondsShow As Integer = Minutesleft - minutesShow
 
 
-            If tt Is Nothing Then
+            If tt = Nothing Then
                 Label3.Text = Nothing
             Else
                 Me.Label3.Text = Minutesleft & " minutes"
@@ -362,13 +362,13 @@ Partial Public Class MenuStrip
             ' Update repaints the path label before the thumbnail lookup below.
             Label1.Update()
 
-            ' The path needs at least two "/" characters, otherwise a Substring call gets -1 and
-            ' throws. Example: "/movies/Alien (1979)/Alien.mkv" gives folderPath "/movies/Alien
+            ' The path needs at least two "/" or "\" characters, otherwise a Substring call gets -1
+            ' and throws. Example: "/movies/Alien (1979)/Alien.mkv" gives folderPath "/movies/Alien
             ' (1979)" and FullFolderName "/movies/Alien (1979)/Alien (1979).tbn".
-            Dim lastSlashPosition = folder.LastIndexOf("/")
+            Dim lastSlashPosition = folder.LastIndexOfAny("/\".ToCharArray)
             Dim folderPath As String = folder.Substring(0, lastSlashPosition)
             Dim folderlength As Integer = folderPath.Length
-            Dim SecondlastSlashPosition = folderPath.LastIndexOf("/")
+            Dim SecondlastSlashPosition = folderPath.LastIndexOfAny("/\".ToCharArray)
 
             Dim Movinggfolder As String = folderPath.Substring(SecondlastSlashPosition, folderlength - SecondlastSlashPosition).Trim()
             Dim FullFolderName As String = folderPath + Movinggfolder + ".tbn"

@@ -125,12 +125,12 @@ Partial Public Class MenuStrip
             Label1.Text = ShowTitle
             Label1.Update()
 
-            ' Expects the value to contain at least one "/". For "a/b/c/x", Path is "a/b/c",
+            ' Expects the value to contain at least one "/" or "\". For "a/b/c/x", Path is "a/b/c",
             ' LastDir is "/c" because the substring keeps the slash, and thumb is "a/b/c/c.tbn".
-            Dim last = ShowTitle.LastIndexOf("/")
+            Dim last = ShowTitle.LastIndexOfAny("/\".ToCharArray)
             Dim Path = ShowTitle.Substring(0, last)
             Dim pathLenght = Path.Length
-            Dim LastPath = Path.LastIndexOf("/")
+            Dim LastPath = Path.LastIndexOfAny("/\".ToCharArray)
             Dim LastDir = Path.Substring(LastPath, (pathLenght - LastPath)).Trim
             Dim thumb As String = Path + LastDir + ".tbn"
 

@@ -265,7 +265,7 @@ Partial Public Class MenuStrip
     Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             My.Settings.Group = "MOVIES"
-            ' Paired with ResumeDrawing below, so the many control changes paint once.
+            ' Paired with ResumeDrawing in Finally, so the many control changes paint once.
             SuspendDrawing(Me)
             Label1.Text = Nothing
             My.Settings.TreeType = "SETS"
@@ -339,9 +339,10 @@ Partial Public Class MenuStrip
             Label15.Text = Nothing
             Label16.Text = Nothing
 
-            ResumeDrawing(Me)
         Catch ex As Exception
             MsgBox(ex.Message + "   " + ex.ToString)
+        Finally
+            ResumeDrawing(Me)
         End Try
 
     End Sub

@@ -451,7 +451,7 @@ Partial Public Class MenuStrip
 
                     Dim lvitem3 As ListViewItem = New ListViewItem
 
-                    If movieTitleSort1 = Nothing Then
+                    If MysqlDtMovies.Rows(i)("c10").ToString = Nothing Then
 
                         If My.Settings.TreeType = "SETS" Then
 
@@ -470,7 +470,7 @@ Partial Public Class MenuStrip
 
                         Else
 
-                            lvitem3.Text = movieTitleSort1
+                            lvitem3.Text = movieTitle1
 
                         End If
 
@@ -525,10 +525,10 @@ Partial Public Class MenuStrip
 
             End If
 
-            ResumeDrawing(Me)
-
         Catch ex As Exception
             MsgBox(ex.Message & "  " & ex.ToString)
+        Finally
+            ResumeDrawing(Me)
         End Try
 
 

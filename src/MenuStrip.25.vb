@@ -117,14 +117,14 @@ Partial Public Class MenuStrip
 
             fillCombo()
 
-            ResumeDrawing(Me)
-
         Catch ex As Exception
 
             ' Any failure is shown with its message and full exception text instead of
             ' propagating.
             MsgBox(ex.Message & "   " & ex.ToString)
 
+        Finally
+            ResumeDrawing(Me)
         End Try
 
     End Sub
@@ -155,10 +155,10 @@ Partial Public Class MenuStrip
 
             Dim item As ListViewItem
 
-            ' Field(Of String) returns Nothing for a null title, so .Length throws on such a
-            ' row. Rows with empty titles and files outside the chosen path are left out.
+            ' A null title reads as "" through ToString. Rows with empty titles and files outside
+            ' the chosen path are left out.
             Dim getMovieBySet = From DaMovies In MysqlDtMovies.Rows.Cast(Of DataRow)() _
-            Where DaMovies.Field(Of String)("c00").Length > 0 AndAlso DaMovies("c22").ToString.StartsWith(cboMain.Text) _
+            Where DaMovies("c00").ToString.Length > 0 AndAlso DaMovies("c22").ToString.StartsWith(cboMain.Text) _
             Select _
             movieTitle = DaMovies("c00"), _
             movieTitleSort = DaMovies("c10"), _
@@ -187,11 +187,11 @@ Partial Public Class MenuStrip
                         If Mov.idSet.ToString.Length > 0 Then
                             item.Tag = Mov.idMovie
                             item.ForeColor = Color.DarkGreen
-                            item.Text = Mov.movieTitleSort & " " & "(" & myyear & ")" & " " & "*"
+                            item.Text = Mov.movieTitle & " " & "(" & myyear & ")" & " " & "*"
                         Else
                             item.Tag = Mov.idMovie
                             item.ForeColor = Color.Black
-                            item.Text = Mov.movieTitleSort & " " & "(" & myyear & ")"
+                            item.Text = Mov.movieTitle & " " & "(" & myyear & ")"
                         End If
 
                         myList.Add(item)
@@ -221,11 +221,11 @@ Partial Public Class MenuStrip
                         If Mov.genres.ToString.Length = 0 Then
                             item.Tag = Mov.idMovie
                             item.ForeColor = Color.Red
-                            item.Text = Mov.movieTitleSort & " " & "(" & myyear & ")" & " " & "*"
+                            item.Text = Mov.movieTitle & " " & "(" & myyear & ")" & " " & "*"
                         Else
                             item.Tag = Mov.idMovie
                             item.ForeColor = Color.Black
-                            item.Text = Mov.movieTitleSort & " " & "(" & myyear & ")"
+                            item.Text = Mov.movieTitle & " " & "(" & myyear & ")"
                         End If
 
                         myList.Add(item)
@@ -402,8 +402,8 @@ Partial Public Class MenuStrip
         ' start with two of "THE ", "A " and "AN ", so each row is updated by at most one pass and
         ' the order of the passes does not matter.
         For Each SD In FixTitle1
-            ' movieTitle must not be null here, since converting a DBNull to String throws.
-            Dim myTitle As String = SD.movieTitle
+            ' A null title reads as "" through ToString, and the length check skips it.
+            Dim myTitle As String = SD.movieTitle.ToString
             Dim gotIt As String
             Dim theIndex As Integer
             Dim mystringlength As Integer = myTitle.Length
@@ -436,7 +436,7 @@ Partial Public Class MenuStrip
         cmd10.CommandText = "UPDATE movie SET c10 = @c10 WHERE idMovie = @idMovie"
         cmd10.Connection = SQLconnect
         For Each SD In FixTitle1
-            Dim myTitle As String = SD.movieTitle
+            Dim myTitle As String = SD.movieTitle.ToString
             Dim gotIt As String
             Dim aIndex As Integer
             Dim mystringlength As Integer = myTitle.Length
@@ -461,7 +461,7 @@ Partial Public Class MenuStrip
         cmd10.CommandText = "UPDATE movie SET c10 = @c10 WHERE idMovie = @idMovie"
         cmd10.Connection = SQLconnect
         For Each SD In FixTitle1
-            Dim myTitle As String = SD.movieTitle
+            Dim myTitle As String = SD.movieTitle.ToString
             Dim gotIt As String
             Dim anIndex As Integer
             Dim mystringlength As Integer = myTitle.Length

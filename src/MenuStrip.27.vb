@@ -24,8 +24,8 @@ Partial Public Class MenuStrip
         Dim movies = From s In MysqlDtMovies.Rows.Cast(Of System.Data.DataRow)() _
             Where s("c00").ToString.StartsWith(cboLetter.Text, True, Nothing)
         Select _
-            movieTitle = s("c00"), _
-            movieTitleSort = s("c10"), _
+            movieTitle = s("c00").ToString, _
+            movieTitleSort = s("c10").ToString, _
             year = s("c07"), _
             idMovie = s("idMovie"), _
             idSet = s("idSet"), _
@@ -42,7 +42,7 @@ Partial Public Class MenuStrip
 
             Dim lvi As New ListViewItem
             If My.Settings.TreeType = "SETS" Then
-                ' Both branches build the same text from CompareTitle.
+                ' An empty sort title falls back to the title.
                 If TitleSort.Length = 0 Then
                     ' A null idSet reads as DBNull, whose ToString is empty, so it counts as
                     ' having no set.
@@ -51,11 +51,11 @@ Partial Public Class MenuStrip
                         lvi.ForeColor = Color.DarkGreen
                         ' In SETS view, green with a trailing " *" marks a movie that belongs to a
                         ' set.
-                        lvi.Text = Row.movieTitleSort & " (" & Year & ")" & " *"
+                        lvi.Text = Row.movieTitle & " (" & Year & ")" & " *"
                     Else
                         lvi.Tag = Row.idMovie
                         lvi.ForeColor = Color.Black
-                        lvi.Text = Row.movieTitleSort & " (" & Year & ")"
+                        lvi.Text = Row.movieTitle & " (" & Year & ")"
                     End If
                     al.Add(lvi)
                 Else
@@ -77,11 +77,11 @@ Partial Public Class MenuStrip
                     If Row.genres.ToString.Length = 0 Then
                         lvi.Tag = Row.idMovie
                         lvi.ForeColor = Color.Red
-                        lvi.Text = Row.movieTitleSort & " (" & Year & ")" & " *"
+                        lvi.Text = Row.movieTitle & " (" & Year & ")" & " *"
                     Else
                         lvi.Tag = Row.idMovie
                         lvi.ForeColor = Color.Black
-                        lvi.Text = Row.movieTitleSort & " (" & Year & ")"
+                        lvi.Text = Row.movieTitle & " (" & Year & ")"
                     End If
                     al.Add(lvi)
                 Else
@@ -200,7 +200,7 @@ Partial Public Class MenuStrip
          Where s("idMovie") > lastID
         Select _
             movieTitleSort = s("c10").ToString, _
-            movieTitle = s("c00"), _
+            movieTitle = s("c00").ToString, _
             year = s("c07"), _
             idMovie = s("idMovie"), _
             idSet = s("idSet"), _
@@ -209,8 +209,8 @@ Partial Public Class MenuStrip
         For Each Row In movies
 
             Dim Answer As String = Row.movieTitle
-            ' Unlike the letter views, this uses SortTitle and falls back to Title when SortTitle
-            ' is empty.
+            ' Like the letter views, this uses SortTitle and falls back to Title when SortTitle is
+            ' empty.
             Dim TitleSort As String = Row.movieTitleSort
             Dim Year As String = CStr(Row.year)
 
@@ -385,8 +385,8 @@ Partial Public Class MenuStrip
     Private Sub ToolStripButton2_Click(sender As System.Object, e As System.EventArgs) Handles ToolStripButton2.Click
 
         Try
-            ' Drawing stays suspended until ResumeDrawing at the end of the block, so the many
-            ' control changes repaint once.
+            ' Drawing stays suspended until ResumeDrawing in Finally, so the many control changes
+            ' repaint once.
             SuspendDrawing(Me)
             ' Group and TreeType are set before anything is refilled, so code that reads them,
             ' such as ListView1_SelectedIndexChanged, sees the TV genre view.
@@ -438,11 +438,10 @@ Partial Public Class MenuStrip
             cboMain.Items.Clear()
             fillComboTV()
 
-            ResumeDrawing(Me)
-
-
         Catch ex As Exception
             MsgBox(ex.Message & "   " & ex.ToString)
+        Finally
+            ResumeDrawing(Me)
         End Try
 
 

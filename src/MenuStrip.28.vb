@@ -442,15 +442,15 @@ Partial Public Class MenuStrip
     Private Sub Button26_Click(sender As System.Object, e As System.EventArgs) Handles Button26.Click
 
         SuspendDrawing(Me)
+        ResumeDrawing(Me)
     End Sub
 
     Private Sub dupes()
 
-        ' An Int32 used as the condition keeps only rows with a non-zero playCount. Field(Of
-        ' Int32) throws if playCount is DBNull.
+        ' Only rows with a non-zero playCount are kept; a null playCount reads as 0.
         Dim dupeslist =
                 From row As DataRow In MysqlDtFiles.Rows
-                Where row.Field(Of Int32)("playCount")
+                Where Val(row("playCount").ToString) <> 0
                 Select New With {
                     .strName = row("strFilename")}
 
@@ -459,7 +459,7 @@ Partial Public Class MenuStrip
             Dim filename = row.strName.ToString.ToUpper
 
             Dim dupesCount = (From rows As DataRow In MysqlDtFiles.Rows
-            Where rows.Field(Of String)("strFilename").ToUpper Is filename).Count
+            Where rows.Field(Of String)("strFilename").ToUpper = filename).Count
 
             If dupesCount = 2 Then
 

@@ -449,7 +449,7 @@ Partial Public Class MenuStrip
         Next
 
 
-        Dim qs77 As IEnumerable(Of Object) = From genre In myGenres2.Cast(Of Object)().OrderBy(Function(genre) genre) Select (genre)
+        Dim qs77 As IEnumerable(Of Object) = From genre In myGenres.Cast(Of Object)().OrderBy(Function(genre) genre) Select (genre)
 
         'Now distinct()
         Dim q10 As IEnumerable(Of Object) = qs77.Distinct

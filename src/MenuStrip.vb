@@ -168,6 +168,7 @@ Partial Public Class MenuStrip
 
         MySqlDataAdapter1 = New MySqlDataAdapter("SELECT * FROM movie", MysqlConn)
         MySqlDataAdapter2 = New MySqlDataAdapter("SELECT * FROM sets", MysqlConn)
+        MySqlDataAdapter3 = New MySqlDataAdapter("SELECT * FROM setlinkmovie", MysqlConn)
         MySqlDataAdapter4 = New MySqlDataAdapter("SELECT * FROM files", MysqlConn)
         MySqlDataAdapter5 = New MySqlDataAdapter("SELECT * FROM path", MysqlConn)
         MySqlDataAdapter6 = New MySqlDataAdapter("SELECT * FROM bookmark", MysqlConn)
@@ -178,10 +179,22 @@ Partial Public Class MenuStrip
         MySqlDataAdapter11 = New MySqlDataAdapter("SELECT * FROM genrelinkmovie", MysqlConn)
 
 
-        ' Fill into a table that already has rows updates rows that match its primary key and
-        ' appends the others; tables without a key get duplicate rows.
+        ' Each table is emptied before its Fill, since the tables have no primary key and Fill
+        ' would append every row again.
+        MysqlDtMovies.Clear()
+        MysqlDtSets.Clear()
+        MysqlDtSetlinkmovie.Clear()
+        MysqlDtFiles.Clear()
+        MysqlDtPath.Clear()
+        MysqlDtBookmark.Clear()
+        MysqlDtEpisode.Clear()
+        MysqlDtActors.Clear()
+        MysqlDtActorLinkMovie.Clear()
+        MysqlDtGenres.Clear()
+        MysqlDtGenreslinkmovie.Clear()
         MySqlDataAdapter1.Fill(MysqlDtMovies)
         MySqlDataAdapter2.Fill(MysqlDtSets)
+        MySqlDataAdapter3.Fill(MysqlDtSetlinkmovie)
         MySqlDataAdapter4.Fill(MysqlDtFiles)
         MySqlDataAdapter5.Fill(MysqlDtPath)
         MySqlDataAdapter6.Fill(MysqlDtBookmark)

@@ -176,9 +176,10 @@ Partial Public Class MenuStrip
             emptyGenres()
 
 
-            ResumeDrawing(Me)
         Catch ex As Exception
             MsgBox(ex.Message & "   " & ex.ToString)
+        Finally
+            ResumeDrawing(Me)
         End Try
     End Sub
 
@@ -213,9 +214,10 @@ Partial Public Class MenuStrip
 
             End If
 
-            ResumeDrawing(Me)
         Catch ex As Exception
             MsgBox(ex.Message & "   " & ex.ToString)
+        Finally
+            ResumeDrawing(Me)
         End Try
     End Sub
 
@@ -239,9 +241,10 @@ Partial Public Class MenuStrip
                 latestTVShows()
             End If
 
-            ResumeDrawing(Me)
         Catch ex As Exception
             MsgBox(ex.Message & "   " & ex.ToString)
+        Finally
+            ResumeDrawing(Me)
         End Try
     End Sub
 
@@ -264,9 +267,10 @@ Partial Public Class MenuStrip
                 txtFind.Text = Nothing
                 sortMoviesByLetterTV()
             End If
-            ResumeDrawing(Me)
         Catch ex As Exception
             MsgBox(ex.Message & "   " & ex.ToString)
+        Finally
+            ResumeDrawing(Me)
         End Try
     End Sub
 
@@ -293,8 +297,6 @@ Partial Public Class MenuStrip
                 getGenresToRightClick()
 
                 fillListBox_Frodo()
-
-                ResumeDrawing(Me)
 
             End If
 
@@ -325,6 +327,8 @@ Partial Public Class MenuStrip
 
         Catch ex As Exception
             MsgBox(ex.Message & "   " & ex.ToString)
+        Finally
+            ResumeDrawing(Me)
         End Try
     End Sub
 

@@ -43,6 +43,21 @@ Public Class BrowseTests
         Close(f)
     End Sub
 
+    <Fact>
+    Public Sub J18_DetailsPaneWithoutRuntimeAndWithBackslashPaths()
+        Dim f = Open("SQLite")
+        Query("UPDATE movie SET c11 = NULL, c22 = 'D:\Movies\A Quiet Field (2011)\A Quiet Field.mkv' WHERE idMovie = 2")
+        Query("UPDATE tvshow SET c17 = 'D:\TV\Signal Hill\' WHERE idShow = 3")
+        f.ConnectToolStripMenuItem.PerformClick()
+        SelectTitles(f, "Quiet Field")
+        Assert.Equal({"", "", "", "D:\Movies\A Quiet Field (2011)\A Quiet Field.mkv"}, {f.Label12.Text, f.Label13.Text, f.Label3.Text, f.Label1.Text})
+        f.ToolStripButton2.PerformClick()
+        SelectTitles(f, "Signal Hill")
+        Assert.Equal("D:\TV\Signal Hill\", f.Label1.Text)
+        Assert.Empty(Messages)
+        Close(f)
+    End Sub
+
     <Theory>
     <InlineData("MySQL")>
     <InlineData("SQLite")>

@@ -48,6 +48,21 @@ Public Class ConnectionTests
         Close(f)
     End Sub
 
+    <Fact>
+    Public Sub J03_MovieWithoutTitleKeepsSortTitlesAndLists()
+        Dim f = Open("SQLite")
+        Query("INSERT INTO movie (idMovie, c07, c22) VALUES (9, '2020', '/srv/media/Movies2/Untitled.mkv')")
+        f.ConnectToolStripMenuItem.PerformClick()
+        Assert.Equal("Long Harbor, The", Scalar("SELECT c10 FROM movie WHERE idMovie = 1"))
+        f.cboMain.SelectedItem = "/srv/media/Movies2/"
+        Assert.Equal({"Copper Sky (2019)", "Last Lantern, The (2008)", "Midnight Orchard (1998) *"}, ListTexts(f))
+        f.cboLetter.Text = "C"
+        f.ToolStripButton7.PerformClick()
+        Assert.Contains(" (2020)", ListTexts(f))
+        Assert.Empty(Messages)
+        Close(f)
+    End Sub
+
     <Theory>
     <InlineData("MySQL")>
     <InlineData("SQLite")>
