@@ -39,11 +39,12 @@ Partial Public Class MenuStrip
                             ' "Drama /  / Horror", which the "/  /" replace turns into "Drama /
                             ' Horror". If the genre comes first, " / Drama" trims to "/ Drama" and
                             ' the leading slash is cut. If it comes last, "Drama / " trims to
-                            ' "Drama /" and the trailing slash is cut.
+                            ' "Drama /" and the trailing slash is cut. Only the whole name is
+                            ' removed ("Dark Comedy" stays), without the tree's " (1 item)" suffix.
                             If genreitem.ToString.Length > 0 And genreitem.ToString.Contains("/") Then
 
                                 Dim cCut As String
-                                cCut = genreitem.ToString.Replace(genre, Nothing)
+                                cCut = String.Join(" / ", genreitem.ToString.Split(New String() {" / "}, StringSplitOptions.None).Select(Function(g) If(g = genre OrElse g & " (1 item)" = genre, "", g)))
                                 Dim tempStr As String
                                 tempStr = cCut.ToString.Replace("/  /", "/").Trim
 
@@ -83,8 +84,11 @@ Partial Public Class MenuStrip
 
                     trans = MysqlConn.BeginTransaction
                     command.Transaction = trans
-                    command.CommandText = "DELETE FROM genrelinktvshow WHERE idGenre =" & genre_id
+                    command.CommandText = "DELETE FROM genrelinktvshow WHERE idGenre = ?idGenre"
                     command.Connection = MysqlConn
+                    command.Parameters.AddWithValue("?idGenre", genre_id)
+                    command.ExecuteNonQuery()
+                    command.Parameters.Clear()
                     trans.Commit()
                     trans.Dispose()
                     CreateMySqlCommand("DELETE FROM genre WHERE idGenre =" & genre_id, MysqlConn)
@@ -108,7 +112,7 @@ Partial Public Class MenuStrip
                     For Each item In MysqlDTTVSHOWJoin
                         If item.ToString.Length > 0 And item.ToString.Contains("/") Then
                             Dim cCut As String
-                            cCut = item.genreshow.ToString.Replace(genre_name, Nothing)
+                            cCut = String.Join(" / ", item.genreshow.ToString.Split(New String() {" / "}, StringSplitOptions.None).Select(Function(g) If(g = genre_name OrElse g & " (1 item)" = genre_name, "", g)))
                             Dim tempStr As String
                             tempStr = cCut.ToString.Replace("/  /", "/").Trim
                             Dim tempSubstring, tempSubstring1 As String
@@ -177,8 +181,9 @@ Partial Public Class MenuStrip
 
         Catch ex As Exception
             ' Transactions committed before the failure stay committed. Only the step that threw
-            ' is lost.
+            ' is lost: disposing its open transaction rolls it back.
             MsgBox(ex.Message & "   " & ex.ToString)
+            If trans IsNot Nothing Then trans.Dispose()
         End Try
     End Sub
     ''' <summary>

@@ -454,10 +454,10 @@ Partial Public Class MenuStrip
 
             End If
 
-            ResumeDrawing(Me)
-
         Catch ex As Exception
             MsgBox(ex.Message & "   " & ex.ToString)
+        Finally
+            ResumeDrawing(Me)
         End Try
     End Sub
 

@@ -86,6 +86,8 @@ Partial Public Class MenuStrip
                 ' A set node with no child movies has nothing to move.
                 If TreeView1.SelectedNode.Nodes.Count = 0 Then
                     MsgBox("Nothing to move")
+                    SQLconnect.Close()
+                    ResumeDrawing(Me)
                     Exit Sub
                 End If
 
@@ -98,6 +100,8 @@ Partial Public Class MenuStrip
                 ' that set, leaving them pointing at a removed row.
                 If myText = selectedText Then
                     MsgBox("Really@ No Way!")
+                    SQLconnect.Close()
+                    ResumeDrawing(Me)
                     Exit Sub
                 End If
 
@@ -182,6 +186,8 @@ Partial Public Class MenuStrip
                 ' Rejects moving a movie into the set it is already in.
                 If parentSelectedtext = selectedText Then
                     MsgBox("Really@ No Way!")
+                    SQLconnect.Close()
+                    ResumeDrawing(Me)
                     Exit Sub
                 End If
 
@@ -233,6 +239,7 @@ Partial Public Class MenuStrip
 
                 If TreeView1.SelectedNode.Nodes.Count = 0 Then
                     MsgBox("Nothing to move")
+                    ResumeDrawing(Me)
                     Exit Sub
                 End If
 
@@ -241,6 +248,7 @@ Partial Public Class MenuStrip
 
                 If myText = id Then
                     MsgBox("Really? No Way!")
+                    ResumeDrawing(Me)
                     Exit Sub
                 End If
 
@@ -313,6 +321,7 @@ Partial Public Class MenuStrip
 
                 If parentSelectedtext = id Then
                     MsgBox("Really? No Way!")
+                    ResumeDrawing(Me)
                     Exit Sub
                 End If
 

@@ -177,9 +177,10 @@ Partial Public Class MenuStrip
                     End If
                 End If
             End If
-            ResumeDrawing(Me)
         Catch ex As Exception
             MsgBox(ex.Message & "   " & ex.ToString)
+        Finally
+            ResumeDrawing(Me)
         End Try
 
 
@@ -466,6 +467,7 @@ Partial Public Class MenuStrip
     ''' </summary>
     Private Sub DeleteSQLite_Frodo_Genres()
 
+        Dim myTrans As SQLiteTransaction = Nothing
         Try
             Dim strIdGenre As String
             Dim sqlCommand As New SQLiteCommand
@@ -488,7 +490,6 @@ Partial Public Class MenuStrip
                                                 Select myRow
 
 
-                    Dim myTrans As SQLiteTransaction
                     ' All per-movie c14 updates for this genre run in one transaction and are
                     ' committed together after the loop.
                     myTrans = SQLconnect.BeginTransaction()
@@ -508,7 +509,9 @@ Partial Public Class MenuStrip
                                 ' c14 holds the movie's genres as one " / "-separated string.
                                 ' Removing "Comedy" from "Action / Comedy / Drama" leaves "Action
                                 ' /  / Drama", and the next line turns that into "Action / Drama".
-                                Dim strRemove As String = row.ToString.Replace(strNodeText, Nothing)
+                                ' Only the whole name is removed, so "Dark Comedy" stays, and the
+                                ' tree's " (1 item)" suffix on a one-movie genre is not part of it.
+                                Dim strRemove As String = String.Join(" / ", row.ToString.Split(New String() {" / "}, StringSplitOptions.None).Select(Function(g) If(g = strNodeText OrElse g & " (1 item)" = strNodeText, "", g)))
                                 Dim strRemoveDoubleSpaces As String = strRemove.ToString.Replace("/  /", "/").Trim
                                 Dim strCheckFirstChar As String = strRemoveDoubleSpaces.Substring(0, 1)
                                 Dim strRemoveFirstCharLast As String
@@ -554,9 +557,11 @@ Partial Public Class MenuStrip
                     myTrans = SQLconnect.BeginTransaction()
 
                     sqlCommand.Transaction = myTrans
-                    sqlCommand.CommandText = "DELETE FROM genrelinkmovie WHERE idGenre =" & strIdGenre
+                    sqlCommand.CommandText = "DELETE FROM genrelinkmovie WHERE idGenre = @idGenre"
                     sqlCommand.Connection = SQLconnect
-
+                    sqlCommand.Parameters.AddWithValue("@idGenre", strIdGenre)
+                    sqlCommand.ExecuteNonQuery()
+                    sqlCommand.Parameters.Clear()
 
                     myTrans.Commit()
                     myTrans.Dispose()
@@ -585,7 +590,6 @@ Partial Public Class MenuStrip
                     Dim genrelinkmovieresults = From myRow As DataRow In MysqlDtMovies.Rows
                                                 Where myRow("idMovie").ToString() = strIdGenre
                                                 Select idMovie = myRow("idMovie"), genremovie = myRow("c14")
-                    Dim myTrans As SQLiteTransaction
                     myTrans = SQLconnect.BeginTransaction()
 
                     sqlCommand.Transaction = myTrans
@@ -594,7 +598,7 @@ Partial Public Class MenuStrip
                     For Each genremovie In genrelinkmovieresults
 
                         If genremovie.ToString.Length > 0 And genremovie.ToString.Contains("/") Then
-                            Dim strRemove As String = genremovie.genremovie.ToString.Replace(parenting, Nothing)
+                            Dim strRemove As String = String.Join(" / ", genremovie.genremovie.ToString.Split(New String() {" / "}, StringSplitOptions.None).Select(Function(g) If(g = parenting OrElse g & " (1 item)" = parenting, "", g)))
                             Dim strRemoveDoubleSpaces As String = strRemove.ToString.Replace("/  /", "/").Trim
                             Dim strCheckFirstChar As String = strRemoveDoubleSpaces.Substring(0, 1)
                             Dim strRemoveFirstCharLast As String
@@ -677,6 +681,9 @@ Partial Public Class MenuStrip
             End If
         Catch ex As Exception
             MsgBox(ex.Message & "   " & ex.ToString)
+            ' Disposing the transaction that was still open when the exception came rolls it
+            ' back, so the connection can begin the next one.
+            If myTrans IsNot Nothing Then myTrans.Dispose()
         End Try
     End Sub
 

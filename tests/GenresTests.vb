@@ -82,6 +82,22 @@ Public Class GenresTests
         Close(f)
     End Sub
 
+    <Fact>
+    Public Sub J13_DeleteRemovesWholeGenreNameAndFailureRollsBack()
+        Dim f = View("SQLite", False, "INSERT INTO genre VALUES (11, 'Dark Comedy'), (12, 'TV'); INSERT INTO genrelinkmovie VALUES (11, 3), (12, 4); UPDATE movie SET c14 = 'Comedy / Drama / Dark Comedy' WHERE idMovie = 3; UPDATE movie SET c14 = 'Action / TV' WHERE idMovie = 4")
+        Pick(f, "Action")
+        f.Button3.PerformClick()
+        Pick(f, "Comedy")
+        f.Button3.PerformClick()
+        Pick(f, "Dark Comedy", "Open Window, An")
+        f.Button3.PerformClick()
+        Assert.Single(Messages)
+        Assert.Equal("Action / Drama", Scalar("SELECT c14 FROM movie WHERE idMovie = 1"))
+        Assert.Equal("Drama", Scalar("SELECT c14 FROM movie WHERE idMovie = 3"))
+        Assert.Equal("0", Scalar("SELECT COUNT(*) FROM genrelinkmovie WHERE idGenre IN (2, 11)"))
+        Close(f)
+    End Sub
+
     <Theory>
     <InlineData("MySQL", False)>
     <InlineData("SQLite", False)>
@@ -151,6 +167,21 @@ Public Class GenresTests
         Assert.Equal("Action,Drama", String.Join(",", Query("SELECT strGenre FROM genre ORDER BY strGenre").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
         Assert.True(String.IsNullOrEmpty(Scalar("SELECT c08 FROM tvshow WHERE idShow = 1")))
         Assert.Equal(New String() {"Drama (1 item)"}, TreeTexts(f).ToArray())
+        Close(f)
+    End Sub
+
+    <Fact>
+    Public Sub J16_DeleteRemovesWholeGenreNameAndFailureRollsBack()
+        Dim f = View("MySQL", True, "INSERT INTO genre VALUES (11, 'Dark Comedy'), (12, 'TV'); INSERT INTO genrelinktvshow VALUES (11, 1), (12, 3); UPDATE tvshow SET c08 = 'Comedy / Drama / Dark Comedy' WHERE idShow = 1; UPDATE tvshow SET c08 = 'Drama / TV' WHERE idShow = 3")
+        Pick(f, "Drama")
+        f.Button3.PerformClick()
+        Pick(f, "Comedy")
+        f.Button3.PerformClick()
+        Pick(f, "Dark Comedy", "The Night Desk")
+        f.Button3.PerformClick()
+        Assert.Single(Messages)
+        Assert.Equal("Drama", Scalar("SELECT c08 FROM tvshow WHERE idShow = 1"))
+        Assert.Equal("0", Scalar("SELECT COUNT(*) FROM genrelinktvshow WHERE idGenre IN (2, 11)"))
         Close(f)
     End Sub
 
