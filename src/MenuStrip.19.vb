@@ -326,7 +326,7 @@ Partial Public Class MenuStrip
 
     Private Sub connectToSQLite()
 
-        Dim ContextArtwork As String
+        Dim ContextArtwork As String = My.Settings.LocalDatabase
 
         If (SQLconnect.State = ConnectionState.Closed) Then
             Try
@@ -397,6 +397,15 @@ Partial Public Class MenuStrip
             myAdapter6 = New SQLiteDataAdapter("SELECT * FROM bookmark", SQLconnect)
             myAdapter7 = New SQLiteDataAdapter("SELECT * FROM episode", SQLconnect)
 
+            ' Fill appends, so the tables are emptied first and a second click does not list every
+            ' movie twice.
+            MysqlDtMovies.Rows.Clear()
+            MysqlDtSets.Rows.Clear()
+            MysqlDtSetlinkmovie.Rows.Clear()
+            MysqlDtFiles.Rows.Clear()
+            MysqlDtPath.Rows.Clear()
+            MysqlDtBookmark.Rows.Clear()
+            MysqlDtEpisode.Rows.Clear()
             myAdapter1.Fill(MysqlDtMovies)
             myAdapter2.Fill(MysqlDtSets)
             myAdapter3.Fill(MysqlDtSetlinkmovie)
@@ -421,6 +430,8 @@ Partial Public Class MenuStrip
 
         Catch ex As SQLite.SQLiteException
             MsgBox(ex.Message)
+        Finally
+            SQLconnect.Close()
         End Try
 
     End Sub

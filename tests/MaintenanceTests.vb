@@ -127,4 +127,26 @@ Public Class MaintenanceTests
         Close(f)
     End Sub
 
+    <Fact>
+    Public Sub J31_Button9AgainAfterAnErrorAndAfterLoading()
+        OnFixedSqlite("DROP TABLE IF EXISTS movie")
+        Dim f = Open("MySQL")
+        f.Button9.PerformClick()
+        OnFixedSqlite(StandInSqlite())
+        f.Button9.PerformClick()
+        f.Button9.PerformClick()
+        Assert.Equal(New String() {"Connection to Database has been opened.", "Connection to Database has been opened."}, Messages.Skip(1).ToArray())
+        Assert.Equal(1, ListTexts(f).Count(Function(t) t = "Copper Sky (2019)"))
+        Close(f)
+    End Sub
+
+    <Fact>
+    Public Sub J03_ConnectToSQLiteLoadsTheLocalFile()
+        Dim f = Open("SQLite")
+        CallPrivate(f, "connectToSQLite")
+        Assert.Equal(New String() {"Connection to Database has been opened."}, Messages.ToArray())
+        Assert.Contains("Copper Sky (2019)", ListTexts(f))
+        Close(f)
+    End Sub
+
 End Class
