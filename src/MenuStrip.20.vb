@@ -284,12 +284,12 @@ Partial Public Class MenuStrip
     Private Sub addNewProfile()
         myArry.Clear()
 
-        Dim profileName As String
-        Dim mypath As String
-        Dim myuser As String
-        Dim mypassword As String
-        Dim mydatabase As String
-        Dim myport As String
+        Dim profileName As String = My.Settings.ProfileName
+        Dim mypath As String = My.Settings.Localhost
+        Dim myuser As String = My.Settings.User
+        Dim mypassword As String = My.Settings.Password
+        Dim mydatabase As String = My.Settings.Database
+        Dim myport As String = My.Settings.Port
         Dim myArryTemp As New ArrayList
         Dim strTemp As String
         Dim myarrTemp() As String
@@ -297,7 +297,9 @@ Partial Public Class MenuStrip
 
         Dim arrLen As Integer
         Dim li As New ListViewItem
-        myArrayProfiles.Add(New ListViewItem(New String() {myport, myuser, mypath, mypassword, mydatabase, profileName}))
+        ' The current settings, in the order frmSettings stores and reads them: name, host,
+        ' database, port, user, password.
+        myArrayProfiles.Add(New ListViewItem(New String() {profileName, mypath, mydatabase, myport, myuser, mypassword}))
 
         For pv As Integer = 0 To myArrayProfiles.Count - 1
             Dim pname As String = myArrayProfiles(pv).SubItems(0).Text
@@ -330,7 +332,7 @@ Partial Public Class MenuStrip
             arrayCounter += 1
         End While
         strTemp = String.Join("", myarrTemp)
-        ' For two profiles the result is "|a@...^3306|b@...^3307|". The empty segments at either
+        ' For two profiles the result is "|a@...^pw1|b@...^pw2|". The empty segments at either
         ' end are dropped by splitProfiles.
         My.Settings.Profiles = "|" & strTemp
     End Sub

@@ -18,6 +18,8 @@ Partial Public Class MenuStrip
         myarry2 = New ArrayList
         myarry1 = New ArrayList
         Dim h As Integer = 0
+        ' The chosen profile is the current one; its name is read before the loop below clears it.
+        Dim chosen As String = My.Settings.ProfileName
 
         ' This sets the same six settings to Nothing once per profile, so they are cleared only
         ' when at least one profile exists. With an empty list, the current connection settings
@@ -37,9 +39,9 @@ Partial Public Class MenuStrip
         Next
 
 
-            ' This copies every profile into new ListViewItems, keeping the sub-item order name,
-            ' host, port, database, user, password. The Clear below would otherwise empty the only
-            ' list holding them.
+            ' This copies every profile but the chosen one into new ListViewItems, keeping the
+            ' sub-item order name, host, port, database, user, password. The Clear below would
+            ' otherwise empty the only list holding them.
             For f As Integer = 0 To myArrayProfiles.Count - 1
                 Dim myprofilename As String = myArrayProfiles(f).SubItems(0).Text
                 Dim myhostname As String = myArrayProfiles(f).SubItems(1).Text
@@ -51,7 +53,9 @@ Partial Public Class MenuStrip
 
                 Dim lvitem3 As ListViewItem = New ListViewItem
         
-                myarry2.Add(New ListViewItem(New String() {myprofilename, myhostname, myportname, mydatabasename, myusername, mypasswordname}))
+                If Not myprofilename.ToUpper = UCase(chosen) Then
+                    myarry2.Add(New ListViewItem(New String() {myprofilename, myhostname, myportname, mydatabasename, myusername, mypasswordname}))
+                End If
 
             Next
 

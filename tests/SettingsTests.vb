@@ -106,6 +106,20 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
+    Public Sub J37_MainWindowAddsAndDeletesTheCurrentProfile()
+        Dim f = Open("MySQL")
+        Settings.ProfileName = "b"
+        CallPrivate(f, "addNewProfile")
+        Settings.ProfileName = "a"
+        Settings.Port = "3307"
+        CallPrivate(f, "addNewProfile")
+        Assert.Equal("|b@localhost#" & MySqlDatabase & "$3306%xbmc^xbmc|a@localhost#" & MySqlDatabase & "$3307%xbmc^xbmc|", Settings.Profiles)
+        CallPrivate(f, "deleteProfile")
+        Assert.Equal("|b@localhost#" & MySqlDatabase & "$3306%xbmc^xbmc|", Settings.Profiles)
+        Close(f)
+    End Sub
+
+    <Fact>
     Public Sub J38_AboutOpensAndCloses()
         Dim f = Open("MySQL")
         f.AboutToolStripMenuItem1.PerformClick()
