@@ -133,10 +133,10 @@ Public Class Form1
         MysqlDtMovies.Rows(MysqlRowPosition)("idMovie") = txtIDMovie.Text
 
 
-        ' Parameters take the textbox values at this click, not the values of each row.
+        ' Parameters take the values of each inserted row from its columns, not the text boxes.
         MySqlDataAdapter.InsertCommand = New MySqlCommand("INSERT INTO setlinkmovie (idSet, idMovie) VALUES(@idSet, @idMovie)", MysqlConn)
-        MySqlDataAdapter.InsertCommand.Parameters.AddWithValue("@idSet", txtIDSet.Text)
-        MySqlDataAdapter.InsertCommand.Parameters.AddWithValue("@idMovie", txtIDMovie.Text)
+        MySqlDataAdapter.InsertCommand.Parameters.Add("@idSet", MySqlDbType.Int32, 0, "idSet")
+        MySqlDataAdapter.InsertCommand.Parameters.Add("@idMovie", MySqlDbType.Int32, 0, "idMovie")
 
 
     End Sub
@@ -263,15 +263,18 @@ Public Class Form1
         MysqlDtMovies.Clear()
 
         MySqlDataAdapter.Fill(MysqlDtMovies)
+        ' The table may now be shorter, so show the first record again.
+        MysqlRowPosition = 0
         fillListView()
         MsgBox("done")
     End Sub
 
     ''' <summary>
-    ''' Closes the given connection after every command.
+    ''' Opens the given connection when it is closed and closes it after every command.
     ''' </summary>
     Sub CreateMySqlCommand(ByVal myExecuteQuery As String, ByVal myConnection As MySqlConnection)
         Dim myCommand As New MySqlCommand(myExecuteQuery, myConnection)
+        If myConnection.State = ConnectionState.Closed Then myConnection.Open()
         myCommand.ExecuteNonQuery()
         myConnection.Close()
     End Sub
