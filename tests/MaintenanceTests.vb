@@ -136,7 +136,7 @@ Public Class MaintenanceTests
         f.Button9.PerformClick()
         f.Button9.PerformClick()
         Assert.Equal(New String() {"Connection to Database has been opened.", "Connection to Database has been opened."}, Messages.Skip(1).ToArray())
-        Assert.Equal(1, ListTexts(f).Count(Function(t) t = "Copper Sky (2019)"))
+        Assert.Single(ListTexts(f).Where(Function(t) t = "Copper Sky (2019)"))
         Close(f)
     End Sub
 
