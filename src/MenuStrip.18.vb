@@ -46,6 +46,7 @@ Partial Public Class MenuStrip
                     Where Not row.RowState = DataRowState.Deleted
                     Select New With {.bplayCount = row.Item("playCount"), .blastPlayed = row.Item("lastPlayed"), .bidFile = row.Item("idFileNew")}
         Dim genres = From row As DataRow In DtGenres.Rows
+                    Where Not row.RowState = DataRowState.Deleted
                     Select New With {.bidgenre = row.Item("idGenre"), .bstrGenre = row.Item("strGenre")}
 
         Dim genreLinkMovie = From row As DataRow In DtGenreLinkMovie.Rows
@@ -55,7 +56,8 @@ Partial Public Class MenuStrip
                               Select New With {.bidgenre = g.bidgenre, .bidMovie = g.bidMovie}
         ' The join yields one row per link, so Distinct is needed. It compares only the Key
         ' fields. Example: genre 3 linked to movies 10 and 11 gives two joined rows and one
-        ' insert. Genres with no link are not written back.
+        ' insert. Genres with no link are not in it, so the genre insert below takes every genre
+        ' of the backup: those of TV shows only are kept.
         Dim genreLinkMovie2 = From g In genres
                               Join gl In genreLinkMovie1
                               On g.bidgenre Equals gl.bidgenre
@@ -66,6 +68,7 @@ Partial Public Class MenuStrip
                            Where Not row.RowState = DataRowState.Deleted
                            Select New With {.bc14 = row.Item("c14"), .bc18 = row.Item("c18"), .bc21 = row.Item("c21"), .bidSet = row.Item("idSet"), .bidMovie = row.Item("idMovieNew")}
         Dim setcurated = From row As DataRow In DtSets.Rows
+                         Where Not row.RowState = DataRowState.Deleted
                          Select New With {.bidSet = row.Item("idSet"), .bstrSet = row.Item("strSet")}
 
         Label19.Text = "Status: Importing changes"
@@ -87,7 +90,7 @@ Partial Public Class MenuStrip
         Command.Transaction = transaction3
         Command.CommandText = "INSERT INTO genre (idGenre,strGenre) VALUES (@idGenre,@strGenre)"
         Command.Connection = SQLconnect
-        For Each c3 In genreLinkMovie2
+        For Each c3 In genres
             Command.Parameters.AddWithValue("@idGenre", c3.bidgenre)
             Command.Parameters.AddWithValue("@strGenre", c3.bstrGenre)
 
@@ -280,6 +283,7 @@ Partial Public Class MenuStrip
                     Where Not row.RowState = DataRowState.Deleted
                     Select New With {.bplayCount = row.Item("playCount"), .blastPlayed = row.Item("lastPlayed"), .bidFile = row.Item("idFileNew")}
         Dim genres = From row As DataRow In DtGenres.Rows
+                    Where Not row.RowState = DataRowState.Deleted
                     Select New With {.bidgenre = row.Item("idGenre"), .bstrGenre = row.Item("strGenre")}
 
         Dim genreLinkMovie = From row As DataRow In DtGenreLinkMovie.Rows
@@ -297,6 +301,7 @@ Partial Public Class MenuStrip
                            Where Not row.RowState = DataRowState.Deleted
                            Select New With {.bc14 = row.Item("c14"), .bc18 = row.Item("c18"), .bc21 = row.Item("c21"), .bidSet = row.Item("idSet"), .bidMovie = row.Item("idMovieNew")}
         Dim setcurated = From row As DataRow In DtSets.Rows
+                         Where Not row.RowState = DataRowState.Deleted
                          Select New With {.bidSet = row.Item("idSet"), .bstrSet = row.Item("strSet")}
 
         Label19.Text = "Status: Importing changes"
@@ -318,7 +323,7 @@ Partial Public Class MenuStrip
         ' the command text.
         Command.CommandText = "INSERT INTO genre (idGenre,strGenre) VALUES (?idGenre,?strGenre)"
         Command.Connection = MysqlConn
-        For Each c3 In genreLinkMovie2
+        For Each c3 In genres
             Command.Parameters.AddWithValue("?idGenre", c3.bidgenre)
             Command.Parameters.AddWithValue("?strGenre", c3.bstrGenre)
 

@@ -106,6 +106,10 @@ Public Class BackupTests
     <InlineData("SQLite")>
     Public Sub J34_FullRestoreBringsBackupBack(ByVal backend As String)
         Dim f = OpenPanel(backend)
+        ' A genre of TV shows only, in the library when it is backed up.
+        Query("INSERT INTO genre (idGenre, strGenre) VALUES (4, 'Mystery')")
+        Query("INSERT INTO genrelinktvshow (idGenre, idShow) VALUES (4, 3)")
+        f.ConnectToolStripMenuItem.PerformClick()
         f.Button4.PerformClick()
         ' Then the media center refreshes movie 4: a new id, no set, no genres.
         For Each change In {"UPDATE sets SET strSet = 'Renamed' WHERE idSet = 1", "UPDATE genre SET strGenre = 'Renamed' WHERE idGenre = 1", "UPDATE movie SET idMovie = 9, idSet = NULL WHERE idMovie = 4",
@@ -118,6 +122,7 @@ Public Class BackupTests
         f.Button25.PerformClick()
         Assert.Equal("Harbor Collection", Scalar("SELECT strSet FROM sets WHERE idSet = 1"))
         Assert.Equal("Action", Scalar("SELECT strGenre FROM genre WHERE idGenre = 1"))
+        Assert.Equal("Mystery", Scalar("SELECT strGenre FROM genre WHERE idGenre = 4"))
         Assert.Equal("1", Scalar("SELECT idSet FROM movie WHERE idMovie = 9"))
         Assert.Equal("1", Scalar("SELECT idGenre FROM genrelinkmovie WHERE idMovie = 9"))
         Assert.Equal("600", Scalar("SELECT timeInSeconds FROM bookmark WHERE idBookmark = 2"))
