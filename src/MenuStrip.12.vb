@@ -89,9 +89,10 @@ Partial Public Class MenuStrip
         Next
 
         ' A VB For loop reads its upper bound once, so entries appended inside this loop are not
-        ' revisited by it.
-        For count = 0 To myList.Count - 1
-            Dim idFile1 As String = myList.Item(count).SubItems(7).Text
+        ' revisited by it. It runs once even with no bookmarks, so that watched files are still
+        ' appended, each once: on the first pass, when no entry has its idFile yet.
+        For count = 0 To Math.Max(myList.Count, 1) - 1
+            Dim idFile1 As String = If(myList.Count = 0, Nothing, myList.Item(count).SubItems(7).Text)
             For count2 = 0 To myList2.Count - 1
                 Dim idFile2 As String = myList2.Item(count2).SubItems(0).Text
                 Dim idPath2 As String = myList2.Item(count2).SubItems(1).Text
@@ -102,7 +103,7 @@ Partial Public Class MenuStrip
                 If idFile1 = idFile2 Then
                     myList.Item(count).SubItems(8).Text = playCount
                     myList.Item(count).SubItems(9).Text = lastPlayed
-                Else
+                ElseIf count = 0 AndAlso Not myList.Cast(Of ListViewItem).Any(Function(i) i.SubItems(7).Text = idFile2) Then
                     myList.Add(New ListViewItem(New String() {idPath2, strFilename2, Nothing, Nothing, Nothing, Nothing, strPath, idFile2, playCount, lastPlayed}))
                 End If
             Next
@@ -114,8 +115,8 @@ Partial Public Class MenuStrip
                         Select New XElement("filename",
                         New XAttribute("path", item.SubItems.Item(6).Text),
                         New XAttribute("filename", item.SubItems.Item(1).Text),
-                        New XAttribute("LastPlayed", item.SubItems.Item(8).Text),
-                        New XAttribute("playCount", item.SubItems.Item(9).Text),
+                        New XAttribute("LastPlayed", item.SubItems.Item(9).Text),
+                        New XAttribute("playCount", item.SubItems.Item(8).Text),
                         New XAttribute("folder", item.SubItems.Item(0).Text),
                         New XElement("bookmark",
                                     New XAttribute("timeInSeconds", item.SubItems.Item(2).Text),
@@ -125,10 +126,11 @@ Partial Public Class MenuStrip
                     ))))
 
         ' The name has one-second resolution, so two exports in the same second share a file name
-        ' and the later Save replaces the earlier file.
+        ' and the later Save replaces the earlier file. The file goes to the user's documents
+        ' folder, which a user without administrator rights can write (the drive root is denied).
         Dim dt As DateTime = DateTime.Now
         Dim format As String = "yyyy.MM.d_HH.mm.ss"
-        XDocNew.Save("C:\bookmarks_" & dt.ToString(format) & ".xml")
+        XDocNew.Save(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "bookmarks_" & dt.ToString(format) & ".xml"))
         MsgBox("done")
     End Sub
 

@@ -207,8 +207,9 @@ Partial Public Class MenuStrip
         ' gives the day with no leading zero.
         Dim [cstr] As String = "yyyy.MM.d_HH.mm.ss" ' add whatever format you want to this string
         ' The name only changes once per second, so two exports in the same second write to the
-        ' same file. If Save throws, the method stops before the "done" message.
-        xDoc.Save("C:\bookmarks_" + now.ToString([cstr]) + ".xml")
+        ' same file. If Save throws, the method stops before the "done" message. The file goes to
+        ' the user's documents folder, which a user without administrator rights can write.
+        xDoc.Save(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "bookmarks_" + now.ToString([cstr]) + ".xml"))
 
         MsgBox("done")
 
@@ -278,8 +279,8 @@ Partial Public Class MenuStrip
                                                                               New XElement("Type", CType(a, ListViewItem).SubItems(5).Text),
                                                                               New XElement("PathName", CType(a, ListViewItem).SubItems(6).Text))))
 
-        ' A fixed file name, so each run replaces the previous output.
-        xDoc.Save("C:\bookmarksTEST.xml")
+        ' A fixed file name in the user's documents folder, so each run replaces the previous output.
+        xDoc.Save(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "bookmarksTEST.xml"))
 
         MsgBox("done")
 

@@ -65,7 +65,8 @@ cp "$DIR/thumb.png" "$M/Movies2/Midnight Orchard (1998)/Midnight Orchard.tbn"
 cp "$DIR/thumb.png" "$M/TV/The Night Desk/The Night Desk.tbn"
 
 # The program's fixed Windows paths (C:\...), for a start from the project folder: Mono turns \
-# into / and keeps "C:", so the bookmark XML files are read and written in ./C:/; SQLite takes
+# into / and keeps "C:", so the bookmark XML file is read from ./C:/ (the export goes to the
+# documents folder, under Mono the home folder); SQLite takes
 # the name as written, a file in . (Button9's MyVideos60.db).
 ROOT="$(dirname "$DIR")"
 mkdir -p "$ROOT/C:"

@@ -43,14 +43,17 @@ Public Class MaintenanceTests
     <Fact>
     Public Sub J27_ExportWritesBookmarksAndWatchedStatus()
         Dim f = Connect("MySQL")
-        Dim folder = Directory.CreateDirectory("C:")
+        ' The export goes to the user's documents folder (the home folder under Mono), not C:\.
+        Dim folder As New DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments))
         For Each old In folder.GetFiles("bookmarks_2*")
             old.Delete()
         Next
         f.Button7.PerformClick()
         Assert.Equal("done", Messages.Last())
         Dim xml As New Xml.XmlDocument
-        xml.Load(folder.GetFiles("bookmarks_*.xml").Single().FullName)
+        Dim exported = folder.GetFiles("bookmarks_*.xml").Single()
+        xml.Load(exported.FullName)
+        exported.Delete()
         Assert.Equal(6, xml.SelectNodes("bookmarks/Path").Count)
         Dim harbor = xml.SelectSingleNode("bookmarks/Path[idFile='1']")
         Assert.Equal("idPath=1 timeInSeconds=600 totalTimeInSeconds=6120 player=VideoPlayer Filename=The Long Harbor (2004).mkv PathName=/srv/media/Movies/The Long Harbor (2004)/ playCount=2 idFile=1 type=0",
