@@ -79,11 +79,11 @@ Partial Public Class MenuStrip
                 endpath = xmlpath.IndexOf("/VIDEO_TS")
                 cutstring = xmlpath.Substring(0, endpath)
                 cutstringlength = cutstring.LastIndexOf("/")
-                ' Worked example: "C:/movies/Film/VIDEO_TS/" has "/VIDEO_TS" at index 14, so
-                ' cutstring is "C:/movies/Film", its last "/" is at 9, and actualpath becomes
-                ' "Film/VIDEO_TS/". A DVD path without "/VIDEO_TS" makes IndexOf return -1, and
-                ' Substring then throws.
-                actualpath = xmlpath.Substring(cutstringlength + 1, lengthofpath - cutstringlength - 1)
+                ' Worked example: "C:/movies/Film/VIDEO_TS/VIDEO_TS.IFO" has "/VIDEO_TS" at index
+                ' 14, so cutstring is "C:/movies/Film", its last "/" is at 9, and actualpath becomes
+                ' "Film/VIDEO_TS/", without the file name that folder paths lack. A DVD path without
+                ' "/VIDEO_TS" makes IndexOf return -1, and Substring then throws.
+                actualpath = cutstring.Substring(cutstringlength + 1) & "/VIDEO_TS/"
                 If Not MysqlDtPath.Rows.Count = 0 Then
                     For a As Integer = 0 To MysqlDtPath.Rows.Count - 1
                         Dim pathcheck As String
@@ -157,15 +157,12 @@ Partial Public Class MenuStrip
                 End If
             Next
 
-            ' Once a row is inserted, the fields are cleared, so the blank player check stops a
-            ' second insert for the same item. If the bookmark table has no rows, neither loop
-            ' runs and nothing is inserted.
-            For z As Integer = 0 To MysqlDtBookmark.Rows.Count - 1
-                xmlpath = MysqlDtBookmark.Rows(z)("idFile").ToString
-                If Not xmlpath = xmlid Then
-                    ' Only ids that are longer than one character, contain no "0" digit and have a
-                    ' player value are inserted.
-                    If xmlid IsNot Nothing AndAlso (Not xmlid.Contains("0") And xmlid.Length > 1 And Not player = Nothing) Then
+            ' A bookmark is inserted only when no bookmark row has its idFile (those were updated
+            ' above), also into an empty bookmark table. Once a row is inserted, the fields are
+            ' cleared.
+            If Not MysqlDtBookmark.Rows.Cast(Of DataRow).Any(Function(r) r("idFile").ToString = xmlid) Then
+                    ' Only items with a resolved id and a player value are inserted.
+                    If xmlid IsNot Nothing AndAlso (xmlid.Length > 0 And Not player = Nothing) Then
                         Dim insertrow As New MySqlCommand("INSERT INTO bookmark (idFile,timeInSeconds,totalTimeInSeconds,player,type) VALUES (?idFile, ?timeInSeconds,?totalTimeInSeconds,?player,?type)", MysqlConn)
                         insertrow.Parameters.AddWithValue("?idFile", xmlid)
                         insertrow.Parameters.AddWithValue("?timeInSeconds", timeInSeconds)
@@ -179,8 +176,7 @@ Partial Public Class MenuStrip
                         player = Nothing
                         type = Nothing
                     End If
-                End If
-            Next
+            End If
 
         Next
 

@@ -89,13 +89,13 @@ Partial Public Class MenuStrip
 
             ' The path must contain "/VIDEO_TS", otherwise vtsl is -1 and Substring throws.
             ' Example: "/dvd/Movie/VIDEO_TS/VIDEO_TS.IFO" gives ppm 4 and trimmedtoshow
-            ' "Movie/VIDEO_TS/VIDEO_TS.IFO".
+            ' "Movie/VIDEO_TS/", the end of the DVD's folder path without the file name.
             If toCheck.LastIndexOf("VIDEO_TS.IFO") <> -1 Then
                 Dim ll As Integer = videoPath1.Length
                 Dim vtsl As Integer = videoPath1.IndexOf("/VIDEO_TS")
                 Dim trimmedpath As String = videoPath1.Substring(0, vtsl)
                 Dim ppm As Integer = trimmedpath.LastIndexOf("/")
-                Dim trimmedtoshow As String = videoPath1.Substring(ppm + 1, ll - ppm - 1)
+                Dim trimmedtoshow As String = trimmedpath.Substring(ppm + 1) & "/VIDEO_TS/"
 
                 If Not MysqlDtPath.Rows.Count = 0 Then
                     For m = 0 To MysqlDtPath.Rows.Count - 1
