@@ -122,8 +122,8 @@ Private Sub importBookmarks0() 'Final Bookmark Import Procedure
             Dim str As String = strComplast.Substring(0, iPos)
             Dim iPos2 As Integer = str.LastIndexOf("/")
             ' For "/Movies/Alien/VIDEO_TS/VIDEO_TS.IFO", str is "/Movies/Alien" and str2 is
-            ' "Alien/VIDEO_TS/VIDEO_TS.IFO", which is the text searched for inside strPath.
-            Dim str2 As String = strComplast.Substring(iPos2 + 1, strLen - iPos2 - 1)
+            ' "Alien/VIDEO_TS/", the end of the DVD's folder path, which is searched for inside strPath.
+            Dim str2 As String = str.Substring(iPos2 + 1) & "/VIDEO_TS/"
             If (MysqlDtPath.Rows.Count = 0) = False Then
                 For x As Integer = 0 To (MysqlDtPath.Rows.Count - 1) 'Then the DB path will contain the bookmark's DVD folder
                     Dim mysql_Path As String = MysqlDtPath.Rows(x).Item("strPath").ToString 'Assign variable to DB path (strPath)

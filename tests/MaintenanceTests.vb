@@ -78,6 +78,18 @@ Public Class MaintenanceTests
     End Sub
 
     <Fact>
+    Public Sub J28_ImportFindsDvdBookmarkByItsFolder()
+        Dim f = Open("MySQL")
+        Query("INSERT INTO path (idPath, strPath) VALUES (90, '/srv/media/Movies/Dvd Film/VIDEO_TS/'); INSERT INTO files (idFile, idPath, strFilename) VALUES (90, 90, 'VIDEO_TS.IFO')")
+        File.WriteAllText(Path.Combine(Directory.CreateDirectory("C:").FullName, ImportFile), "<bookmarks><item><name>VIDEO_TS.IFO</name><path>/srv/media/Movies/Dvd Film/VIDEO_TS/VIDEO_TS.IFO</path><timeinseconds>300</timeinseconds><totaltimeinseconds>600</totaltimeinseconds><player>VideoPlayer</player><type>1</type></item></bookmarks>")
+        f.ConnectToolStripMenuItem.PerformClick()
+        f.Button8.PerformClick()
+        File.Copy(Path.Combine(RepoFolder(), "stubs", ImportFile), Path.Combine("C:", ImportFile), True)
+        Assert.Equal("300|600", Row("SELECT timeInSeconds, totalTimeInSeconds FROM bookmark WHERE idFile = 90"))
+        Close(f)
+    End Sub
+
+    <Fact>
     Public Sub J29_MarkAllUnwatched()
         Dim f = Connect("MySQL")
         f.Button13.PerformClick()
