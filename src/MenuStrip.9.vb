@@ -22,6 +22,7 @@ Partial Public Class MenuStrip
     ''' </summary>
     Private Sub DeleteSQLite_Frodo_Genres_TV()
 
+        Dim transaction As SQLiteTransaction = Nothing
         Try
 
             Dim strIdGenre As String
@@ -50,7 +51,7 @@ Partial Public Class MenuStrip
                                 Select idShow = genre("idShow"),
                                        idGenre = genre("idGenre")
 
-                    Dim transaction As SQLiteTransaction = SQLconnect.BeginTransaction()
+                    transaction = SQLconnect.BeginTransaction()
                     command.Transaction = transaction
                     command.CommandText = "UPDATE tvshow SET c08 = @c08 WHERE idShow = @idShow"
 
@@ -68,8 +69,10 @@ Partial Public Class MenuStrip
                             If Shows.ToString.Length > 0 And Shows.ToString().Contains("/") Then
                                 ' Removing the name leaves an empty slot. "Action / Drama /
                                 ' Comedy" without "Drama" becomes "Action /  / Comedy", and the
-                                ' next line collapses it to "Action / Comedy".
-                                Dim movieReplace As String = Shows.ToString.Replace(strSelectedText, Nothing)
+                                ' next line collapses it to "Action / Comedy". Only the whole name
+                                ' is removed ("Dark Comedy" stays), without the tree's " (1 item)"
+                                ' suffix.
+                                Dim movieReplace As String = String.Join(" / ", Shows.ToString.Split(New String() {" / "}, StringSplitOptions.None).Select(Function(g) If(g = strSelectedText OrElse g & " (1 item)" = strSelectedText, "", g)))
                                 Dim movieReplaceEmpty As String = movieReplace.ToString.Replace("/  /", "/").Trim
                                 Dim movieReplaceEmptyFirst As String = movieReplaceEmpty.Substring(0, 1)
 
@@ -151,7 +154,7 @@ Partial Public Class MenuStrip
                                 Select idMovie = idshow(0),
                                        genremovie = idshow("c08")
 
-                    Dim transaction As SQLiteTransaction = SQLconnect.BeginTransaction()
+                    transaction = SQLconnect.BeginTransaction()
                     command.Transaction = transaction
                     command.CommandText = "UPDATE tvshow SET c08 = @c08 WHERE idShow = @idShow"
 
@@ -160,7 +163,7 @@ Partial Public Class MenuStrip
                         For Each Item In query
 
                             If Item.ToString.Length > 0 And Item.ToString().Contains("/") Then
-                                Dim movieReplace As String = Item.genremovie.ToString.Replace(strParentTitle, Nothing)
+                                Dim movieReplace As String = String.Join(" / ", Item.genremovie.ToString.Split(New String() {" / "}, StringSplitOptions.None).Select(Function(g) If(g = strParentTitle OrElse g & " (1 item)" = strParentTitle, "", g)))
                                 Dim movieReplaceEmpty As String = movieReplace.ToString.Replace("/  /", "/").Trim
                                 Dim movieReplaceEmptyFirst As String = movieReplaceEmpty.Substring(0, 1)
 
@@ -237,8 +240,9 @@ Partial Public Class MenuStrip
             End If
         Catch ex As Exception
             ' The Catch shows every failure in a message box. Transactions that have already
-            ' committed are not undone.
+            ' committed are not undone. Disposing the one still open rolls it back.
             MsgBox(ex.Message & "   " & ex.ToString)
+            If transaction IsNot Nothing Then transaction.Dispose()
         End Try
 
     End Sub
@@ -296,7 +300,9 @@ Partial Public Class MenuStrip
                             If Shows.ToString.Length > 0 And Shows.ToString().Contains("/") Then
                                 ' "Action / Drama / Comedy" without "Drama" becomes "Action /  /
                                 ' Comedy", and the next line collapses it to "Action / Comedy".
-                                Dim movieReplace As String = Shows.ToString.Replace(strSelectedText, Nothing)
+                                ' Only the whole name is removed ("Dark Comedy" stays), without
+                                ' the tree's " (1 item)" suffix.
+                                Dim movieReplace As String = String.Join(" / ", Shows.ToString.Split(New String() {" / "}, StringSplitOptions.None).Select(Function(g) If(g = strSelectedText OrElse g & " (1 item)" = strSelectedText, "", g)))
                                 Dim movieReplaceEmpty As String = movieReplace.ToString.Replace("/  /", "/").Trim
                                 Dim movieReplaceEmptyFirst As String = movieReplaceEmpty.Substring(0, 1)
 
@@ -377,7 +383,7 @@ Partial Public Class MenuStrip
                     For Each Item In query
 
                         If Item.ToString.Length > 0 And Item.ToString().Contains("/") Then
-                            Dim movieReplace As String = Item.genremovie.ToString.Replace(strParentTitle, Nothing)
+                            Dim movieReplace As String = String.Join(" / ", Item.genremovie.ToString.Split(New String() {" / "}, StringSplitOptions.None).Select(Function(g) If(g = strParentTitle OrElse g & " (1 item)" = strParentTitle, "", g)))
                             Dim movieReplaceEmpty As String = movieReplace.ToString.Replace("/  /", "/").Trim
                             Dim movieReplaceEmptyFirst As String = movieReplaceEmpty.Substring(0, 1)
 
@@ -454,7 +460,10 @@ Partial Public Class MenuStrip
                 strIdGenre = Nothing
             End If
         Catch ex As Exception
+            ' Disposing the transaction that was still open when the exception came rolls it
+            ' back, so the connection can begin the next one.
             MsgBox(ex.Message & "   " & ex.ToString)
+            If trans IsNot Nothing Then trans.Dispose()
         End Try
 
     End Sub

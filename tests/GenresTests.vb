@@ -82,9 +82,11 @@ Public Class GenresTests
         Close(f)
     End Sub
 
-    <Fact>
-    Public Sub J13_DeleteRemovesWholeGenreNameAndFailureRollsBack()
-        Dim f = View("SQLite", False, "INSERT INTO genre VALUES (11, 'Dark Comedy'), (12, 'TV'); INSERT INTO genrelinkmovie VALUES (11, 3), (12, 4); UPDATE movie SET c14 = 'Comedy / Drama / Dark Comedy' WHERE idMovie = 3; UPDATE movie SET c14 = 'Action / TV' WHERE idMovie = 4")
+    <Theory>
+    <InlineData("MySQL")>
+    <InlineData("SQLite")>
+    Public Sub J13_DeleteRemovesWholeGenreNameAndFailureRollsBack(ByVal backend As String)
+        Dim f = View(backend, False, "INSERT INTO genre VALUES (11, 'Dark Comedy'), (12, 'TV'); INSERT INTO genrelinkmovie VALUES (11, 3), (12, 4); UPDATE movie SET c14 = 'Comedy / Drama / Dark Comedy' WHERE idMovie = 3; UPDATE movie SET c14 = 'Action / TV' WHERE idMovie = 4")
         Pick(f, "Action")
         f.Button3.PerformClick()
         Pick(f, "Comedy")
@@ -170,9 +172,11 @@ Public Class GenresTests
         Close(f)
     End Sub
 
-    <Fact>
-    Public Sub J16_DeleteRemovesWholeGenreNameAndFailureRollsBack()
-        Dim f = View("MySQL", True, "INSERT INTO genre VALUES (11, 'Dark Comedy'), (12, 'TV'); INSERT INTO genrelinktvshow VALUES (11, 1), (12, 3); UPDATE tvshow SET c08 = 'Comedy / Drama / Dark Comedy' WHERE idShow = 1; UPDATE tvshow SET c08 = 'Drama / TV' WHERE idShow = 3")
+    <Theory>
+    <InlineData("MySQL")>
+    <InlineData("SQLite")>
+    Public Sub J16_DeleteRemovesWholeGenreNameAndFailureRollsBack(ByVal backend As String)
+        Dim f = View(backend, True, "INSERT INTO genre VALUES (11, 'Dark Comedy'), (12, 'TV'); INSERT INTO genrelinktvshow VALUES (11, 1), (12, 3); UPDATE tvshow SET c08 = 'Comedy / Drama / Dark Comedy' WHERE idShow = 1; UPDATE tvshow SET c08 = 'Drama / TV' WHERE idShow = 3")
         Pick(f, "Drama")
         f.Button3.PerformClick()
         Pick(f, "Comedy")
