@@ -364,7 +364,8 @@ Partial Public Class MenuStrip
             Dim MYstring_text As [String] = TreeView1.SelectedNode.Text
             Dim MyarrayList As New ArrayList
 
-            If MYstring.Contains("|SET") Then
+            ' A genre merged into itself keeps its links: there is nothing to move.
+            If MYstring.Contains("|SET") AndAlso MYstring.Substring(0, MYstring.IndexOf("|")) <> name Then
                 Dim k As Integer = MYstring.IndexOf("|")
                 myText = MYstring.Substring(0, k)
 
@@ -372,14 +373,14 @@ Partial Public Class MenuStrip
                              Where row.Item(0) = myText
                              Select idGenre = row.Item(0), idMovie = row.Item(1)
 
-                ' Removes every link of the source genre before they are re-inserted under the
-                ' destination; this runs outside the transaction.
-                Dim cmd3 As New SQLiteCommand("DELETE FROM genrelinkmovie WHERE idGenre = @idGenre", SQLconnect)
-                cmd3.Parameters.AddWithValue("@idGenre", myText)
-                cmd3.ExecuteNonQuery()
-
                 Dim trans As SQLiteTransaction
                 trans = SQLconnect.BeginTransaction
+
+                ' Removes every link of the source genre before they are re-inserted under the
+                ' destination, in the same transaction as the inserts.
+                Dim cmd3 As New SQLiteCommand("DELETE FROM genrelinkmovie WHERE idGenre = @idGenre", SQLconnect, trans)
+                cmd3.Parameters.AddWithValue("@idGenre", myText)
+                cmd3.ExecuteNonQuery()
 
                 Dim cmd2 As New SQLiteCommand
                 cmd2.Transaction = trans
@@ -478,6 +479,8 @@ Partial Public Class MenuStrip
                 ' same check also stops a move into the same genre.
                 If myList.Count = 1 Then
                     MsgBox("This genre for movie " & " """ & MYstring_text & """" & " already exist")
+                    SQLconnect.Close()
+                    ResumeDrawing(Me)
                     Exit Sub
                 End If
 

@@ -39,8 +39,9 @@ Partial Public Class MenuStrip
             Dim myGenrename As String
             myGenrename = TreeView1.SelectedNode.Text
             Dim Myarray As New ArrayList
-            ' Tags carry an id before the first "|", so "12|SET" gives "12".
-            If mystring.Contains("|SET") Then
+            ' Tags carry an id before the first "|", so "12|SET" gives "12". A genre merged into
+            ' itself keeps its links: there is nothing to move.
+            If mystring.Contains("|SET") AndAlso mystring.Substring(0, mystring.IndexOf("|")) <> idgenrerecup Then
                 Dim index = mystring.IndexOf("|")
                 myText = mystring.Substring(0, index)
                 ' This query is deferred. It runs in the loop below, after the DELETE, but over
@@ -49,13 +50,13 @@ Partial Public Class MenuStrip
                             Where row("idGenre").ToString = myText
                             Select New With {.idShow = row("idShow")})
 
+                SQLtransact = SQLconnect.BeginTransaction()
                 ' Every link to the source genre is removed at once, and the shows are re-linked
-                ' one by one below.
-                SQLcommanddelete = New SQLiteCommand("DELETE FROM genrelinktvshow WHERE idGenre = @idGenre", SQLconnect)
+                ' one by one below, in the same transaction.
+                SQLcommanddelete = New SQLiteCommand("DELETE FROM genrelinktvshow WHERE idGenre = @idGenre", SQLconnect, SQLtransact)
                 SQLcommanddelete.Parameters.AddWithValue("@idGenre", myText)
                 SQLcommanddelete.ExecuteNonQuery()
 
-                SQLtransact = SQLconnect.BeginTransaction()
                 SQLcommand.Transaction = SQLtransact
                 SQLcommand.CommandText = "INSERT INTO genrelinktvshow (idGenre,idShow) VALUES (@idGenre,@idShow)"
                 SQLcommand.Connection = SQLconnect
@@ -151,6 +152,8 @@ Partial Public Class MenuStrip
                 ' stops here.
                 If myrow.Count = 1 Then
                     MsgBox("This genre for TV Series  """ & myGenrename & """ already exist")
+                    SQLconnect.Close()
+                    ResumeDrawing(Me)
                     Return
                 End If
 
@@ -224,7 +227,8 @@ Partial Public Class MenuStrip
             Dim myGenrename As String
             myGenrename = TreeView1.SelectedNode.Text
             Dim Myarray As New ArrayList
-            If mystring.Contains("|SET") Then
+            ' A genre merged into itself keeps its links: there is nothing to move.
+            If mystring.Contains("|SET") AndAlso mystring.Substring(0, mystring.IndexOf("|")) <> idgenrerecup Then
                 Dim index = mystring.IndexOf("|")
                 myText = mystring.Substring(0, index)
                 ' This is deferred like the TV version. It is evaluated after the DELETE, against
@@ -233,13 +237,13 @@ Partial Public Class MenuStrip
                             Where row("idGenre").ToString = myText
                             Select New With {.idMovie = row("idMovie")})
 
+                trans = MysqlConn.BeginTransaction()
                 ' All links of the source genre are deleted, and the movies are re-linked to the
-                ' target below inside one transaction.
-                Dim MySqlCommandtmp As New MySqlCommand("DELETE FROM genrelinkmovie WHERE idGenre = ?idGenre", MysqlConn)
+                ' target below, all inside one transaction.
+                Dim MySqlCommandtmp As New MySqlCommand("DELETE FROM genrelinkmovie WHERE idGenre = ?idGenre", MysqlConn, trans)
                 MySqlCommandtmp.Parameters.AddWithValue("?idGenre", myText)
                 MySqlCommandtmp.ExecuteNonQuery()
 
-                trans = MysqlConn.BeginTransaction()
                 command.Transaction = trans
                 command.CommandText = "INSERT INTO genrelinkmovie (idGenre,idMovie) VALUES (?idGenre,?idMovie)"
                 command.Connection = MysqlConn
@@ -327,6 +331,7 @@ Partial Public Class MenuStrip
                 ' shown.
                 If myrow9.Count = 1 Then
                     MsgBox("This genre for movie  """ & myGenrename & """ already exist")
+                    ResumeDrawing(Me)
                     Return
                 Else
                     Dim MySqlCommand5a As New MySqlCommand("DELETE FROM genrelinkmovie WHERE idGenre = ?idGenre AND idMovie = ?idMovie", MysqlConn)

@@ -20,8 +20,9 @@ Partial Public Class MenuStrip
             Dim _listshows As New ArrayList
             ' A node tag is "<id>|SET" for a genre node and "<id>|ITEMS" for a title under a
             ' genre. The id is everything before the first "|". The two checks are separate Ifs,
-            ' so a tag containing both markers runs both branches.
-            If txt.Contains("|SET") Then
+            ' so a tag containing both markers runs both branches. A genre merged into itself
+            ' keeps its links: there is nothing to move.
+            If txt.Contains("|SET") AndAlso txt.Substring(0, txt.IndexOf("|")) <> mysender Then
                 'A.) update genre  of selected node
                 intL = txt.IndexOf("|")
                 myText = txt.Substring(0, intL)
@@ -32,12 +33,12 @@ Partial Public Class MenuStrip
                 Dim numbers = From row As DataRow In MysqlDtGenreslinktvshow.Rows _
                           Where row.Item("idGenre") = myText _
                           Select idGenre = row.Item("idGenre"), idShow = row.Item("idShow")
+                trans = MysqlConn.BeginTransaction()
                 'Delete databaseitem in table genrelinktvshow
-                Dim cmd As New MySqlCommand("DELETE FROM genrelinktvshow WHERE idGenre = ?idGenre", MysqlConn)
+                Dim cmd As New MySqlCommand("DELETE FROM genrelinktvshow WHERE idGenre = ?idGenre", MysqlConn, trans)
                 cmd.Parameters.AddWithValue("?idGenre", myText)
                 cmd.ExecuteNonQuery()
                 'Insert database on table genrelinktvshow
-                trans = MysqlConn.BeginTransaction()
                 ' The command object is shared by all handlers. Each use resets its Transaction,
                 ' CommandText and Connection before executing.
                 command.Transaction = trans
@@ -123,6 +124,7 @@ Partial Public Class MenuStrip
                 'add if unique
                 If numbers.Count = 1 Then
                     MsgBox("This genre for TV Series  """ & myText1 & """ already exist")
+                    ResumeDrawing(Me)
                     Exit Sub
                 Else
                     ' Moves the show: first the link to the parent genre is removed, then the link
@@ -198,7 +200,8 @@ Partial Public Class MenuStrip
             Dim txt As String = TreeView1.SelectedNode.Tag
             Dim myText1 As String = TreeView1.SelectedNode.Text
             Dim _listMovies As New ArrayList
-            If txt.Contains("|SET") Then
+            ' A genre merged into itself keeps its links: there is nothing to move.
+            If txt.Contains("|SET") AndAlso txt.Substring(0, txt.IndexOf("|")) <> mysender Then
                 'A.) update genre  of selected node
                 intL = txt.IndexOf("|")
                 myText = txt.Substring(0, intL)
@@ -208,12 +211,12 @@ Partial Public Class MenuStrip
                 Dim numbers = From row As DataRow In MysqlDtGenreslinkmovie.Rows _
                           Where row.Item("idGenre") = myText _
                           Select idGenre = row.Item("idGenre"), idMovie = row.Item("idMovie")
+                trans = MysqlConn.BeginTransaction()
                 'Delete databaseitem in table genrelinkmovie
-                Dim cmd As New MySqlCommand("DELETE FROM genrelinkmovie WHERE idGenre = ?idGenre", MysqlConn)
+                Dim cmd As New MySqlCommand("DELETE FROM genrelinkmovie WHERE idGenre = ?idGenre", MysqlConn, trans)
                 cmd.Parameters.AddWithValue("?idGenre", myText)
                 cmd.ExecuteNonQuery()
                 'Insert database on table genrelinkmovie
-                trans = MysqlConn.BeginTransaction()
                 command.Transaction = trans
                 'compare dtgenrelinkmovie
                 command.CommandText = "INSERT INTO genrelinkmovie (idGenre,idMovie) VALUES (?idGenre,?idMovie)"
@@ -221,13 +224,13 @@ Partial Public Class MenuStrip
                 For Each number In numbers
                     Dim choice As String = number.idMovie
 
-                    ' Movies already linked to the target genre get no second link and are left
-                    ' out of the list whose c14 is rebuilt.
+                    ' Movies already linked to the target genre get no second link, but their c14
+                    ' is rebuilt too.
                     Dim myResult = From row As DataRow In MysqlDtGenreslinkmovie.Rows _
                                                      Where row.Item("idGenre") = mysender And row.Item("idMovie") = choice _
                                                      Select idMovie = row.Item("idMovie"), idGenre = row.Item("idGenre")
+                    _listMovies.Add(number.idMovie)
                     If (myResult.Count = 0) Then
-                        _listMovies.Add(number.idMovie)
                         command.Parameters.AddWithValue("?idGenre", mysender)
                         command.Parameters.AddWithValue("?idMovie", number.idMovie)
                         command.ExecuteNonQuery()
@@ -403,9 +406,9 @@ Partial Public Class MenuStrip
                         Dim text1 As String = row.genremovie.ToString.Replace(levelMovie, Nothing)
                         Dim text2 As String = text1.ToString.Replace("/  /", "/").Trim
                         ' If the removed genre was first, the text now starts with "/". For
-                        ' example, "Drama / Comedy" becomes "/ Comedy", and then "Comedy".
-                        ' Substring needs at least one character, so an empty result here throws.
-                        Dim text3 As String = text2.Substring(0, 1)
+                        ' example, "Drama / Comedy" becomes "/ Comedy", and then "Comedy". An
+                        ' empty result gives an empty text3.
+                        Dim text3 As String = Strings.Left(text2, 1)
                         Dim text4 As String
                         If text3.Contains("/") Then
                             text4 = text2.Substring(1, text2.Length - 1).Trim
@@ -416,33 +419,34 @@ Partial Public Class MenuStrip
                         End If
                         ' Looks at the last three characters to see whether the removed genre was
                         ' last. For example, "Action / Drama" leaves "Action /". Text shorter than
-                        ' three characters throws here.
-                        Dim text5 As String = text4.Substring(text4.Length - 3, 3)
+                        ' three characters is looked at whole.
+                        Dim text5 As String = Strings.Right(text4, 3)
                         Dim text6 As String
                         If text5.Contains("/") Then
                             'remove " / " at the end
-                            text6 = text4.Substring(0, text4.Length - 1).Trim
-                            MsgBox("text6 = " & text6)
-                        Else
-                            ' Appends the clicked genre name unless the text already contains it.
-                            ' Contains matches any substring, not only a whole genre name. For
-                            ' example, "Action / Comedy" with "Horror" becomes "Action / Comedy /
-                            ' Horror".
-                            text6 = text4 & " / " & c
-                            If text4.Contains(c) Then
-                                text6 = text4
-                            Else
-                                text6 = text4 & " / " & c
-                            End If
-                            MsgBox("text6 = " & text6)
-                            command.Parameters.AddWithValue("?c14", text6)
-                            command.Parameters.AddWithValue("?idMovie", myText)
-                            MsgBox(text6 & "==" & myText)
-                            command.ExecuteNonQuery()
-                            command.Parameters.Clear()
-                            trans.Commit()
-                            trans.Dispose()
+                            text4 = text4.Substring(0, text4.Length - 1).Trim
+                            MsgBox("text4 = " & text4)
                         End If
+                        ' Appends the clicked genre name unless the text already contains it.
+                        ' Contains matches any substring, not only a whole genre name. For
+                        ' example, "Action / Comedy" with "Horror" becomes "Action / Comedy /
+                        ' Horror"; an empty text becomes "Horror".
+                        text6 = text4 & " / " & c
+                        If text4.Contains(c) Then
+                            text6 = text4
+                        ElseIf text4.Length = 0 Then
+                            text6 = c
+                        Else
+                            text6 = text4 & " / " & c
+                        End If
+                        MsgBox("text6 = " & text6)
+                        command.Parameters.AddWithValue("?c14", text6)
+                        command.Parameters.AddWithValue("?idMovie", myText)
+                        MsgBox(text6 & "==" & myText)
+                        command.ExecuteNonQuery()
+                        command.Parameters.Clear()
+                        trans.Commit()
+                        trans.Dispose()
                     End If
                 Next
 
@@ -466,8 +470,9 @@ Partial Public Class MenuStrip
                 trans1.Commit()
                 trans1.Dispose()
 
-                ' Adds the link to the clicked genre after the old link has been deleted.
-                Dim cmd As New MySqlCommand("INSERT INTO genrelinkmovie (idGenre,idMovie) VALUES (?idGenre,?idMovie)", MysqlConn)
+                ' Adds the link to the clicked genre after the old link has been deleted, unless the
+                ' movie already has it.
+                Dim cmd As New MySqlCommand("INSERT INTO genrelinkmovie (idGenre,idMovie) SELECT ?idGenre, ?idMovie FROM DUAL WHERE NOT EXISTS (SELECT * FROM genrelinkmovie WHERE idGenre = ?idGenre AND idMovie = ?idMovie)", MysqlConn)
                 cmd.Parameters.AddWithValue("?idGenre", mysender)
                 cmd.Parameters.AddWithValue("?idMovie", myText)
                 cmd.ExecuteNonQuery()

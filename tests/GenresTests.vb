@@ -121,6 +121,23 @@ Public Class GenresTests
     <Theory>
     <InlineData("MySQL")>
     <InlineData("SQLite")>
+    Public Sub J14_MenuOntoOwnGenreKeepsLinksAndClosesConnection(ByVal backend As String)
+        Dim f = View(backend, False)
+        Pick(f, "Drama")
+        MenuClick(f, "Drama")
+        Pick(f, "Action", "Harbor Lights")
+        MenuClick(f, "Action")
+        Assert.Equal(New String() {"This genre for movie  ""( 2006 ) Harbor Lights"" already exist"}, Messages.ToArray())
+        Assert.Equal("4", Scalar("SELECT COUNT(*) FROM genrelinkmovie WHERE idGenre = 3"))
+        Assert.Equal("Action / Drama", Scalar("SELECT c14 FROM movie WHERE idMovie = 1"))
+        Assert.Equal(New String() {"Action", "Comedy", "Drama"}, TreeTexts(f).ToArray())
+        If backend = "SQLite" Then Assert.Equal(ConnectionState.Closed, CType(PrivateField(f, "SQLconnect"), IDbConnection).State)
+        Close(f)
+    End Sub
+
+    <Theory>
+    <InlineData("MySQL")>
+    <InlineData("SQLite")>
     Public Sub J15_AddGenreToShows(ByVal backend As String)
         Dim f = View(backend, True)
         SelectTitles(f, "Signal Hill")
@@ -170,6 +187,24 @@ Public Class GenresTests
         Assert.Equal("Comedy", Scalar("SELECT c08 FROM tvshow WHERE idShow = 1"))
         Assert.Equal("0", Scalar("SELECT COUNT(*) FROM genrelinktvshow WHERE idGenre = 3"))
         Assert.Equal(New String() {"Action (1 item)", "Comedy", "Western (1 item)"}, TreeTexts(f).ToArray())
+        Close(f)
+    End Sub
+
+    <Theory>
+    <InlineData("MySQL")>
+    <InlineData("SQLite")>
+    Public Sub J17_MenuOntoOwnGenreKeepsLinksAndClosesConnection(ByVal backend As String)
+        Dim f = View(backend, True)
+        f.ToolStripButton8.PerformClick()
+        Pick(f, "Drama")
+        MenuClick(f, "Drama")
+        Pick(f, "Comedy", "Garden Street")
+        MenuClick(f, "Comedy")
+        Assert.Equal(New String() {"This genre for TV Series  ""Garden Street"" already exist"}, Messages.ToArray())
+        Assert.Equal("2", Scalar("SELECT COUNT(*) FROM genrelinktvshow WHERE idGenre = 3"))
+        Assert.Equal("Comedy / Drama", Scalar("SELECT c08 FROM tvshow WHERE idShow = 1"))
+        Assert.Equal(New String() {"Comedy", "Drama"}, TreeTexts(f).ToArray())
+        If backend = "SQLite" Then Assert.Equal(ConnectionState.Closed, CType(PrivateField(f, "SQLconnect"), IDbConnection).State)
         Close(f)
     End Sub
 
