@@ -7,7 +7,7 @@ Imports System.Environment
 Partial Public Class MenuStrip
     Inherits System.Windows.Forms.Form
 
-    Dim myText As String
+    Dim selectedNodeId As String
 
     Friend WithEvents Button1 As System.Windows.Forms.Button
     Friend WithEvents Button3 As System.Windows.Forms.Button
@@ -94,11 +94,11 @@ Partial Public Class MenuStrip
                 ' Node tags hold the id before the first "|" and a kind marker after it, e.g.
                 ' "12|SET" gives "12".
                 Dim k As Integer = MYstring.IndexOf("|")
-                myText = MYstring.Substring(0, k)
+                selectedNodeId = MYstring.Substring(0, k)
 
                 ' Moving a set into itself would repoint its movies to the same id and then delete
                 ' that set, leaving them pointing at a removed row.
-                If myText = selectedText Then
+                If selectedNodeId = selectedText Then
                     MsgBox("Really@ No Way!")
                     SQLconnect.Close()
                     ResumeDrawing(Me)
@@ -116,7 +116,7 @@ Partial Public Class MenuStrip
                 Dim query = From set1 In sets
                             Join film In films
                             On set1.idSet Equals film.idSet
-                            Where film.idSet = myText
+                            Where film.idSet = selectedNodeId
                             Select film.idMovie
 
                 '//add transaction
@@ -152,7 +152,7 @@ Partial Public Class MenuStrip
                 ' Runs after the commit and outside the transaction, once the listed movies point
                 ' at the destination set, so the source set row is removed last.
                 Dim cmd3 As New SQLiteCommand("DELETE FROM sets WHERE idSet = @idSet", SQLconnect)
-                cmd3.Parameters.AddWithValue("@idSet", myText)
+                cmd3.Parameters.AddWithValue("@idSet", selectedNodeId)
                 cmd3.ExecuteNonQuery()
 
                 ' Rows are cleared before Fill so the reload replaces the old rows rather than
@@ -181,7 +181,7 @@ Partial Public Class MenuStrip
                 Dim parentSelectedtext As [String] = parentMYstring.Substring(0, n)
 
                 Dim k As Integer = MYstring.IndexOf("|")
-                myText = MYstring.Substring(0, k)
+                selectedNodeId = MYstring.Substring(0, k)
 
                 ' Rejects moving a movie into the set it is already in.
                 If parentSelectedtext = selectedText Then
@@ -194,7 +194,7 @@ Partial Public Class MenuStrip
                 Dim cmd2 As New SQLiteCommand("UPDATE movie SET idSet = @idSet " & _
                                         "WHERE idMovie = @idMovie", SQLconnect)
                 cmd2.Parameters.AddWithValue("@idSet", selectedText)
-                cmd2.Parameters.AddWithValue("@idMovie", myText)
+                cmd2.Parameters.AddWithValue("@idMovie", selectedNodeId)
                 cmd2.ExecuteNonQuery()
 
                 MysqlDtMovies.Rows.Clear()
@@ -244,9 +244,9 @@ Partial Public Class MenuStrip
                 End If
 
                 Dim k As Integer = MYstring.IndexOf("|")
-                myText = MYstring.Substring(0, k)
+                selectedNodeId = MYstring.Substring(0, k)
 
-                If myText = id Then
+                If selectedNodeId = id Then
                     MsgBox("Really? No Way!")
                     ResumeDrawing(Me)
                     Exit Sub
@@ -263,7 +263,7 @@ Partial Public Class MenuStrip
                 Dim query = From set1 In sets
                             Join film In films
                             On set1.idSet Equals film.idSet
-                            Where film.idSet = myText
+                            Where film.idSet = selectedNodeId
                             Select film.idMovie
 
                 '// UPDATE FOR NEW SET SOURCE COLUMN
@@ -290,7 +290,7 @@ Partial Public Class MenuStrip
                 ' // DELETE THE RECORD
 
                 Dim cmd1 As New MySqlCommand("DELETE FROM sets WHERE idSet = ?idSet", MysqlConn)
-                cmd1.Parameters.AddWithValue("?idSet", myText)
+                cmd1.Parameters.AddWithValue("?idSet", selectedNodeId)
                 cmd1.ExecuteNonQuery()
 
 
@@ -316,7 +316,7 @@ Partial Public Class MenuStrip
                 Dim parentSelectedtext As [String] = parentMYstring.Substring(0, n)
 
                 Dim k As Integer = MYstring.IndexOf("|")
-                myText = MYstring.Substring(0, k)
+                selectedNodeId = MYstring.Substring(0, k)
 
 
                 If parentSelectedtext = id Then
@@ -328,7 +328,7 @@ Partial Public Class MenuStrip
                 Dim cmd2 As New MySqlCommand("UPDATE movie SET idSet = ?idSet " & _
                                         "WHERE idMovie = ?idMovie", MysqlConn)
                 cmd2.Parameters.AddWithValue("?idSet", id)
-                cmd2.Parameters.AddWithValue("?idMovie", myText)
+                cmd2.Parameters.AddWithValue("?idMovie", selectedNodeId)
                 cmd2.ExecuteNonQuery()
 
                 MysqlDtMovies.Rows.Clear()
@@ -376,10 +376,10 @@ Partial Public Class MenuStrip
             ' A genre merged into itself keeps its links: there is nothing to move.
             If MYstring.Contains("|SET") AndAlso MYstring.Substring(0, MYstring.IndexOf("|")) <> name Then
                 Dim k As Integer = MYstring.IndexOf("|")
-                myText = MYstring.Substring(0, k)
+                selectedNodeId = MYstring.Substring(0, k)
 
                 Dim genres = From row As DataRow In MysqlDtGenreslinkmovie.Rows
-                             Where row.Item(0) = myText
+                             Where row.Item(0) = selectedNodeId
                              Select idGenre = row.Item(0), idMovie = row.Item(1)
 
                 Dim trans As SQLiteTransaction
@@ -388,7 +388,7 @@ Partial Public Class MenuStrip
                 ' Removes every link of the source genre before they are re-inserted under the
                 ' destination, in the same transaction as the inserts.
                 Dim cmd3 As New SQLiteCommand("DELETE FROM genrelinkmovie WHERE idGenre = @idGenre", SQLconnect, trans)
-                cmd3.Parameters.AddWithValue("@idGenre", myText)
+                cmd3.Parameters.AddWithValue("@idGenre", selectedNodeId)
                 cmd3.ExecuteNonQuery()
 
                 Dim cmd2 As New SQLiteCommand
@@ -479,10 +479,10 @@ Partial Public Class MenuStrip
                 Dim parentSelectedtext As [String] = parentMYstring.Substring(0, n)
 
                 Dim k As Integer = MYstring.IndexOf("|")
-                myText = MYstring.Substring(0, k)
+                selectedNodeId = MYstring.Substring(0, k)
 
                 Dim myList = From row As DataRow In MysqlDtGenreslinkmovie.Rows
-                             Where row.Item(0) = name AndAlso row.Item(1) = myText
+                             Where row.Item(0) = name AndAlso row.Item(1) = selectedNodeId
 
                 ' When the destination is the movie's current genre this link exists too, so the
                 ' same check also stops a move into the same genre.
@@ -498,12 +498,12 @@ Partial Public Class MenuStrip
                 ' transaction.
                 Dim cmd2 As New SQLiteCommand("DELETE FROM genrelinkmovie WHERE idGenre = @idGenre AND idMovie = @idMovie", SQLconnect)
                 cmd2.Parameters.AddWithValue("@idGenre", parentSelectedtext)
-                cmd2.Parameters.AddWithValue("@idMovie", myText)
+                cmd2.Parameters.AddWithValue("@idMovie", selectedNodeId)
                 cmd2.ExecuteNonQuery()
 
                 Dim cmd1 As New SQLiteCommand("INSERT INTO genrelinkmovie (idGenre,idMovie) VALUES (@idGenre,@idMovie)", SQLconnect)
                 cmd1.Parameters.AddWithValue("@idGenre", name)
-                cmd1.Parameters.AddWithValue("@idMovie", myText)
+                cmd1.Parameters.AddWithValue("@idMovie", selectedNodeId)
                 cmd1.ExecuteNonQuery()
 
                 ' Row update for c14 column
@@ -515,7 +515,7 @@ Partial Public Class MenuStrip
                 myAdapter11.Fill(MysqlDtGenreslinkmovie)
 
                 Dim query = From row1 As DataRow In MysqlDtGenreslinkmovie.Rows
-                           Where row1.Item(1) = CStr(myText)
+                           Where row1.Item(1) = CStr(selectedNodeId)
                            Select row1.Item(0)
 
                 Dim list3 = From row2 As DataRow In MysqlDtGenres.Rows
@@ -533,7 +533,7 @@ Partial Public Class MenuStrip
 
                 Dim cmd3 As New SQLiteCommand("UPDATE movie SET c14 = @c14 WHERE idMovie = @idMovie", SQLconnect)
                 cmd3.Parameters.AddWithValue("@c14", exportstr_genre)
-                cmd3.Parameters.AddWithValue("@idMovie", myText)
+                cmd3.Parameters.AddWithValue("@idMovie", selectedNodeId)
                 cmd3.ExecuteNonQuery()
 
             End If

@@ -25,18 +25,18 @@ Partial Public Class MenuStrip
             If txt.Contains("|SET") AndAlso txt.Substring(0, txt.IndexOf("|")) <> mysender Then
                 'A.) update genre  of selected node
                 intL = txt.IndexOf("|")
-                myText = txt.Substring(0, intL)
+                selectedNodeId = txt.Substring(0, intL)
                 ' This query is deferred and runs only at the For Each below. That loop still
                 ' reads the in-memory link table, which is not refilled until after the commit. So
                 ' it lists every show of the source genre even though the DELETE has already
                 ' removed those links from the database.
                 Dim numbers = From row As DataRow In MysqlDtGenreslinktvshow.Rows _
-                          Where row.Item("idGenre") = myText _
+                          Where row.Item("idGenre") = selectedNodeId _
                           Select idGenre = row.Item("idGenre"), idShow = row.Item("idShow")
                 trans = MysqlConn.BeginTransaction()
                 'Delete databaseitem in table genrelinktvshow
                 Dim cmd As New MySqlCommand("DELETE FROM genrelinktvshow WHERE idGenre = ?idGenre", MysqlConn, trans)
-                cmd.Parameters.AddWithValue("?idGenre", myText)
+                cmd.Parameters.AddWithValue("?idGenre", selectedNodeId)
                 cmd.ExecuteNonQuery()
                 'Insert database on table genrelinktvshow
                 ' The command object is shared by all handlers. Each use resets its Transaction,
@@ -116,9 +116,9 @@ Partial Public Class MenuStrip
                 Dim g As Integer = levelINT.IndexOf("|")
                 Dim selected_show_id As String = levelINT.Substring(0, g)
                 intL = txt.IndexOf("|")
-                myText = txt.Substring(0, intL)
+                selectedNodeId = txt.Substring(0, intL)
                 Dim numbers = From row As DataRow In MysqlDtGenreslinktvshow.Rows _
-                            Where row.Item("idGenre") = mysender And row.Item("idShow") = myText _
+                            Where row.Item("idGenre") = mysender And row.Item("idShow") = selectedNodeId _
                             Select idShow = row.Item("idShow"), idGenre = row.Item("idGenre")
 
                 'add if unique
@@ -131,13 +131,13 @@ Partial Public Class MenuStrip
                     ' to the target genre is added.
                     Dim cmd As New MySqlCommand("DELETE FROM genrelinktvshow WHERE idGenre = ?idGenre AND idShow = ?idShow", MysqlConn)
                     cmd.Parameters.AddWithValue("?idGenre", selected_show_id)
-                    cmd.Parameters.AddWithValue("?idShow", myText)
+                    cmd.Parameters.AddWithValue("?idShow", selectedNodeId)
                     cmd.ExecuteNonQuery()
 
                     'insert on database
                     Dim cmd1 As New MySqlCommand("INSERT INTO genrelinktvshow (idGenre,idShow) VALUES (?idGenre,?idShow)", MysqlConn)
                     cmd1.Parameters.AddWithValue("?idGenre", mysender)
-                    cmd1.Parameters.AddWithValue("?idShow", myText)
+                    cmd1.Parameters.AddWithValue("?idShow", selectedNodeId)
                     cmd1.ExecuteNonQuery()
                 End If
                 'end: add if unique
@@ -155,7 +155,7 @@ Partial Public Class MenuStrip
                 MySqlDataAdapter15.Fill(MysqlDtGenreslinktvshow)
 
                 Dim Result = From row As DataRow In MysqlDtGenreslinktvshow.Rows _
-                              Where row.Item("idShow") = myText _
+                              Where row.Item("idShow") = selectedNodeId _
                               Select idShow = row.Item("idShow"), idGenre = row.Item("idGenre")
 
                 Dim movieresult = From row1 As DataRow In MysqlDtGenres.Rows _
@@ -168,7 +168,7 @@ Partial Public Class MenuStrip
 
                 Dim cmd2 As New MySqlCommand("UPDATE tvshow SET c08 = ?c08 WHERE idShow = ?idShow", MysqlConn)
                 cmd2.Parameters.AddWithValue("?c08", showstring)
-                cmd2.Parameters.AddWithValue("?idShow", myText)
+                cmd2.Parameters.AddWithValue("?idShow", selectedNodeId)
                 cmd2.ExecuteNonQuery()
             End If
 
@@ -204,17 +204,17 @@ Partial Public Class MenuStrip
             If txt.Contains("|SET") AndAlso txt.Substring(0, txt.IndexOf("|")) <> mysender Then
                 'A.) update genre  of selected node
                 intL = txt.IndexOf("|")
-                myText = txt.Substring(0, intL)
+                selectedNodeId = txt.Substring(0, intL)
                 ' This query is deferred. It is read in the loop below from the cached link table,
                 ' which still holds the source genre's movies after the DELETE. It must be read
                 ' before the table is cleared and refilled.
                 Dim numbers = From row As DataRow In MysqlDtGenreslinkmovie.Rows _
-                          Where row.Item("idGenre") = myText _
+                          Where row.Item("idGenre") = selectedNodeId _
                           Select idGenre = row.Item("idGenre"), idMovie = row.Item("idMovie")
                 trans = MysqlConn.BeginTransaction()
                 'Delete databaseitem in table genrelinkmovie
                 Dim cmd As New MySqlCommand("DELETE FROM genrelinkmovie WHERE idGenre = ?idGenre", MysqlConn, trans)
-                cmd.Parameters.AddWithValue("?idGenre", myText)
+                cmd.Parameters.AddWithValue("?idGenre", selectedNodeId)
                 cmd.ExecuteNonQuery()
                 'Insert database on table genrelinkmovie
                 command.Transaction = trans
@@ -304,9 +304,9 @@ Partial Public Class MenuStrip
                 Dim g As Integer = levelINT.IndexOf("|")
                 Dim selected_movie_id As String = levelINT.Substring(0, g)
                 intL = txt.IndexOf("|")
-                myText = txt.Substring(0, intL)
+                selectedNodeId = txt.Substring(0, intL)
                 Dim numbers = From row As DataRow In MysqlDtGenreslinkmovie.Rows _
-                            Where row.Item("idGenre") = mysender And row.Item("idMovie") = myText _
+                            Where row.Item("idGenre") = mysender And row.Item("idMovie") = selectedNodeId _
                             Select idMovie = row.Item("idMovie"), idGenre = row.Item("idGenre")
 
                 'add if unique
@@ -318,13 +318,13 @@ Partial Public Class MenuStrip
                     ' genre's id) is dropped, then the target link is added.
                     Dim cmd As New MySqlCommand("DELETE FROM genrelinkmovie WHERE idGenre = ?idGenre AND idMovie = ?idMovie", MysqlConn)
                     cmd.Parameters.AddWithValue("?idGenre", selected_movie_id)
-                    cmd.Parameters.AddWithValue("?idMovie", myText)
+                    cmd.Parameters.AddWithValue("?idMovie", selectedNodeId)
                     cmd.ExecuteNonQuery()
 
                     'insert on database
                     Dim cmd1 As New MySqlCommand("INSERT INTO genrelinkmovie (idGenre,idMovie) VALUES (?idGenre,?idMovie)", MysqlConn)
                     cmd1.Parameters.AddWithValue("?idGenre", mysender)
-                    cmd1.Parameters.AddWithValue("?idMovie", myText)
+                    cmd1.Parameters.AddWithValue("?idMovie", selectedNodeId)
                     cmd1.ExecuteNonQuery()
                 End If
                 'end: add if unique
@@ -342,7 +342,7 @@ Partial Public Class MenuStrip
                 MySqlDataAdapter11.Fill(MysqlDtGenreslinkmovie)
 
                 Dim Result = From row As DataRow In MysqlDtGenreslinkmovie.Rows _
-                              Where row.Item("idMovie") = myText _
+                              Where row.Item("idMovie") = selectedNodeId _
                               Select idMovie = row.Item("idMovie"), idGenre = row.Item("idGenre")
 
                 Dim movieresult = From row1 As DataRow In MysqlDtGenres.Rows _
@@ -355,7 +355,7 @@ Partial Public Class MenuStrip
 
                 Dim cmd2 As New MySqlCommand("UPDATE movie SET c14 = ?c14 WHERE idMovie = ?idMovie", MysqlConn)
                 cmd2.Parameters.AddWithValue("?c14", moviestring)
-                cmd2.Parameters.AddWithValue("?idMovie", myText)
+                cmd2.Parameters.AddWithValue("?idMovie", selectedNodeId)
                 cmd2.ExecuteNonQuery()
             End If
 
@@ -387,11 +387,11 @@ Partial Public Class MenuStrip
                 Dim levelMovie As String = TreeView1.SelectedNode.Parent.Text
                 MsgBox(levelMovie)
                 Dim intL As Integer = txt.IndexOf("|")
-                myText = txt.Substring(0, intL)
+                selectedNodeId = txt.Substring(0, intL)
                 Dim Result = From row2 As DataRow In MysqlDtMovies.Rows _
-                                                                     Where row2.Item("idMovie") = myText _
+                                                                     Where row2.Item("idMovie") = selectedNodeId _
                                                                      Select idMovie = row2.Item("idMovie"), genremovie = (row2.Item("c14"))
-                MsgBox(myText)
+                MsgBox(selectedNodeId)
                 trans = MysqlConn.BeginTransaction()
                 command.Transaction = trans
                 command.CommandText = "UPDATE movie SET c14 = ?c14 WHERE idMovie = ?idMovie"
@@ -441,8 +441,8 @@ Partial Public Class MenuStrip
                         End If
                         MsgBox("text6 = " & text6)
                         command.Parameters.AddWithValue("?c14", text6)
-                        command.Parameters.AddWithValue("?idMovie", myText)
-                        MsgBox(text6 & "==" & myText)
+                        command.Parameters.AddWithValue("?idMovie", selectedNodeId)
+                        MsgBox(text6 & "==" & selectedNodeId)
                         command.ExecuteNonQuery()
                         command.Parameters.Clear()
                         trans.Commit()
@@ -463,7 +463,7 @@ Partial Public Class MenuStrip
                 Dim intM As Integer = TreeView1.SelectedNode.Parent.Tag.IndexOf("|")
                 Dim myText3 As String = TreeView1.SelectedNode.Parent.Tag.Substring(0, intM)
                 command.Parameters.AddWithValue("?idGenre", myText3)
-                command.Parameters.AddWithValue("?idMovie", myText)
+                command.Parameters.AddWithValue("?idMovie", selectedNodeId)
                 command.ExecuteNonQuery()
                 command.Parameters.Clear()
 
@@ -474,7 +474,7 @@ Partial Public Class MenuStrip
                 ' movie already has it.
                 Dim cmd As New MySqlCommand("INSERT INTO genrelinkmovie (idGenre,idMovie) SELECT ?idGenre, ?idMovie FROM DUAL WHERE NOT EXISTS (SELECT * FROM genrelinkmovie WHERE idGenre = ?idGenre AND idMovie = ?idMovie)", MysqlConn)
                 cmd.Parameters.AddWithValue("?idGenre", mysender)
-                cmd.Parameters.AddWithValue("?idMovie", myText)
+                cmd.Parameters.AddWithValue("?idMovie", selectedNodeId)
                 cmd.ExecuteNonQuery()
 
             End If

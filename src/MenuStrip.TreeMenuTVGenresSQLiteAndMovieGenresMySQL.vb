@@ -43,18 +43,18 @@ Partial Public Class MenuStrip
             ' itself keeps its links: there is nothing to move.
             If mystring.Contains("|SET") AndAlso mystring.Substring(0, mystring.IndexOf("|")) <> idgenrerecup Then
                 Dim index = mystring.IndexOf("|")
-                myText = mystring.Substring(0, index)
+                selectedNodeId = mystring.Substring(0, index)
                 ' This query is deferred. It runs in the loop below, after the DELETE, but over
                 ' the in-memory table, which still holds the old links until it is refilled.
                 Dim myrow = (From row As DataRow In MysqlDtGenreslinktvshow.Rows
-                            Where row("idGenre").ToString = myText
+                            Where row("idGenre").ToString = selectedNodeId
                             Select New With {.idShow = row("idShow")})
 
                 SQLtransact = SQLconnect.BeginTransaction()
                 ' Every link to the source genre is removed at once, and the shows are re-linked
                 ' one by one below, in the same transaction.
                 SQLcommanddelete = New SQLiteCommand("DELETE FROM genrelinktvshow WHERE idGenre = @idGenre", SQLconnect, SQLtransact)
-                SQLcommanddelete.Parameters.AddWithValue("@idGenre", myText)
+                SQLcommanddelete.Parameters.AddWithValue("@idGenre", selectedNodeId)
                 SQLcommanddelete.ExecuteNonQuery()
 
                 SQLcommand.Transaction = SQLtransact
@@ -142,10 +142,10 @@ Partial Public Class MenuStrip
                 Dim levelvalue = mystringlevel.Substring(0, indexlevel)
 
                 Dim index = mystring.IndexOf("|")
-                myText = mystring.Substring(0, index)
+                selectedNodeId = mystring.Substring(0, index)
 
                 Dim myrow = (From row As DataRow In MysqlDtGenreslinktvshow.Rows
-                            Where row("idShow").ToString = myText AndAlso row("idGenre").ToString = idgenrerecup
+                            Where row("idShow").ToString = selectedNodeId AndAlso row("idGenre").ToString = idgenrerecup
                             Select New With {.idShow = row("idShow")})
 
                 ' If the show already has the target genre, nothing is changed and the handler
@@ -161,12 +161,12 @@ Partial Public Class MenuStrip
                 ' the target genre in place of its parent genre.
                 SQLcommanddelete = New SQLiteCommand("DELETE FROM genrelinktvshow WHERE idGenre = @idGenre AND idShow = @idShow", SQLconnect)
                 SQLcommanddelete.Parameters.AddWithValue("@idGenre", levelvalue)
-                SQLcommanddelete.Parameters.AddWithValue("@idShow", myText)
+                SQLcommanddelete.Parameters.AddWithValue("@idShow", selectedNodeId)
                 SQLcommanddelete.ExecuteNonQuery()
 
                 SQLcommandChangeGenre = New SQLiteCommand("INSERT INTO genrelinktvshow (idGenre,idShow) VALUES (@idGenre,@idShow)", SQLconnect)
                 SQLcommandChangeGenre.Parameters.AddWithValue("@idGenre", idgenrerecup)
-                SQLcommandChangeGenre.Parameters.AddWithValue("@idShow", myText)
+                SQLcommandChangeGenre.Parameters.AddWithValue("@idShow", selectedNodeId)
                 SQLcommandChangeGenre.ExecuteNonQuery()
 
                 ' The tables are refilled so the rebuilt c08 reflects the moved link.
@@ -176,7 +176,7 @@ Partial Public Class MenuStrip
                 myAdapter15.Fill(MysqlDtGenreslinktvshow)
 
                 Dim myrow2 = (From row1 As DataRow In MysqlDtGenreslinktvshow.Rows
-                              Where row1("idshow").ToString = myText
+                              Where row1("idshow").ToString = selectedNodeId
                               Select New With {.idGenre = row1("idgenre")})
 
                 Dim myrow3 = (From row1 As DataRow In MysqlDtGenres.Rows
@@ -192,7 +192,7 @@ Partial Public Class MenuStrip
 
                 SQLcommand = New SQLiteCommand("UPDATE tvshow SET c08 = @c08 WHERE idShow = @idShow", SQLconnect)
                 SQLcommand.Parameters.AddWithValue("@c08", resultstrg)
-                SQLcommand.Parameters.AddWithValue("@idShow", myText)
+                SQLcommand.Parameters.AddWithValue("@idShow", selectedNodeId)
                 SQLcommand.ExecuteNonQuery()
             End If
 
@@ -230,18 +230,18 @@ Partial Public Class MenuStrip
             ' A genre merged into itself keeps its links: there is nothing to move.
             If mystring.Contains("|SET") AndAlso mystring.Substring(0, mystring.IndexOf("|")) <> idgenrerecup Then
                 Dim index = mystring.IndexOf("|")
-                myText = mystring.Substring(0, index)
+                selectedNodeId = mystring.Substring(0, index)
                 ' This is deferred like the TV version. It is evaluated after the DELETE, against
                 ' the table that still holds the old links.
                 Dim myrow1 = (From row As DataRow In MysqlDtGenreslinkmovie.Rows
-                            Where row("idGenre").ToString = myText
+                            Where row("idGenre").ToString = selectedNodeId
                             Select New With {.idMovie = row("idMovie")})
 
                 trans = MysqlConn.BeginTransaction()
                 ' All links of the source genre are deleted, and the movies are re-linked to the
                 ' target below, all inside one transaction.
                 Dim MySqlCommandtmp As New MySqlCommand("DELETE FROM genrelinkmovie WHERE idGenre = ?idGenre", MysqlConn, trans)
-                MySqlCommandtmp.Parameters.AddWithValue("?idGenre", myText)
+                MySqlCommandtmp.Parameters.AddWithValue("?idGenre", selectedNodeId)
                 MySqlCommandtmp.ExecuteNonQuery()
 
                 command.Transaction = trans
@@ -321,11 +321,11 @@ Partial Public Class MenuStrip
                 Dim indexped = tagparent.IndexOf("|")
                 Dim idparent = tagparent.Substring(0, indexped)
                 Dim index = mystring.IndexOf("|")
-                myText = mystring.Substring(0, index)
+                selectedNodeId = mystring.Substring(0, index)
 
 
                 Dim myrow9 = (From row As DataRow In MysqlDtGenreslinkmovie.Rows
-                              Where row("idMovie").ToString = myText AndAlso row("idGenre").ToString = idgenrerecup
+                              Where row("idMovie").ToString = selectedNodeId AndAlso row("idGenre").ToString = idgenrerecup
                               Select New With {.idMovie = row("idMovie")})
                 ' A movie already linked to the target genre is left unchanged and a message is
                 ' shown.
@@ -336,12 +336,12 @@ Partial Public Class MenuStrip
                 Else
                     Dim MySqlCommand5a As New MySqlCommand("DELETE FROM genrelinkmovie WHERE idGenre = ?idGenre AND idMovie = ?idMovie", MysqlConn)
                     MySqlCommand5a.Parameters.AddWithValue("?idGenre", idparent)
-                    MySqlCommand5a.Parameters.AddWithValue("?idMovie", myText)
+                    MySqlCommand5a.Parameters.AddWithValue("?idMovie", selectedNodeId)
                     MySqlCommand5a.ExecuteNonQuery()
 
                     Dim MySqlCommand6 As New MySqlCommand("INSERT INTO genrelinkmovie (idGenre,idMovie) VALUES (?idGenre,?idMovie)", MysqlConn)
                     MySqlCommand6.Parameters.AddWithValue("?idGenre", idgenrerecup)
-                    MySqlCommand6.Parameters.AddWithValue("?idMovie", myText)
+                    MySqlCommand6.Parameters.AddWithValue("?idMovie", selectedNodeId)
                     MySqlCommand6.ExecuteNonQuery()
 
                     MysqlDtGenres.Rows.Clear()
@@ -350,7 +350,7 @@ Partial Public Class MenuStrip
                     MySqlDataAdapter11.Fill(MysqlDtGenreslinkmovie)
 
                     Dim myrow2 = (From row As DataRow In MysqlDtGenreslinkmovie.Rows
-                              Where row("idMovie").ToString = myText
+                              Where row("idMovie").ToString = selectedNodeId
                               Select New With {.idGenre = row("idgenre")})
 
                     Dim myrow3 = (From row As DataRow In MysqlDtGenres.Rows
@@ -368,7 +368,7 @@ Partial Public Class MenuStrip
                     ' this movie only.
                     Dim MySqlCommand10a As New MySqlCommand("UPDATE movie SET c14 = ?c14 WHERE idMovie = ?idMovie", MysqlConn)
                     MySqlCommand10a.Parameters.AddWithValue("?c14", resultstrg)
-                    MySqlCommand10a.Parameters.AddWithValue("?idMovie", myText)
+                    MySqlCommand10a.Parameters.AddWithValue("?idMovie", selectedNodeId)
                     MySqlCommand10a.ExecuteNonQuery()
                 End If
             End If
