@@ -71,17 +71,17 @@ Partial Public Class MenuStrip
         SQLconnect.Open()
 
         ' The menu item's Tag holds the destination set id and its Text the set name.
-        Dim selectedText As [String] = sender.tag.ToString()
-        Dim name As [String] = sender.text.ToString()
+        Dim targetSetId As [String] = sender.tag.ToString()
+        Dim targetSetName As [String] = sender.text.ToString()
         Dim cmd As New SQLiteCommand
 
         If Me.TreeView1.SelectedNode IsNot Nothing Then
 
-            Dim MYstring As [String] = TreeView1.SelectedNode.Tag
-            Dim MYstring_text As [String] = TreeView1.SelectedNode.Text
+            Dim nodeTag As [String] = TreeView1.SelectedNode.Tag
+            Dim nodeText As [String] = TreeView1.SelectedNode.Text
             Dim MyarrayList As New ArrayList
 
-            If MYstring.Contains("|SET") Then
+            If nodeTag.Contains("|SET") Then
 
                 ' A set node with no child movies has nothing to move.
                 If TreeView1.SelectedNode.Nodes.Count = 0 Then
@@ -93,12 +93,12 @@ Partial Public Class MenuStrip
 
                 ' Node tags hold the id before the first "|" and a kind marker after it, e.g.
                 ' "12|SET" gives "12".
-                Dim k As Integer = MYstring.IndexOf("|")
-                selectedNodeId = MYstring.Substring(0, k)
+                Dim k As Integer = nodeTag.IndexOf("|")
+                selectedNodeId = nodeTag.Substring(0, k)
 
                 ' Moving a set into itself would repoint its movies to the same id and then delete
                 ' that set, leaving them pointing at a removed row.
-                If selectedNodeId = selectedText Then
+                If selectedNodeId = targetSetId Then
                     MsgBox("Really@ No Way!")
                     SQLconnect.Close()
                     ResumeDrawing(Me)
@@ -136,7 +136,7 @@ Partial Public Class MenuStrip
                 ' and refilled further down.
                 For Each item In query
                     cmd.Parameters _
-                        .AddWithValue("@idSet", selectedText)
+                        .AddWithValue("@idSet", targetSetId)
                     cmd.Parameters _
                         .AddWithValue("@idMovie", item)
                     cmd.ExecuteNonQuery()
@@ -170,21 +170,21 @@ Partial Public Class MenuStrip
             End If
 
 
-            If MYstring.Contains("|ITEMS") Then
+            If nodeTag.Contains("|ITEMS") Then
 
 
                 ' A movie node's parent is its set node, whose tag gives the movie's current set
                 ' id.
                 Dim parentText As [String] = TreeView1.SelectedNode.Parent.Text
-                Dim parentMYstring As [String] = TreeView1.SelectedNode.Parent.Tag
-                Dim n = parentMYstring.IndexOf("|")
-                Dim parentSelectedtext As [String] = parentMYstring.Substring(0, n)
+                Dim parentTag As [String] = TreeView1.SelectedNode.Parent.Tag
+                Dim n = parentTag.IndexOf("|")
+                Dim parentSetId As [String] = parentTag.Substring(0, n)
 
-                Dim k As Integer = MYstring.IndexOf("|")
-                selectedNodeId = MYstring.Substring(0, k)
+                Dim k As Integer = nodeTag.IndexOf("|")
+                selectedNodeId = nodeTag.Substring(0, k)
 
                 ' Rejects moving a movie into the set it is already in.
-                If parentSelectedtext = selectedText Then
+                If parentSetId = targetSetId Then
                     MsgBox("Really@ No Way!")
                     SQLconnect.Close()
                     ResumeDrawing(Me)
@@ -193,7 +193,7 @@ Partial Public Class MenuStrip
 
                 Dim cmd2 As New SQLiteCommand("UPDATE movie SET idSet = @idSet " & _
                                         "WHERE idMovie = @idMovie", SQLconnect)
-                cmd2.Parameters.AddWithValue("@idSet", selectedText)
+                cmd2.Parameters.AddWithValue("@idSet", targetSetId)
                 cmd2.Parameters.AddWithValue("@idMovie", selectedNodeId)
                 cmd2.ExecuteNonQuery()
 
@@ -226,16 +226,16 @@ Partial Public Class MenuStrip
 
         SuspendDrawing(Me)
 
-        Dim id As [String] = sender.tag.ToString()
-        Dim name As [String] = sender.text.ToString()
+        Dim targetSetId As [String] = sender.tag.ToString()
+        Dim targetSetName As [String] = sender.text.ToString()
 
         If Me.TreeView1.SelectedNode IsNot Nothing Then
 
-            Dim MYstring As [String] = TreeView1.SelectedNode.Tag
-            Dim MYstring_text As [String] = TreeView1.SelectedNode.Text
+            Dim nodeTag As [String] = TreeView1.SelectedNode.Tag
+            Dim nodeText As [String] = TreeView1.SelectedNode.Text
             Dim MyarrayList As New ArrayList
 
-            If MYstring.Contains("|SET") Then
+            If nodeTag.Contains("|SET") Then
 
                 If TreeView1.SelectedNode.Nodes.Count = 0 Then
                     MsgBox("Nothing to move")
@@ -243,10 +243,10 @@ Partial Public Class MenuStrip
                     Exit Sub
                 End If
 
-                Dim k As Integer = MYstring.IndexOf("|")
-                selectedNodeId = MYstring.Substring(0, k)
+                Dim k As Integer = nodeTag.IndexOf("|")
+                selectedNodeId = nodeTag.Substring(0, k)
 
-                If selectedNodeId = id Then
+                If selectedNodeId = targetSetId Then
                     MsgBox("Really? No Way!")
                     ResumeDrawing(Me)
                     Exit Sub
@@ -277,7 +277,7 @@ Partial Public Class MenuStrip
 
                 For Each item In query
                     command.Parameters _
-                        .AddWithValue("?idSet", id)
+                        .AddWithValue("?idSet", targetSetId)
                     command.Parameters _
                         .AddWithValue("?idMovie", item)
                     command.ExecuteNonQuery()
@@ -307,19 +307,19 @@ Partial Public Class MenuStrip
             End If
 
 
-            If MYstring.Contains("|ITEMS") Then
+            If nodeTag.Contains("|ITEMS") Then
 
 
                 Dim parentText As [String] = TreeView1.SelectedNode.Parent.Text
-                Dim parentMYstring As [String] = TreeView1.SelectedNode.Parent.Tag
-                Dim n = parentMYstring.IndexOf("|")
-                Dim parentSelectedtext As [String] = parentMYstring.Substring(0, n)
+                Dim parentTag As [String] = TreeView1.SelectedNode.Parent.Tag
+                Dim n = parentTag.IndexOf("|")
+                Dim parentSetId As [String] = parentTag.Substring(0, n)
 
-                Dim k As Integer = MYstring.IndexOf("|")
-                selectedNodeId = MYstring.Substring(0, k)
+                Dim k As Integer = nodeTag.IndexOf("|")
+                selectedNodeId = nodeTag.Substring(0, k)
 
 
-                If parentSelectedtext = id Then
+                If parentSetId = targetSetId Then
                     MsgBox("Really? No Way!")
                     ResumeDrawing(Me)
                     Exit Sub
@@ -327,7 +327,7 @@ Partial Public Class MenuStrip
 
                 Dim cmd2 As New MySqlCommand("UPDATE movie SET idSet = ?idSet " & _
                                         "WHERE idMovie = ?idMovie", MysqlConn)
-                cmd2.Parameters.AddWithValue("?idSet", id)
+                cmd2.Parameters.AddWithValue("?idSet", targetSetId)
                 cmd2.Parameters.AddWithValue("?idMovie", selectedNodeId)
                 cmd2.ExecuteNonQuery()
 
@@ -357,8 +357,8 @@ Partial Public Class MenuStrip
 
         SuspendDrawing(Me)
 
-        Dim name As [String] = sender.tag.ToString()
-        Dim name1 As [String] = sender.text.ToString()
+        Dim targetGenreId As [String] = sender.tag.ToString()
+        Dim targetGenreName As [String] = sender.text.ToString()
         Dim cmd As New SQLiteCommand
 
         If SQLconnect.State <> ConnectionState.Closed Then
@@ -369,16 +369,16 @@ Partial Public Class MenuStrip
 
         If Me.TreeView1.SelectedNode IsNot Nothing Then
 
-            Dim MYstring As [String] = TreeView1.SelectedNode.Tag
-            Dim MYstring_text As [String] = TreeView1.SelectedNode.Text
-            Dim MyarrayList As New ArrayList
+            Dim nodeTag As [String] = TreeView1.SelectedNode.Tag
+            Dim nodeText As [String] = TreeView1.SelectedNode.Text
+            Dim movedMovieIds As New ArrayList
 
             ' A genre merged into itself keeps its links: there is nothing to move.
-            If MYstring.Contains("|SET") AndAlso MYstring.Substring(0, MYstring.IndexOf("|")) <> name Then
-                Dim k As Integer = MYstring.IndexOf("|")
-                selectedNodeId = MYstring.Substring(0, k)
+            If nodeTag.Contains("|SET") AndAlso nodeTag.Substring(0, nodeTag.IndexOf("|")) <> targetGenreId Then
+                Dim k As Integer = nodeTag.IndexOf("|")
+                selectedNodeId = nodeTag.Substring(0, k)
 
-                Dim genres = From row As DataRow In MysqlDtGenreslinkmovie.Rows
+                Dim sourceLinks = From row As DataRow In MysqlDtGenreslinkmovie.Rows
                              Where row.Item(0) = selectedNodeId
                              Select idGenre = row.Item(0), idMovie = row.Item(1)
 
@@ -396,18 +396,18 @@ Partial Public Class MenuStrip
                 cmd2.CommandText = "INSERT INTO genrelinkmovie (idGenre,idMovie) VALUES (@idGenre,@idMovie)"
                 cmd2.Connection = SQLconnect
 
-                ' The genres query is deferred and reads the in-memory link table, which still
+                ' The sourceLinks query is deferred and reads the in-memory link table, which still
                 ' holds the source genre's rows removed by the DELETE above until the refill
                 ' below; enumerating it after that refill would find nothing to move.
-                For Each item In genres
+                For Each item In sourceLinks
                     ' A movie already linked to the destination genre gets no duplicate link, but
                     ' its c14 is rebuilt too.
                     Dim existing = (From row As DataRow In MysqlDtGenreslinkmovie.Rows
-                                    Where row.Item(0) = name AndAlso row.Item(1) = item.idMovie).Count
-                    MyarrayList.Add(item.idMovie)
+                                    Where row.Item(0) = targetGenreId AndAlso row.Item(1) = item.idMovie).Count
+                    movedMovieIds.Add(item.idMovie)
                     If existing = 0 Then
                         cmd2.Parameters _
-                           .AddWithValue("@idGenre", name)
+                           .AddWithValue("@idGenre", targetGenreId)
                         cmd2.Parameters _
                            .AddWithValue("@idMovie", item.idMovie)
                         cmd2.ExecuteNonQuery()
@@ -436,29 +436,29 @@ Partial Public Class MenuStrip
                 cmd2.CommandText = "UPDATE movie SET c14 = @c14 WHERE idMovie = @idMovie"
                 cmd2.Connection = SQLconnect
 
-                For Each item In MyarrayList
+                For Each item In movedMovieIds
 
-                    Dim query = From row1 As DataRow In MysqlDtGenreslinkmovie.Rows
+                    Dim linkedGenreIds = From row1 As DataRow In MysqlDtGenreslinkmovie.Rows
                                Where row1.Item(1) = CStr(item)
                                Select row1.Item(0)
 
-                    Dim list3 = From row2 As DataRow In MysqlDtGenres.Rows
+                    Dim allGenres = From row2 As DataRow In MysqlDtGenres.Rows
                                 Select id = row2.Item(0),
                                         Genre = row2.Item(1)
 
-                    Dim list1 = From l1 In query
-                                Join l2 In list3
+                    Dim genreNames = From l1 In linkedGenreIds
+                                Join l2 In allGenres
                                 On l1 Equals l2.id
                                 Select l2.Genre
 
-                    Dim exportstr_genre As String
+                    Dim genreText As String
 
                     ' Genre names follow the link table's order and are joined with " / ", e.g.
                     ' links to "Action" and "Drama" give "Action / Drama"; a movie with no links
                     ' gets "".
-                    exportstr_genre = String.Join(" / ", list1)
+                    genreText = String.Join(" / ", genreNames)
 
-                    cmd2.Parameters.AddWithValue("@c14", exportstr_genre)
+                    cmd2.Parameters.AddWithValue("@c14", genreText)
                     cmd2.Parameters.AddWithValue("@idMovie", item)
                     cmd2.ExecuteNonQuery()
                     cmd2.Parameters.Clear()
@@ -470,24 +470,24 @@ Partial Public Class MenuStrip
 
             End If
 
-            If MYstring.Contains("|ITEMS") Then
+            If nodeTag.Contains("|ITEMS") Then
 
 
                 Dim parentText As [String] = TreeView1.SelectedNode.Parent.Text
-                Dim parentMYstring As [String] = TreeView1.SelectedNode.Parent.Tag
-                Dim n = parentMYstring.IndexOf("|")
-                Dim parentSelectedtext As [String] = parentMYstring.Substring(0, n)
+                Dim parentTag As [String] = TreeView1.SelectedNode.Parent.Tag
+                Dim n = parentTag.IndexOf("|")
+                Dim parentGenreId As [String] = parentTag.Substring(0, n)
 
-                Dim k As Integer = MYstring.IndexOf("|")
-                selectedNodeId = MYstring.Substring(0, k)
+                Dim k As Integer = nodeTag.IndexOf("|")
+                selectedNodeId = nodeTag.Substring(0, k)
 
-                Dim myList = From row As DataRow In MysqlDtGenreslinkmovie.Rows
-                             Where row.Item(0) = name AndAlso row.Item(1) = selectedNodeId
+                Dim existingLinks = From row As DataRow In MysqlDtGenreslinkmovie.Rows
+                             Where row.Item(0) = targetGenreId AndAlso row.Item(1) = selectedNodeId
 
                 ' When the destination is the movie's current genre this link exists too, so the
                 ' same check also stops a move into the same genre.
-                If myList.Count = 1 Then
-                    MsgBox("This genre for movie " & " """ & MYstring_text & """" & " already exist")
+                If existingLinks.Count = 1 Then
+                    MsgBox("This genre for movie " & " """ & nodeText & """" & " already exist")
                     SQLconnect.Close()
                     ResumeDrawing(Me)
                     Exit Sub
@@ -497,12 +497,12 @@ Partial Public Class MenuStrip
                 ' The old link is removed and the new one inserted as separate statements with no
                 ' transaction.
                 Dim cmd2 As New SQLiteCommand("DELETE FROM genrelinkmovie WHERE idGenre = @idGenre AND idMovie = @idMovie", SQLconnect)
-                cmd2.Parameters.AddWithValue("@idGenre", parentSelectedtext)
+                cmd2.Parameters.AddWithValue("@idGenre", parentGenreId)
                 cmd2.Parameters.AddWithValue("@idMovie", selectedNodeId)
                 cmd2.ExecuteNonQuery()
 
                 Dim cmd1 As New SQLiteCommand("INSERT INTO genrelinkmovie (idGenre,idMovie) VALUES (@idGenre,@idMovie)", SQLconnect)
-                cmd1.Parameters.AddWithValue("@idGenre", name)
+                cmd1.Parameters.AddWithValue("@idGenre", targetGenreId)
                 cmd1.Parameters.AddWithValue("@idMovie", selectedNodeId)
                 cmd1.ExecuteNonQuery()
 
@@ -514,25 +514,25 @@ Partial Public Class MenuStrip
                 myAdapter10.Fill(MysqlDtGenres)
                 myAdapter11.Fill(MysqlDtGenreslinkmovie)
 
-                Dim query = From row1 As DataRow In MysqlDtGenreslinkmovie.Rows
+                Dim linkedGenreIds = From row1 As DataRow In MysqlDtGenreslinkmovie.Rows
                            Where row1.Item(1) = CStr(selectedNodeId)
                            Select row1.Item(0)
 
-                Dim list3 = From row2 As DataRow In MysqlDtGenres.Rows
+                Dim allGenres = From row2 As DataRow In MysqlDtGenres.Rows
                             Select id = row2.Item(0),
                                     Genre = row2.Item(1)
 
-                Dim list1 = From l1 In query
-                            Join l2 In list3
+                Dim genreNames = From l1 In linkedGenreIds
+                            Join l2 In allGenres
                             On l1 Equals l2.id
                             Select l2.Genre
 
-                Dim exportstr_genre As String
+                Dim genreText As String
 
-                exportstr_genre = String.Join(" / ", list1)
+                genreText = String.Join(" / ", genreNames)
 
                 Dim cmd3 As New SQLiteCommand("UPDATE movie SET c14 = @c14 WHERE idMovie = @idMovie", SQLconnect)
-                cmd3.Parameters.AddWithValue("@c14", exportstr_genre)
+                cmd3.Parameters.AddWithValue("@c14", genreText)
                 cmd3.Parameters.AddWithValue("@idMovie", selectedNodeId)
                 cmd3.ExecuteNonQuery()
 
