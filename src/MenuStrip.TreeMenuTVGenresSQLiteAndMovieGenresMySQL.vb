@@ -18,14 +18,14 @@ Partial Public Class MenuStrip
         SuspendDrawing(Me)
 
 
-        Dim idgenrerecup As String = sender.tag.ToString
+        Dim targetGenreId As String = sender.tag.ToString
 
         Dim SQLcommanddelete As SQLiteCommand
         Dim SQLtransact As SQLiteTransaction
 
         Dim SQLcommandChangeGenre As SQLiteCommand
         Dim SQLtransactUPDATE As SQLiteTransaction
-        Dim LEVEL As String = sender.text.ToString
+        Dim targetGenreName As String = sender.text.ToString
         Dim SQLcommand As New SQLiteCommand
 
         ' The connection is closed and reopened so this handler always starts with it open,
@@ -35,18 +35,18 @@ Partial Public Class MenuStrip
         End If
         SQLconnect.Open()
         If TreeView1.SelectedNode IsNot Nothing Then
-            Dim mystring As String = TreeView1.SelectedNode.Tag
-            Dim myGenrename As String
-            myGenrename = TreeView1.SelectedNode.Text
-            Dim Myarray As New ArrayList
+            Dim nodeTag As String = TreeView1.SelectedNode.Tag
+            Dim nodeText As String
+            nodeText = TreeView1.SelectedNode.Text
+            Dim movedShowIds As New ArrayList
             ' Tags carry an id before the first "|", so "12|SET" gives "12". A genre merged into
             ' itself keeps its links: there is nothing to move.
-            If mystring.Contains("|SET") AndAlso mystring.Substring(0, mystring.IndexOf("|")) <> idgenrerecup Then
-                Dim index = mystring.IndexOf("|")
-                selectedNodeId = mystring.Substring(0, index)
+            If nodeTag.Contains("|SET") AndAlso nodeTag.Substring(0, nodeTag.IndexOf("|")) <> targetGenreId Then
+                Dim index = nodeTag.IndexOf("|")
+                selectedNodeId = nodeTag.Substring(0, index)
                 ' This query is deferred. It runs in the loop below, after the DELETE, but over
                 ' the in-memory table, which still holds the old links until it is refilled.
-                Dim myrow = (From row As DataRow In MysqlDtGenreslinktvshow.Rows
+                Dim sourceLinks = (From row As DataRow In MysqlDtGenreslinktvshow.Rows
                             Where row("idGenre").ToString = selectedNodeId
                             Select New With {.idShow = row("idShow")})
 
@@ -60,21 +60,21 @@ Partial Public Class MenuStrip
                 SQLcommand.Transaction = SQLtransact
                 SQLcommand.CommandText = "INSERT INTO genrelinktvshow (idGenre,idShow) VALUES (@idGenre,@idShow)"
                 SQLcommand.Connection = SQLconnect
-                For Each row1 In myrow
-                    Dim mynumberShow As String = row1.idShow
+                For Each sourceLink In sourceLinks
+                    Dim showId As String = sourceLink.idShow
 
                     ' A show already linked to the target genre gets no duplicate link row.
-                    Dim mynewloopshow = (From row2 As DataRow In MysqlDtGenreslinktvshow.Rows
-                        Where row2("idGenre").ToString = idgenrerecup AndAlso row2("idShow").ToString = mynumberShow
+                    Dim existingLinks = (From row2 As DataRow In MysqlDtGenreslinktvshow.Rows
+                        Where row2("idGenre").ToString = targetGenreId AndAlso row2("idShow").ToString = showId
                         Select New With {.idShow = row2("idShow")})
 
-                    Myarray.Add(row1.idShow)
-                    If mynewloopshow.Count = 0 Then
+                    movedShowIds.Add(sourceLink.idShow)
+                    If existingLinks.Count = 0 Then
 
                         ' AddWithValue appends rather than replaces, so the parameters are cleared
                         ' after each row and the same names can be added again.
-                        SQLcommand.Parameters.AddWithValue("@idGenre", idgenrerecup)
-                        SQLcommand.Parameters.AddWithValue("@idShow", row1.idShow)
+                        SQLcommand.Parameters.AddWithValue("@idGenre", targetGenreId)
+                        SQLcommand.Parameters.AddWithValue("@idShow", sourceLink.idShow)
                         SQLcommand.ExecuteNonQuery()
                         'on nettoie
                         SQLcommand.Parameters.Clear()
@@ -97,29 +97,29 @@ Partial Public Class MenuStrip
                 SQLcommand.CommandText = "UPDATE tvshow SET c08 = @c08 WHERE idShow = @idShow"
                 SQLcommand.Connection = SQLconnect
 
-                For Each row In Myarray
-                    Dim mynumbershow = row.ToString
+                For Each movedShowId In movedShowIds
+                    Dim showId = movedShowId.ToString
 
-                    Dim myrow2 = (From row1 As DataRow In MysqlDtGenreslinktvshow.Rows
-                                  Where row1("idShow").ToString = mynumbershow
+                    Dim showLinks = (From row1 As DataRow In MysqlDtGenreslinktvshow.Rows
+                                  Where row1("idShow").ToString = showId
                                   Select New With {.idGenre = row1("idgenre")})
 
-                    Dim myrow3 = (From row1 As DataRow In MysqlDtGenres.Rows
+                    Dim allGenres = (From row1 As DataRow In MysqlDtGenres.Rows
                                   Select New With {.idgenre = row1("idGenre"), .strGenre = row1("strGenre")})
 
                     ' The show's links are joined to genre names, and the text is those names
                     ' joined with " / ". For example, genres Drama and Crime give "Drama / Crime".
                     ' A show with no link gets an empty string.
-                    Dim mynewrow = (From myrow11 In myrow2
-                         Join myrow12 In myrow3 On
-                         myrow11.idGenre Equals myrow12.idgenre
-                         Select myrow12.strGenre)
+                    Dim genreNames = (From showLink In showLinks
+                         Join genreRow In allGenres On
+                         showLink.idGenre Equals genreRow.idgenre
+                         Select genreRow.strGenre)
 
-                    Dim resultstrg As String
-                    resultstrg = String.Join(" / ", mynewrow)
+                    Dim genreText As String
+                    genreText = String.Join(" / ", genreNames)
 
-                    SQLcommand.Parameters.AddWithValue("@c08", resultstrg)
-                    SQLcommand.Parameters.AddWithValue("@idShow", mynumbershow)
+                    SQLcommand.Parameters.AddWithValue("@c08", genreText)
+                    SQLcommand.Parameters.AddWithValue("@idShow", showId)
 
                     SQLcommand.ExecuteNonQuery()
 
@@ -132,26 +132,26 @@ Partial Public Class MenuStrip
             End If
 
 
-            If mystring.Contains("|ITEMS") Then
+            If nodeTag.Contains("|ITEMS") Then
                 ' The parent node is the genre the show is listed under, and its tag gives the
                 ' genre the link is removed from.
                 Dim parentnode As String = TreeView1.SelectedNode.Parent.Text
-                Dim mystringlevel As String = TreeView1.SelectedNode.Parent.Tag
+                Dim parentTag As String = TreeView1.SelectedNode.Parent.Tag
 
-                Dim indexlevel = mystringlevel.IndexOf("|")
-                Dim levelvalue = mystringlevel.Substring(0, indexlevel)
+                Dim parentIndex = parentTag.IndexOf("|")
+                Dim parentGenreId = parentTag.Substring(0, parentIndex)
 
-                Dim index = mystring.IndexOf("|")
-                selectedNodeId = mystring.Substring(0, index)
+                Dim index = nodeTag.IndexOf("|")
+                selectedNodeId = nodeTag.Substring(0, index)
 
-                Dim myrow = (From row As DataRow In MysqlDtGenreslinktvshow.Rows
-                            Where row("idShow").ToString = selectedNodeId AndAlso row("idGenre").ToString = idgenrerecup
+                Dim existingLinks = (From row As DataRow In MysqlDtGenreslinktvshow.Rows
+                            Where row("idShow").ToString = selectedNodeId AndAlso row("idGenre").ToString = targetGenreId
                             Select New With {.idShow = row("idShow")})
 
                 ' If the show already has the target genre, nothing is changed and the handler
                 ' stops here.
-                If myrow.Count = 1 Then
-                    MsgBox("This genre for TV Series  """ & myGenrename & """ already exist")
+                If existingLinks.Count = 1 Then
+                    MsgBox("This genre for TV Series  """ & nodeText & """ already exist")
                     SQLconnect.Close()
                     ResumeDrawing(Me)
                     Return
@@ -160,12 +160,12 @@ Partial Public Class MenuStrip
                 ' The old link is deleted before the new one is inserted, so the show ends with
                 ' the target genre in place of its parent genre.
                 SQLcommanddelete = New SQLiteCommand("DELETE FROM genrelinktvshow WHERE idGenre = @idGenre AND idShow = @idShow", SQLconnect)
-                SQLcommanddelete.Parameters.AddWithValue("@idGenre", levelvalue)
+                SQLcommanddelete.Parameters.AddWithValue("@idGenre", parentGenreId)
                 SQLcommanddelete.Parameters.AddWithValue("@idShow", selectedNodeId)
                 SQLcommanddelete.ExecuteNonQuery()
 
                 SQLcommandChangeGenre = New SQLiteCommand("INSERT INTO genrelinktvshow (idGenre,idShow) VALUES (@idGenre,@idShow)", SQLconnect)
-                SQLcommandChangeGenre.Parameters.AddWithValue("@idGenre", idgenrerecup)
+                SQLcommandChangeGenre.Parameters.AddWithValue("@idGenre", targetGenreId)
                 SQLcommandChangeGenre.Parameters.AddWithValue("@idShow", selectedNodeId)
                 SQLcommandChangeGenre.ExecuteNonQuery()
 
@@ -175,23 +175,23 @@ Partial Public Class MenuStrip
                 myAdapter10.Fill(MysqlDtGenres)
                 myAdapter15.Fill(MysqlDtGenreslinktvshow)
 
-                Dim myrow2 = (From row1 As DataRow In MysqlDtGenreslinktvshow.Rows
+                Dim showLinks = (From row1 As DataRow In MysqlDtGenreslinktvshow.Rows
                               Where row1("idshow").ToString = selectedNodeId
                               Select New With {.idGenre = row1("idgenre")})
 
-                Dim myrow3 = (From row1 As DataRow In MysqlDtGenres.Rows
+                Dim allGenres = (From row1 As DataRow In MysqlDtGenres.Rows
                               Select New With {.idgenre = row1("idGenre"), .strGenre = row1("strGenre")})
 
-                Dim mynewrow = (From myrow11 In myrow2
-                     Join myrow12 In myrow3 On
-                     myrow11.idGenre Equals myrow12.idgenre
-                     Select myrow12.strGenre)
+                Dim genreNames = (From showLink In showLinks
+                     Join genreRow In allGenres On
+                     showLink.idGenre Equals genreRow.idgenre
+                     Select genreRow.strGenre)
 
-                Dim resultstrg As String
-                resultstrg = String.Join(" / ", mynewrow)
+                Dim genreText As String
+                genreText = String.Join(" / ", genreNames)
 
                 SQLcommand = New SQLiteCommand("UPDATE tvshow SET c08 = @c08 WHERE idShow = @idShow", SQLconnect)
-                SQLcommand.Parameters.AddWithValue("@c08", resultstrg)
+                SQLcommand.Parameters.AddWithValue("@c08", genreText)
                 SQLcommand.Parameters.AddWithValue("@idShow", selectedNodeId)
                 SQLcommand.ExecuteNonQuery()
             End If
@@ -218,52 +218,52 @@ Partial Public Class MenuStrip
         ' in genrelinkmovie and the genre text in movie.c14.
         SuspendDrawing(Me)
         Dim myrow As String
-        Dim idgenrerecup As String = sender.tag.ToString
+        Dim targetGenreId As String = sender.tag.ToString
 
-        Dim LEVEL As String = sender.text.ToString
+        Dim targetGenreName As String = sender.text.ToString
         If TreeView1.SelectedNode IsNot Nothing Then
 
-            Dim mystring As String = TreeView1.SelectedNode.Tag
-            Dim myGenrename As String
-            myGenrename = TreeView1.SelectedNode.Text
-            Dim Myarray As New ArrayList
+            Dim nodeTag As String = TreeView1.SelectedNode.Tag
+            Dim nodeText As String
+            nodeText = TreeView1.SelectedNode.Text
+            Dim movedMovieIds As New ArrayList
             ' A genre merged into itself keeps its links: there is nothing to move.
-            If mystring.Contains("|SET") AndAlso mystring.Substring(0, mystring.IndexOf("|")) <> idgenrerecup Then
-                Dim index = mystring.IndexOf("|")
-                selectedNodeId = mystring.Substring(0, index)
+            If nodeTag.Contains("|SET") AndAlso nodeTag.Substring(0, nodeTag.IndexOf("|")) <> targetGenreId Then
+                Dim index = nodeTag.IndexOf("|")
+                selectedNodeId = nodeTag.Substring(0, index)
                 ' This is deferred like the TV version. It is evaluated after the DELETE, against
                 ' the table that still holds the old links.
-                Dim myrow1 = (From row As DataRow In MysqlDtGenreslinkmovie.Rows
+                Dim sourceLinks = (From row As DataRow In MysqlDtGenreslinkmovie.Rows
                             Where row("idGenre").ToString = selectedNodeId
                             Select New With {.idMovie = row("idMovie")})
 
                 trans = MysqlConn.BeginTransaction()
                 ' All links of the source genre are deleted, and the movies are re-linked to the
                 ' target below, all inside one transaction.
-                Dim MySqlCommandtmp As New MySqlCommand("DELETE FROM genrelinkmovie WHERE idGenre = ?idGenre", MysqlConn, trans)
-                MySqlCommandtmp.Parameters.AddWithValue("?idGenre", selectedNodeId)
-                MySqlCommandtmp.ExecuteNonQuery()
+                Dim deleteLinksCommand As New MySqlCommand("DELETE FROM genrelinkmovie WHERE idGenre = ?idGenre", MysqlConn, trans)
+                deleteLinksCommand.Parameters.AddWithValue("?idGenre", selectedNodeId)
+                deleteLinksCommand.ExecuteNonQuery()
 
                 command.Transaction = trans
                 command.CommandText = "INSERT INTO genrelinkmovie (idGenre,idMovie) VALUES (?idGenre,?idMovie)"
                 command.Connection = MysqlConn
-                For Each rowkeep In myrow1
-                    Dim mynumbermovie As String = rowkeep.idMovie
+                For Each sourceLink In sourceLinks
+                    Dim movieId As String = sourceLink.idMovie
 
                     ' Movies that already carry the target genre are skipped, which avoids
                     ' duplicate links.
-                    Dim mynewloopmovie = (From row As DataRow In MysqlDtGenreslinkmovie.Rows
-                        Where row("idGenre").ToString = idgenrerecup AndAlso row("idMovie").ToString = mynumbermovie
+                    Dim existingLinks = (From row As DataRow In MysqlDtGenreslinkmovie.Rows
+                        Where row("idGenre").ToString = targetGenreId AndAlso row("idMovie").ToString = movieId
                         Select New With {.idMovie = row("idMovie")})
 
 
-                    Myarray.Add(rowkeep.idMovie)
-                    If mynewloopmovie.Count = 0 Then
+                    movedMovieIds.Add(sourceLink.idMovie)
+                    If existingLinks.Count = 0 Then
 
                         ' MySQL Connector/NET takes "?name" parameters. They are cleared after
                         ' each row because AddWithValue adds rather than replaces.
-                        command.Parameters.AddWithValue("?idGenre", idgenrerecup)
-                        command.Parameters.AddWithValue("?idMovie", rowkeep.idMovie)
+                        command.Parameters.AddWithValue("?idGenre", targetGenreId)
+                        command.Parameters.AddWithValue("?idMovie", sourceLink.idMovie)
                         command.ExecuteNonQuery()
                         'on nettoie
                         command.Parameters.Clear()
@@ -283,26 +283,26 @@ Partial Public Class MenuStrip
                 command.Transaction = trans
                 command.CommandText = "UPDATE movie SET c14 = ?c14 WHERE idMovie = ?idMovie"
                 command.Connection = MysqlConn
-                For Each rowc14 In Myarray
-                    Dim mynumbermovie = rowc14.ToString
+                For Each movedMovieId In movedMovieIds
+                    Dim movieId = movedMovieId.ToString
 
-                    Dim myrow2 = (From row As DataRow In MysqlDtGenreslinkmovie.Rows
-                                  Where row("idMovie").ToString = mynumbermovie
+                    Dim movieLinks = (From row As DataRow In MysqlDtGenreslinkmovie.Rows
+                                  Where row("idMovie").ToString = movieId
                                   Select New With {.idGenre = row("idgenre")})
 
-                    Dim myrow3 = (From row As DataRow In MysqlDtGenres.Rows
+                    Dim allGenres = (From row As DataRow In MysqlDtGenres.Rows
                                   Select New With {.idgenre = row("idGenre"), .strGenre = row("strGenre")})
 
-                    Dim mynewrow = (From myrow11 In myrow2
-                                    Join myrow12 In myrow3 On
-                         myrow11.idGenre Equals myrow12.idgenre
-                         Select myrow12.strGenre)
+                    Dim genreNames = (From movieLink In movieLinks
+                                    Join genreRow In allGenres On
+                         movieLink.idGenre Equals genreRow.idgenre
+                         Select genreRow.strGenre)
 
-                    Dim resultstrg As String
-                    resultstrg = String.Join(" / ", mynewrow)
+                    Dim genreText As String
+                    genreText = String.Join(" / ", genreNames)
 
-                    command.Parameters.AddWithValue("?c14", resultstrg)
-                    command.Parameters.AddWithValue("?idMovie", mynumbermovie)
+                    command.Parameters.AddWithValue("?c14", genreText)
+                    command.Parameters.AddWithValue("?idMovie", movieId)
                     command.ExecuteNonQuery()
 
                     'on nettoie
@@ -312,64 +312,64 @@ Partial Public Class MenuStrip
                 trans.Dispose()
             End If
 
-            If mystring.Contains("|ITEMS") Then
+            If nodeTag.Contains("|ITEMS") Then
                 ' The parent node's tag holds the movie's current genre, the one the link is
                 ' removed from.
                 Dim parentnode As String = TreeView1.SelectedNode.Parent.Text
-                Dim tagparent As String = TreeView1.SelectedNode.Parent.Tag
+                Dim parentTag As String = TreeView1.SelectedNode.Parent.Tag
 
-                Dim indexped = tagparent.IndexOf("|")
-                Dim idparent = tagparent.Substring(0, indexped)
-                Dim index = mystring.IndexOf("|")
-                selectedNodeId = mystring.Substring(0, index)
+                Dim parentIndex = parentTag.IndexOf("|")
+                Dim parentGenreId = parentTag.Substring(0, parentIndex)
+                Dim index = nodeTag.IndexOf("|")
+                selectedNodeId = nodeTag.Substring(0, index)
 
 
-                Dim myrow9 = (From row As DataRow In MysqlDtGenreslinkmovie.Rows
-                              Where row("idMovie").ToString = selectedNodeId AndAlso row("idGenre").ToString = idgenrerecup
+                Dim existingLinks = (From row As DataRow In MysqlDtGenreslinkmovie.Rows
+                              Where row("idMovie").ToString = selectedNodeId AndAlso row("idGenre").ToString = targetGenreId
                               Select New With {.idMovie = row("idMovie")})
                 ' A movie already linked to the target genre is left unchanged and a message is
                 ' shown.
-                If myrow9.Count = 1 Then
-                    MsgBox("This genre for movie  """ & myGenrename & """ already exist")
+                If existingLinks.Count = 1 Then
+                    MsgBox("This genre for movie  """ & nodeText & """ already exist")
                     ResumeDrawing(Me)
                     Return
                 Else
-                    Dim MySqlCommand5a As New MySqlCommand("DELETE FROM genrelinkmovie WHERE idGenre = ?idGenre AND idMovie = ?idMovie", MysqlConn)
-                    MySqlCommand5a.Parameters.AddWithValue("?idGenre", idparent)
-                    MySqlCommand5a.Parameters.AddWithValue("?idMovie", selectedNodeId)
-                    MySqlCommand5a.ExecuteNonQuery()
+                    Dim deleteLinkCommand As New MySqlCommand("DELETE FROM genrelinkmovie WHERE idGenre = ?idGenre AND idMovie = ?idMovie", MysqlConn)
+                    deleteLinkCommand.Parameters.AddWithValue("?idGenre", parentGenreId)
+                    deleteLinkCommand.Parameters.AddWithValue("?idMovie", selectedNodeId)
+                    deleteLinkCommand.ExecuteNonQuery()
 
-                    Dim MySqlCommand6 As New MySqlCommand("INSERT INTO genrelinkmovie (idGenre,idMovie) VALUES (?idGenre,?idMovie)", MysqlConn)
-                    MySqlCommand6.Parameters.AddWithValue("?idGenre", idgenrerecup)
-                    MySqlCommand6.Parameters.AddWithValue("?idMovie", selectedNodeId)
-                    MySqlCommand6.ExecuteNonQuery()
+                    Dim insertLinkCommand As New MySqlCommand("INSERT INTO genrelinkmovie (idGenre,idMovie) VALUES (?idGenre,?idMovie)", MysqlConn)
+                    insertLinkCommand.Parameters.AddWithValue("?idGenre", targetGenreId)
+                    insertLinkCommand.Parameters.AddWithValue("?idMovie", selectedNodeId)
+                    insertLinkCommand.ExecuteNonQuery()
 
                     MysqlDtGenres.Rows.Clear()
                     MysqlDtGenreslinkmovie.Rows.Clear()
                     MySqlDataAdapter10.Fill(MysqlDtGenres)
                     MySqlDataAdapter11.Fill(MysqlDtGenreslinkmovie)
 
-                    Dim myrow2 = (From row As DataRow In MysqlDtGenreslinkmovie.Rows
+                    Dim movieLinks = (From row As DataRow In MysqlDtGenreslinkmovie.Rows
                               Where row("idMovie").ToString = selectedNodeId
                               Select New With {.idGenre = row("idgenre")})
 
-                    Dim myrow3 = (From row As DataRow In MysqlDtGenres.Rows
+                    Dim allGenres = (From row As DataRow In MysqlDtGenres.Rows
                                   Select New With {.idgenre = row("idGenre"), .strGenre = row("strGenre")})
 
-                    Dim mynewrow = (From myrow11 In myrow2
-                                    Join myrow12 In myrow3 On
-                         myrow11.idGenre Equals myrow12.idgenre
-                         Select myrow12.strGenre)
+                    Dim genreNames = (From movieLink In movieLinks
+                                    Join genreRow In allGenres On
+                         movieLink.idGenre Equals genreRow.idgenre
+                         Select genreRow.strGenre)
 
-                    Dim resultstrg As String
-                    resultstrg = String.Join(" / ", mynewrow)
+                    Dim genreText As String
+                    genreText = String.Join(" / ", genreNames)
 
                     ' The rebuilt text, for example "Action / Comedy", is written back to c14 for
                     ' this movie only.
-                    Dim MySqlCommand10a As New MySqlCommand("UPDATE movie SET c14 = ?c14 WHERE idMovie = ?idMovie", MysqlConn)
-                    MySqlCommand10a.Parameters.AddWithValue("?c14", resultstrg)
-                    MySqlCommand10a.Parameters.AddWithValue("?idMovie", selectedNodeId)
-                    MySqlCommand10a.ExecuteNonQuery()
+                    Dim updateC14Command As New MySqlCommand("UPDATE movie SET c14 = ?c14 WHERE idMovie = ?idMovie", MysqlConn)
+                    updateC14Command.Parameters.AddWithValue("?c14", genreText)
+                    updateC14Command.Parameters.AddWithValue("?idMovie", selectedNodeId)
+                    updateC14Command.ExecuteNonQuery()
                 End If
             End If
             ' Movies are reloaded so the autocomplete and the rebuilt tree show the new c14 text.
