@@ -8,29 +8,29 @@ Partial Public Class MenuStrip
         SuspendDrawing(Me)
         ' The menu item's Tag holds the target genre id and its Text holds the genre name. Both
         ' are read late-bound from the untyped sender.
-        Dim mysender As String = sender.tag.ToString
+        Dim targetGenreId As String = sender.tag.ToString
 
         'gerne movie?
-        Dim text_1 As String = sender.text.ToString
+        Dim targetGenreName As String = sender.text.ToString
         'find movie
         Dim intL As Integer
         If Not TreeView1.SelectedNode Is Nothing Then
-            Dim txt As String = TreeView1.SelectedNode.Tag
-            Dim myText1 As String = TreeView1.SelectedNode.Text
-            Dim _listshows As New ArrayList
+            Dim nodeTag As String = TreeView1.SelectedNode.Tag
+            Dim nodeText As String = TreeView1.SelectedNode.Text
+            Dim movedShowIds As New ArrayList
             ' A node tag is "<id>|SET" for a genre node and "<id>|ITEMS" for a title under a
             ' genre. The id is everything before the first "|". The two checks are separate Ifs,
             ' so a tag containing both markers runs both branches. A genre merged into itself
             ' keeps its links: there is nothing to move.
-            If txt.Contains("|SET") AndAlso txt.Substring(0, txt.IndexOf("|")) <> mysender Then
+            If nodeTag.Contains("|SET") AndAlso nodeTag.Substring(0, nodeTag.IndexOf("|")) <> targetGenreId Then
                 'A.) update genre  of selected node
-                intL = txt.IndexOf("|")
-                selectedNodeId = txt.Substring(0, intL)
+                intL = nodeTag.IndexOf("|")
+                selectedNodeId = nodeTag.Substring(0, intL)
                 ' This query is deferred and runs only at the For Each below. That loop still
                 ' reads the in-memory link table, which is not refilled until after the commit. So
                 ' it lists every show of the source genre even though the DELETE has already
                 ' removed those links from the database.
-                Dim numbers = From row As DataRow In MysqlDtGenreslinktvshow.Rows _
+                Dim sourceLinks = From row As DataRow In MysqlDtGenreslinktvshow.Rows _
                           Where row.Item("idGenre") = selectedNodeId _
                           Select idGenre = row.Item("idGenre"), idShow = row.Item("idShow")
                 trans = MysqlConn.BeginTransaction()
@@ -45,16 +45,16 @@ Partial Public Class MenuStrip
                 'compare dtgenrelinkmovie
                 command.CommandText = "INSERT INTO genrelinktvshow (idGenre,idShow) VALUES (?idGenre,?idShow)"
                 command.Connection = MysqlConn
-                For Each number In numbers
-                    Dim choice As String = number.idShow
+                For Each sourceLink In sourceLinks
+                    Dim showId As String = sourceLink.idShow
                     ' Shows already linked to the target genre get no second link.
-                    Dim myResult = From row As DataRow In MysqlDtGenreslinktvshow.Rows _
-                                                     Where row.Item("idGenre") = mysender And row.Item("idShow") = choice _
+                    Dim existingLinks = From row As DataRow In MysqlDtGenreslinktvshow.Rows _
+                                                     Where row.Item("idGenre") = targetGenreId And row.Item("idShow") = showId _
                                                      Select idShow = row.Item("idShow"), idGenre = row.Item("idGenre")
-                    _listshows.Add(number.idShow)
-                    If (myResult.Count = 0) Then
-                        command.Parameters.AddWithValue("?idGenre", mysender)
-                        command.Parameters.AddWithValue("?idShow", number.idShow)
+                    movedShowIds.Add(sourceLink.idShow)
+                    If (existingLinks.Count = 0) Then
+                        command.Parameters.AddWithValue("?idGenre", targetGenreId)
+                        command.Parameters.AddWithValue("?idShow", sourceLink.idShow)
                         command.ExecuteNonQuery()
                         ' AddWithValue adds a new parameter on every call, so the shared command
                         ' must be cleared after each execute. Otherwise the next row would add a
@@ -77,28 +77,28 @@ Partial Public Class MenuStrip
                 command.Transaction = trans
                 command.CommandText = "UPDATE tvshow SET c08 = ?c08 WHERE idShow = ?idShow"
                 command.Connection = MysqlConn
-                For Each line In _listshows
+                For Each movedShowId In movedShowIds
 
-                    Dim choice2 = line.ToString
+                    Dim showId = movedShowId.ToString
 
-                    Dim Result1 = From row1 As DataRow In MysqlDtGenreslinktvshow.Rows _
-                                  Where row1.Item("idShow") = choice2 _
+                    Dim showLinks = From row1 As DataRow In MysqlDtGenreslinktvshow.Rows _
+                                  Where row1.Item("idShow") = showId _
                                   Select idShow = row1.Item("idShow"), idGenre = row1.Item("idGenre")
 
-                    Dim movieresult1 = From row10 As DataRow In MysqlDtGenres.Rows _
+                    Dim allGenres = From row10 As DataRow In MysqlDtGenres.Rows _
                                        Select idGenre = row10.Item("idGenre"), strGenre = row10.Item("strGenre")
 
-                    Dim join1 = From row1 In Result1 _
-                                Join row10 In movieresult1 On row1.idGenre Equals row10.idGenre _
+                    Dim genreNames = From row1 In showLinks _
+                                Join row10 In allGenres On row1.idGenre Equals row10.idGenre _
                                 Select row10.strGenre
 
                     ' Rebuilds the show's genre text from its current links in link-table order.
                     ' For example, links to "Drama" and "Comedy" give "Drama / Comedy". A show
                     ' with no links gets an empty string.
-                    Dim showstrings1 As String = String.Join(" / ", join1)
+                    Dim genreText As String = String.Join(" / ", genreNames)
 
-                    command.Parameters.AddWithValue("?c08", showstrings1)
-                    command.Parameters.AddWithValue("?idShow", choice2)
+                    command.Parameters.AddWithValue("?c08", genreText)
+                    command.Parameters.AddWithValue("?idShow", showId)
                     command.ExecuteNonQuery()
                     command.Parameters.Clear()
                 Next
@@ -108,35 +108,35 @@ Partial Public Class MenuStrip
             End If
             'end of SET
 
-            If txt.Contains("|ITEMS") Then
+            If nodeTag.Contains("|ITEMS") Then
                 ' The parent of a title node is its genre node. Its tag id is the genre the show
-                ' is moved out of, even though the variable below is called selected_show_id.
+                ' is moved out of (parentGenreId below).
                 Dim levelMovie As String = TreeView1.SelectedNode.Parent.Text
-                Dim levelINT As String = TreeView1.SelectedNode.Parent.Tag
-                Dim g As Integer = levelINT.IndexOf("|")
-                Dim selected_show_id As String = levelINT.Substring(0, g)
-                intL = txt.IndexOf("|")
-                selectedNodeId = txt.Substring(0, intL)
-                Dim numbers = From row As DataRow In MysqlDtGenreslinktvshow.Rows _
-                            Where row.Item("idGenre") = mysender And row.Item("idShow") = selectedNodeId _
+                Dim parentTag As String = TreeView1.SelectedNode.Parent.Tag
+                Dim g As Integer = parentTag.IndexOf("|")
+                Dim parentGenreId As String = parentTag.Substring(0, g)
+                intL = nodeTag.IndexOf("|")
+                selectedNodeId = nodeTag.Substring(0, intL)
+                Dim existingLinks = From row As DataRow In MysqlDtGenreslinktvshow.Rows _
+                            Where row.Item("idGenre") = targetGenreId And row.Item("idShow") = selectedNodeId _
                             Select idShow = row.Item("idShow"), idGenre = row.Item("idGenre")
 
                 'add if unique
-                If numbers.Count = 1 Then
-                    MsgBox("This genre for TV Series  """ & myText1 & """ already exist")
+                If existingLinks.Count = 1 Then
+                    MsgBox("This genre for TV Series  """ & nodeText & """ already exist")
                     ResumeDrawing(Me)
                     Exit Sub
                 Else
                     ' Moves the show: first the link to the parent genre is removed, then the link
                     ' to the target genre is added.
                     Dim cmd As New MySqlCommand("DELETE FROM genrelinktvshow WHERE idGenre = ?idGenre AND idShow = ?idShow", MysqlConn)
-                    cmd.Parameters.AddWithValue("?idGenre", selected_show_id)
+                    cmd.Parameters.AddWithValue("?idGenre", parentGenreId)
                     cmd.Parameters.AddWithValue("?idShow", selectedNodeId)
                     cmd.ExecuteNonQuery()
 
                     'insert on database
                     Dim cmd1 As New MySqlCommand("INSERT INTO genrelinktvshow (idGenre,idShow) VALUES (?idGenre,?idShow)", MysqlConn)
-                    cmd1.Parameters.AddWithValue("?idGenre", mysender)
+                    cmd1.Parameters.AddWithValue("?idGenre", targetGenreId)
                     cmd1.Parameters.AddWithValue("?idShow", selectedNodeId)
                     cmd1.ExecuteNonQuery()
                 End If
@@ -154,20 +154,20 @@ Partial Public Class MenuStrip
                 MySqlDataAdapter10.Fill(MysqlDtGenres)
                 MySqlDataAdapter15.Fill(MysqlDtGenreslinktvshow)
 
-                Dim Result = From row As DataRow In MysqlDtGenreslinktvshow.Rows _
+                Dim showLinks = From row As DataRow In MysqlDtGenreslinktvshow.Rows _
                               Where row.Item("idShow") = selectedNodeId _
                               Select idShow = row.Item("idShow"), idGenre = row.Item("idGenre")
 
-                Dim movieresult = From row1 As DataRow In MysqlDtGenres.Rows _
+                Dim allGenres = From row1 As DataRow In MysqlDtGenres.Rows _
                                    Select idGenre = row1.Item("idGenre"), strGenre = row1.Item("strGenre")
 
-                Dim [join] = From row In Result _
-                            Join row1 In movieresult On row.idGenre Equals row1.idGenre _
+                Dim genreNames = From row In showLinks _
+                            Join row1 In allGenres On row.idGenre Equals row1.idGenre _
                             Select row1.strGenre
-                Dim showstring As String = String.Join(" / ", [join])
+                Dim genreText As String = String.Join(" / ", genreNames)
 
                 Dim cmd2 As New MySqlCommand("UPDATE tvshow SET c08 = ?c08 WHERE idShow = ?idShow", MysqlConn)
-                cmd2.Parameters.AddWithValue("?c08", showstring)
+                cmd2.Parameters.AddWithValue("?c08", genreText)
                 cmd2.Parameters.AddWithValue("?idShow", selectedNodeId)
                 cmd2.ExecuteNonQuery()
             End If
