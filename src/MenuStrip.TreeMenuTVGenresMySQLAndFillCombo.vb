@@ -188,27 +188,27 @@ Partial Public Class MenuStrip
 
     End Sub
 
-    Private Sub MenuClickhandler2(sender As Object, e As EventArgs)
+    Private Sub MenuClickhandlerMoveOrMergeGenre(sender As Object, e As EventArgs)
         'the value for the original MenuItem clicked
-        Dim mysender As String = sender.tag.ToString
+        Dim targetGenreId As String = sender.tag.ToString
 
         'gerne movie?
-        Dim text_1 As String = sender.text.ToString
+        Dim targetGenreName As String = sender.text.ToString
         'find movie
         Dim intL As Integer
         If Not TreeView1.SelectedNode Is Nothing Then
-            Dim txt As String = TreeView1.SelectedNode.Tag
-            Dim myText1 As String = TreeView1.SelectedNode.Text
-            Dim _listMovies As New ArrayList
+            Dim nodeTag As String = TreeView1.SelectedNode.Tag
+            Dim nodeText As String = TreeView1.SelectedNode.Text
+            Dim movedMovieIds As New ArrayList
             ' A genre merged into itself keeps its links: there is nothing to move.
-            If txt.Contains("|SET") AndAlso txt.Substring(0, txt.IndexOf("|")) <> mysender Then
+            If nodeTag.Contains("|SET") AndAlso nodeTag.Substring(0, nodeTag.IndexOf("|")) <> targetGenreId Then
                 'A.) update genre  of selected node
-                intL = txt.IndexOf("|")
-                selectedNodeId = txt.Substring(0, intL)
+                intL = nodeTag.IndexOf("|")
+                selectedNodeId = nodeTag.Substring(0, intL)
                 ' This query is deferred. It is read in the loop below from the cached link table,
                 ' which still holds the source genre's movies after the DELETE. It must be read
                 ' before the table is cleared and refilled.
-                Dim numbers = From row As DataRow In MysqlDtGenreslinkmovie.Rows _
+                Dim sourceLinks = From row As DataRow In MysqlDtGenreslinkmovie.Rows _
                           Where row.Item("idGenre") = selectedNodeId _
                           Select idGenre = row.Item("idGenre"), idMovie = row.Item("idMovie")
                 trans = MysqlConn.BeginTransaction()
@@ -221,18 +221,18 @@ Partial Public Class MenuStrip
                 'compare dtgenrelinkmovie
                 command.CommandText = "INSERT INTO genrelinkmovie (idGenre,idMovie) VALUES (?idGenre,?idMovie)"
                 command.Connection = MysqlConn
-                For Each number In numbers
-                    Dim choice As String = number.idMovie
+                For Each sourceLink In sourceLinks
+                    Dim movieId As String = sourceLink.idMovie
 
                     ' Movies already linked to the target genre get no second link, but their c14
                     ' is rebuilt too.
-                    Dim myResult = From row As DataRow In MysqlDtGenreslinkmovie.Rows _
-                                                     Where row.Item("idGenre") = mysender And row.Item("idMovie") = choice _
+                    Dim existingLinks = From row As DataRow In MysqlDtGenreslinkmovie.Rows _
+                                                     Where row.Item("idGenre") = targetGenreId And row.Item("idMovie") = movieId _
                                                      Select idMovie = row.Item("idMovie"), idGenre = row.Item("idGenre")
-                    _listMovies.Add(number.idMovie)
-                    If (myResult.Count = 0) Then
-                        command.Parameters.AddWithValue("?idGenre", mysender)
-                        command.Parameters.AddWithValue("?idMovie", number.idMovie)
+                    movedMovieIds.Add(sourceLink.idMovie)
+                    If (existingLinks.Count = 0) Then
+                        command.Parameters.AddWithValue("?idGenre", targetGenreId)
+                        command.Parameters.AddWithValue("?idMovie", sourceLink.idMovie)
                         command.ExecuteNonQuery()
                         command.Parameters.Clear()
                     End If
@@ -255,27 +255,27 @@ Partial Public Class MenuStrip
                 command.Transaction = trans
                 command.CommandText = "UPDATE movie SET c14 = ?c14 WHERE idMovie = ?idMovie"
                 command.Connection = MysqlConn
-                For Each line In _listMovies
+                For Each movedMovieId In movedMovieIds
 
-                    Dim choice2 = line.ToString
+                    Dim movieId = movedMovieId.ToString
 
-                    Dim Result1 = From row1 As DataRow In MysqlDtGenreslinkmovie.Rows _
-                                  Where row1.Item("idMovie") = choice2 _
+                    Dim movieLinks = From row1 As DataRow In MysqlDtGenreslinkmovie.Rows _
+                                  Where row1.Item("idMovie") = movieId _
                                   Select idMovie = row1.Item("idMovie"), idGenre = row1.Item("idGenre")
 
-                    Dim movieresult1 = From row10 As DataRow In MysqlDtGenres.Rows _
+                    Dim allGenres = From row10 As DataRow In MysqlDtGenres.Rows _
                                        Select idGenre = row10.Item("idGenre"), strGenre = row10.Item("strGenre")
 
-                    Dim join1 = From row1 In Result1 _
-                                Join row10 In movieresult1 On row1.idGenre Equals row10.idGenre _
+                    Dim genreNames = From row1 In movieLinks _
+                                Join row10 In allGenres On row1.idGenre Equals row10.idGenre _
                                 Select row10.strGenre
 
                     ' Same rule as for shows. For example, links to "Action" and "Thriller" give
                     ' "Action / Thriller". No links gives an empty string.
-                    Dim moviestrings1 As String = String.Join(" / ", join1)
+                    Dim genreText As String = String.Join(" / ", genreNames)
 
-                    command.Parameters.AddWithValue("?c14", moviestrings1)
-                    command.Parameters.AddWithValue("?idMovie", choice2)
+                    command.Parameters.AddWithValue("?c14", genreText)
+                    command.Parameters.AddWithValue("?idMovie", movieId)
                     command.ExecuteNonQuery()
                     command.Parameters.Clear()
                 Next
@@ -298,32 +298,32 @@ Partial Public Class MenuStrip
             End If
             'end of SET
 
-            If txt.Contains("|ITEMS") Then
+            If nodeTag.Contains("|ITEMS") Then
                 Dim levelMovie As String = TreeView1.SelectedNode.Parent.Text
-                Dim levelINT As String = TreeView1.SelectedNode.Parent.Tag
-                Dim g As Integer = levelINT.IndexOf("|")
-                Dim selected_movie_id As String = levelINT.Substring(0, g)
-                intL = txt.IndexOf("|")
-                selectedNodeId = txt.Substring(0, intL)
-                Dim numbers = From row As DataRow In MysqlDtGenreslinkmovie.Rows _
-                            Where row.Item("idGenre") = mysender And row.Item("idMovie") = selectedNodeId _
+                Dim parentTag As String = TreeView1.SelectedNode.Parent.Tag
+                Dim g As Integer = parentTag.IndexOf("|")
+                Dim parentGenreId As String = parentTag.Substring(0, g)
+                intL = nodeTag.IndexOf("|")
+                selectedNodeId = nodeTag.Substring(0, intL)
+                Dim existingLinks = From row As DataRow In MysqlDtGenreslinkmovie.Rows _
+                            Where row.Item("idGenre") = targetGenreId And row.Item("idMovie") = selectedNodeId _
                             Select idMovie = row.Item("idMovie"), idGenre = row.Item("idGenre")
 
                 'add if unique
-                If numbers.Count = 1 Then
-                    MsgBox("This genre for movie  """ & myText1 & """ already exist")
+                If existingLinks.Count = 1 Then
+                    MsgBox("This genre for movie  """ & nodeText & """ already exist")
                     Exit Sub
                 Else
-                    ' Moves the movie: the link to the parent genre (selected_movie_id holds that
+                    ' Moves the movie: the link to the parent genre (parentGenreId holds that
                     ' genre's id) is dropped, then the target link is added.
                     Dim cmd As New MySqlCommand("DELETE FROM genrelinkmovie WHERE idGenre = ?idGenre AND idMovie = ?idMovie", MysqlConn)
-                    cmd.Parameters.AddWithValue("?idGenre", selected_movie_id)
+                    cmd.Parameters.AddWithValue("?idGenre", parentGenreId)
                     cmd.Parameters.AddWithValue("?idMovie", selectedNodeId)
                     cmd.ExecuteNonQuery()
 
                     'insert on database
                     Dim cmd1 As New MySqlCommand("INSERT INTO genrelinkmovie (idGenre,idMovie) VALUES (?idGenre,?idMovie)", MysqlConn)
-                    cmd1.Parameters.AddWithValue("?idGenre", mysender)
+                    cmd1.Parameters.AddWithValue("?idGenre", targetGenreId)
                     cmd1.Parameters.AddWithValue("?idMovie", selectedNodeId)
                     cmd1.ExecuteNonQuery()
                 End If
@@ -341,20 +341,20 @@ Partial Public Class MenuStrip
                 MySqlDataAdapter10.Fill(MysqlDtGenres)
                 MySqlDataAdapter11.Fill(MysqlDtGenreslinkmovie)
 
-                Dim Result = From row As DataRow In MysqlDtGenreslinkmovie.Rows _
+                Dim movieLinks = From row As DataRow In MysqlDtGenreslinkmovie.Rows _
                               Where row.Item("idMovie") = selectedNodeId _
                               Select idMovie = row.Item("idMovie"), idGenre = row.Item("idGenre")
 
-                Dim movieresult = From row1 As DataRow In MysqlDtGenres.Rows _
+                Dim allGenres = From row1 As DataRow In MysqlDtGenres.Rows _
                                    Select idGenre = row1.Item("idGenre"), strGenre = row1.Item("strGenre")
 
-                Dim [join] = From row In Result _
-                            Join row1 In movieresult On row.idGenre Equals row1.idGenre _
+                Dim genreNames = From row In movieLinks _
+                            Join row1 In allGenres On row.idGenre Equals row1.idGenre _
                             Select row1.strGenre
-                Dim moviestring As String = String.Join(" / ", [join])
+                Dim genreText As String = String.Join(" / ", genreNames)
 
                 Dim cmd2 As New MySqlCommand("UPDATE movie SET c14 = ?c14 WHERE idMovie = ?idMovie", MysqlConn)
-                cmd2.Parameters.AddWithValue("?c14", moviestring)
+                cmd2.Parameters.AddWithValue("?c14", genreText)
                 cmd2.Parameters.AddWithValue("?idMovie", selectedNodeId)
                 cmd2.ExecuteNonQuery()
             End If
@@ -374,21 +374,21 @@ Partial Public Class MenuStrip
         End If
 
     End Sub
-    Private Sub MenuClickhandler11(sender As Object, e As EventArgs)
-        Dim mysender As String = sender.tag.ToString
-        Dim c As String = sender.text.ToString
-        MsgBox(c)
+    Private Sub MenuClickhandlerMoveGenreEditC14(sender As Object, e As EventArgs)
+        Dim targetGenreId As String = sender.tag.ToString
+        Dim targetGenreName As String = sender.text.ToString
+        MsgBox(targetGenreName)
 
         If Not TreeView1.SelectedNode Is Nothing Then
-            Dim txt As String = TreeView1.SelectedNode.Tag
-            Dim myText1 As String = TreeView1.SelectedNode.Text
-            If txt.Contains("|ITEMS") Then
+            Dim nodeTag As String = TreeView1.SelectedNode.Tag
+            Dim nodeText As String = TreeView1.SelectedNode.Text
+            If nodeTag.Contains("|ITEMS") Then
                 'get id and name of movie
-                Dim levelMovie As String = TreeView1.SelectedNode.Parent.Text
-                MsgBox(levelMovie)
-                Dim intL As Integer = txt.IndexOf("|")
-                selectedNodeId = txt.Substring(0, intL)
-                Dim Result = From row2 As DataRow In MysqlDtMovies.Rows _
+                Dim parentGenreName As String = TreeView1.SelectedNode.Parent.Text
+                MsgBox(parentGenreName)
+                Dim intL As Integer = nodeTag.IndexOf("|")
+                selectedNodeId = nodeTag.Substring(0, intL)
+                Dim movieRows = From row2 As DataRow In MysqlDtMovies.Rows _
                                                                      Where row2.Item("idMovie") = selectedNodeId _
                                                                      Select idMovie = row2.Item("idMovie"), genremovie = (row2.Item("c14"))
                 MsgBox(selectedNodeId)
@@ -396,53 +396,53 @@ Partial Public Class MenuStrip
                 command.Transaction = trans
                 command.CommandText = "UPDATE movie SET c14 = ?c14 WHERE idMovie = ?idMovie"
                 command.Connection = MysqlConn
-                For Each row In Result
+                For Each row In movieRows
                     MsgBox(row.ToString)
                     If row.ToString.Length > 0 Then
                         ' Strips the parent genre's name from the stored text, then tidies the
                         ' leftover separators. For example, "Action / Drama / Comedy" without
                         ' "Drama" becomes "Action /  / Comedy", and the next line turns it into
                         ' "Action / Comedy".
-                        Dim text1 As String = row.genremovie.ToString.Replace(levelMovie, Nothing)
-                        Dim text2 As String = text1.ToString.Replace("/  /", "/").Trim
+                        Dim c14WithoutParent As String = row.genremovie.ToString.Replace(parentGenreName, Nothing)
+                        Dim tidiedC14 As String = c14WithoutParent.ToString.Replace("/  /", "/").Trim
                         ' If the removed genre was first, the text now starts with "/". For
                         ' example, "Drama / Comedy" becomes "/ Comedy", and then "Comedy". An
-                        ' empty result gives an empty text3.
-                        Dim text3 As String = Strings.Left(text2, 1)
-                        Dim text4 As String
-                        If text3.Contains("/") Then
-                            text4 = text2.Substring(1, text2.Length - 1).Trim
-                            MsgBox("text4 = " & text4)
+                        ' empty result gives an empty firstChar.
+                        Dim firstChar As String = Strings.Left(tidiedC14, 1)
+                        Dim trimmedC14 As String
+                        If firstChar.Contains("/") Then
+                            trimmedC14 = tidiedC14.Substring(1, tidiedC14.Length - 1).Trim
+                            MsgBox("text4 = " & trimmedC14)
                         Else
-                            text4 = text2
-                            MsgBox("text2 = " & text2)
+                            trimmedC14 = tidiedC14
+                            MsgBox("text2 = " & tidiedC14)
                         End If
                         ' Looks at the last three characters to see whether the removed genre was
                         ' last. For example, "Action / Drama" leaves "Action /". Text shorter than
                         ' three characters is looked at whole.
-                        Dim text5 As String = Strings.Right(text4, 3)
-                        Dim text6 As String
-                        If text5.Contains("/") Then
+                        Dim lastChars As String = Strings.Right(trimmedC14, 3)
+                        Dim newC14 As String
+                        If lastChars.Contains("/") Then
                             'remove " / " at the end
-                            text4 = text4.Substring(0, text4.Length - 1).Trim
-                            MsgBox("text4 = " & text4)
+                            trimmedC14 = trimmedC14.Substring(0, trimmedC14.Length - 1).Trim
+                            MsgBox("text4 = " & trimmedC14)
                         End If
                         ' Appends the clicked genre name unless the text already contains it.
                         ' Contains matches any substring, not only a whole genre name. For
                         ' example, "Action / Comedy" with "Horror" becomes "Action / Comedy /
                         ' Horror"; an empty text becomes "Horror".
-                        text6 = text4 & " / " & c
-                        If text4.Contains(c) Then
-                            text6 = text4
-                        ElseIf text4.Length = 0 Then
-                            text6 = c
+                        newC14 = trimmedC14 & " / " & targetGenreName
+                        If trimmedC14.Contains(targetGenreName) Then
+                            newC14 = trimmedC14
+                        ElseIf trimmedC14.Length = 0 Then
+                            newC14 = targetGenreName
                         Else
-                            text6 = text4 & " / " & c
+                            newC14 = trimmedC14 & " / " & targetGenreName
                         End If
-                        MsgBox("text6 = " & text6)
-                        command.Parameters.AddWithValue("?c14", text6)
+                        MsgBox("text6 = " & newC14)
+                        command.Parameters.AddWithValue("?c14", newC14)
                         command.Parameters.AddWithValue("?idMovie", selectedNodeId)
-                        MsgBox(text6 & "==" & selectedNodeId)
+                        MsgBox(newC14 & "==" & selectedNodeId)
                         command.ExecuteNonQuery()
                         command.Parameters.Clear()
                         trans.Commit()
@@ -461,8 +461,8 @@ Partial Public Class MenuStrip
                 ' The parent genre node's id is the genre whose link to this movie is deleted. The
                 ' clicked genre is then linked below.
                 Dim intM As Integer = TreeView1.SelectedNode.Parent.Tag.IndexOf("|")
-                Dim myText3 As String = TreeView1.SelectedNode.Parent.Tag.Substring(0, intM)
-                command.Parameters.AddWithValue("?idGenre", myText3)
+                Dim parentGenreId As String = TreeView1.SelectedNode.Parent.Tag.Substring(0, intM)
+                command.Parameters.AddWithValue("?idGenre", parentGenreId)
                 command.Parameters.AddWithValue("?idMovie", selectedNodeId)
                 command.ExecuteNonQuery()
                 command.Parameters.Clear()
@@ -473,7 +473,7 @@ Partial Public Class MenuStrip
                 ' Adds the link to the clicked genre after the old link has been deleted, unless the
                 ' movie already has it.
                 Dim cmd As New MySqlCommand("INSERT INTO genrelinkmovie (idGenre,idMovie) SELECT ?idGenre, ?idMovie FROM DUAL WHERE NOT EXISTS (SELECT * FROM genrelinkmovie WHERE idGenre = ?idGenre AND idMovie = ?idMovie)", MysqlConn)
-                cmd.Parameters.AddWithValue("?idGenre", mysender)
+                cmd.Parameters.AddWithValue("?idGenre", targetGenreId)
                 cmd.Parameters.AddWithValue("?idMovie", selectedNodeId)
                 cmd.ExecuteNonQuery()
 
