@@ -78,8 +78,6 @@ Partial Public Class MenuStrip
         If Me.TreeView1.SelectedNode IsNot Nothing Then
 
             Dim nodeTag As [String] = TreeView1.SelectedNode.Tag
-            Dim nodeText As [String] = TreeView1.SelectedNode.Text
-            Dim MyarrayList As New ArrayList
 
             If nodeTag.Contains("|SET") Then
 
@@ -175,7 +173,6 @@ Partial Public Class MenuStrip
 
                 ' A movie node's parent is its set node, whose tag gives the movie's current set
                 ' id.
-                Dim parentText As [String] = TreeView1.SelectedNode.Parent.Text
                 Dim parentTag As [String] = TreeView1.SelectedNode.Parent.Tag
                 Dim n = parentTag.IndexOf("|")
                 Dim parentSetId As [String] = parentTag.Substring(0, n)
@@ -232,8 +229,6 @@ Partial Public Class MenuStrip
         If Me.TreeView1.SelectedNode IsNot Nothing Then
 
             Dim nodeTag As [String] = TreeView1.SelectedNode.Tag
-            Dim nodeText As [String] = TreeView1.SelectedNode.Text
-            Dim MyarrayList As New ArrayList
 
             If nodeTag.Contains("|SET") Then
 
@@ -310,7 +305,6 @@ Partial Public Class MenuStrip
             If nodeTag.Contains("|ITEMS") Then
 
 
-                Dim parentText As [String] = TreeView1.SelectedNode.Parent.Text
                 Dim parentTag As [String] = TreeView1.SelectedNode.Parent.Tag
                 Dim n = parentTag.IndexOf("|")
                 Dim parentSetId As [String] = parentTag.Substring(0, n)
@@ -473,7 +467,6 @@ Partial Public Class MenuStrip
             If nodeTag.Contains("|ITEMS") Then
 
 
-                Dim parentText As [String] = TreeView1.SelectedNode.Parent.Text
                 Dim parentTag As [String] = TreeView1.SelectedNode.Parent.Tag
                 Dim n = parentTag.IndexOf("|")
                 Dim parentGenreId As [String] = parentTag.Substring(0, n)

@@ -111,7 +111,6 @@ Partial Public Class MenuStrip
             If nodeTag.Contains("|ITEMS") Then
                 ' The parent of a title node is its genre node. Its tag id is the genre the show
                 ' is moved out of (parentGenreId below).
-                Dim levelMovie As String = TreeView1.SelectedNode.Parent.Text
                 Dim parentTag As String = TreeView1.SelectedNode.Parent.Tag
                 Dim g As Integer = parentTag.IndexOf("|")
                 Dim parentGenreId As String = parentTag.Substring(0, g)
@@ -299,7 +298,6 @@ Partial Public Class MenuStrip
             'end of SET
 
             If nodeTag.Contains("|ITEMS") Then
-                Dim levelMovie As String = TreeView1.SelectedNode.Parent.Text
                 Dim parentTag As String = TreeView1.SelectedNode.Parent.Tag
                 Dim g As Integer = parentTag.IndexOf("|")
                 Dim parentGenreId As String = parentTag.Substring(0, g)
@@ -381,7 +379,6 @@ Partial Public Class MenuStrip
 
         If Not TreeView1.SelectedNode Is Nothing Then
             Dim nodeTag As String = TreeView1.SelectedNode.Tag
-            Dim nodeText As String = TreeView1.SelectedNode.Text
             If nodeTag.Contains("|ITEMS") Then
                 'get id and name of movie
                 Dim parentGenreName As String = TreeView1.SelectedNode.Parent.Text

@@ -24,7 +24,6 @@ Partial Public Class MenuStrip
         Dim SQLtransact As SQLiteTransaction
 
         Dim SQLcommandChangeGenre As SQLiteCommand
-        Dim SQLtransactUPDATE As SQLiteTransaction
         Dim targetGenreName As String = sender.text.ToString
         Dim SQLcommand As New SQLiteCommand
 
@@ -135,7 +134,6 @@ Partial Public Class MenuStrip
             If nodeTag.Contains("|ITEMS") Then
                 ' The parent node is the genre the show is listed under, and its tag gives the
                 ' genre the link is removed from.
-                Dim parentnode As String = TreeView1.SelectedNode.Parent.Text
                 Dim parentTag As String = TreeView1.SelectedNode.Parent.Tag
 
                 Dim parentIndex = parentTag.IndexOf("|")
@@ -217,7 +215,6 @@ Partial Public Class MenuStrip
         ' This does the same as the TV handler but for movies on the MySQL connection. Links live
         ' in genrelinkmovie and the genre text in movie.c14.
         SuspendDrawing(Me)
-        Dim myrow As String
         Dim targetGenreId As String = sender.tag.ToString
 
         Dim targetGenreName As String = sender.text.ToString
@@ -315,7 +312,6 @@ Partial Public Class MenuStrip
             If nodeTag.Contains("|ITEMS") Then
                 ' The parent node's tag holds the movie's current genre, the one the link is
                 ' removed from.
-                Dim parentnode As String = TreeView1.SelectedNode.Parent.Text
                 Dim parentTag As String = TreeView1.SelectedNode.Parent.Tag
 
                 Dim parentIndex = parentTag.IndexOf("|")
