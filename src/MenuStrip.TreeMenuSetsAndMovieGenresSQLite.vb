@@ -71,13 +71,13 @@ Partial Public Class MenuStrip
         SQLconnect.Open()
 
         ' The menu item's Tag holds the destination set id and its Text the set name.
-        Dim targetSetId As [String] = sender.tag.ToString()
-        Dim targetSetName As [String] = sender.text.ToString()
+        Dim targetSetId As String = sender.tag.ToString()
+        Dim targetSetName As String = sender.text.ToString()
         Dim cmd As New SQLiteCommand
 
         If Me.TreeView1.SelectedNode IsNot Nothing Then
 
-            Dim nodeTag As [String] = TreeView1.SelectedNode.Tag
+            Dim nodeTag As String = TreeView1.SelectedNode.Tag
 
             If nodeTag.Contains("|SET") Then
 
@@ -173,9 +173,9 @@ Partial Public Class MenuStrip
 
                 ' A movie node's parent is its set node, whose tag gives the movie's current set
                 ' id.
-                Dim parentTag As [String] = TreeView1.SelectedNode.Parent.Tag
+                Dim parentTag As String = TreeView1.SelectedNode.Parent.Tag
                 Dim n = parentTag.IndexOf("|")
-                Dim parentSetId As [String] = parentTag.Substring(0, n)
+                Dim parentSetId As String = parentTag.Substring(0, n)
 
                 Dim k As Integer = nodeTag.IndexOf("|")
                 selectedNodeId = nodeTag.Substring(0, k)
@@ -223,12 +223,12 @@ Partial Public Class MenuStrip
 
         SuspendDrawing(Me)
 
-        Dim targetSetId As [String] = sender.tag.ToString()
-        Dim targetSetName As [String] = sender.text.ToString()
+        Dim targetSetId As String = sender.tag.ToString()
+        Dim targetSetName As String = sender.text.ToString()
 
         If Me.TreeView1.SelectedNode IsNot Nothing Then
 
-            Dim nodeTag As [String] = TreeView1.SelectedNode.Tag
+            Dim nodeTag As String = TreeView1.SelectedNode.Tag
 
             If nodeTag.Contains("|SET") Then
 
@@ -305,9 +305,9 @@ Partial Public Class MenuStrip
             If nodeTag.Contains("|ITEMS") Then
 
 
-                Dim parentTag As [String] = TreeView1.SelectedNode.Parent.Tag
+                Dim parentTag As String = TreeView1.SelectedNode.Parent.Tag
                 Dim n = parentTag.IndexOf("|")
-                Dim parentSetId As [String] = parentTag.Substring(0, n)
+                Dim parentSetId As String = parentTag.Substring(0, n)
 
                 Dim k As Integer = nodeTag.IndexOf("|")
                 selectedNodeId = nodeTag.Substring(0, k)
@@ -351,8 +351,8 @@ Partial Public Class MenuStrip
 
         SuspendDrawing(Me)
 
-        Dim targetGenreId As [String] = sender.tag.ToString()
-        Dim targetGenreName As [String] = sender.text.ToString()
+        Dim targetGenreId As String = sender.tag.ToString()
+        Dim targetGenreName As String = sender.text.ToString()
         Dim cmd As New SQLiteCommand
 
         If SQLconnect.State <> ConnectionState.Closed Then
@@ -363,8 +363,8 @@ Partial Public Class MenuStrip
 
         If Me.TreeView1.SelectedNode IsNot Nothing Then
 
-            Dim nodeTag As [String] = TreeView1.SelectedNode.Tag
-            Dim nodeText As [String] = TreeView1.SelectedNode.Text
+            Dim nodeTag As String = TreeView1.SelectedNode.Tag
+            Dim nodeText As String = TreeView1.SelectedNode.Text
             Dim movedMovieIds As New ArrayList
 
             ' A genre merged into itself keeps its links: there is nothing to move.
@@ -467,9 +467,9 @@ Partial Public Class MenuStrip
             If nodeTag.Contains("|ITEMS") Then
 
 
-                Dim parentTag As [String] = TreeView1.SelectedNode.Parent.Tag
+                Dim parentTag As String = TreeView1.SelectedNode.Parent.Tag
                 Dim n = parentTag.IndexOf("|")
-                Dim parentGenreId As [String] = parentTag.Substring(0, n)
+                Dim parentGenreId As String = parentTag.Substring(0, n)
 
                 Dim k As Integer = nodeTag.IndexOf("|")
                 selectedNodeId = nodeTag.Substring(0, k)
@@ -508,7 +508,7 @@ Partial Public Class MenuStrip
                 myAdapter11.Fill(MysqlDtGenreslinkmovie)
 
                 Dim linkedGenreIds = From row1 As DataRow In MysqlDtGenreslinkmovie.Rows
-                           Where row1.Item(1) = CStr(selectedNodeId)
+                           Where row1.Item(1) = selectedNodeId
                            Select row1.Item(0)
 
                 Dim allGenres = From row2 As DataRow In MysqlDtGenres.Rows

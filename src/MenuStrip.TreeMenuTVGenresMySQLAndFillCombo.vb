@@ -401,7 +401,7 @@ Partial Public Class MenuStrip
                         ' "Drama" becomes "Action /  / Comedy", and the next line turns it into
                         ' "Action / Comedy".
                         Dim c14WithoutParent As String = row.genremovie.ToString.Replace(parentGenreName, Nothing)
-                        Dim tidiedC14 As String = c14WithoutParent.ToString.Replace("/  /", "/").Trim
+                        Dim tidiedC14 As String = c14WithoutParent.Replace("/  /", "/").Trim
                         ' If the removed genre was first, the text now starts with "/". For
                         ' example, "Drama / Comedy" becomes "/ Comedy", and then "Comedy". An
                         ' empty result gives an empty firstChar.
