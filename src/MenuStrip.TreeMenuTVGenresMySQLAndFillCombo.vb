@@ -23,7 +23,6 @@ Partial Public Class MenuStrip
             ' so a tag containing both markers runs both branches. A genre merged into itself
             ' keeps its links: there is nothing to move.
             If nodeTag.Contains("|SET") AndAlso nodeTag.Substring(0, nodeTag.IndexOf("|")) <> targetGenreId Then
-                'A.) update genre  of selected node
                 intL = nodeTag.IndexOf("|")
                 selectedNodeId = nodeTag.Substring(0, intL)
                 ' This query is deferred and runs only at the For Each below. That loop still
@@ -65,8 +64,6 @@ Partial Public Class MenuStrip
 
                 trans.Commit()
                 trans.Dispose()
-                'A2.) update genre  of other items in tree view
-                'update HERE: select GENRES
 
                 MysqlDtGenres.Rows.Clear()
                 MysqlDtGenreslinktvshow.Rows.Clear()
@@ -179,7 +176,6 @@ Partial Public Class MenuStrip
 
             '----------------------------------------------
             'retreive genres and repopulate datagridview------------------------------------
-            '3. refill treeview
             TreeView1.Nodes.Clear()
             fillTreeView_Frodo_Genres_TV()
         End If
@@ -201,7 +197,6 @@ Partial Public Class MenuStrip
             Dim movedMovieIds As New ArrayList
             ' A genre merged into itself keeps its links: there is nothing to move.
             If nodeTag.Contains("|SET") AndAlso nodeTag.Substring(0, nodeTag.IndexOf("|")) <> targetGenreId Then
-                'A.) update genre  of selected node
                 intL = nodeTag.IndexOf("|")
                 selectedNodeId = nodeTag.Substring(0, intL)
                 ' This query is deferred. It is read in the loop below from the cached link table,
@@ -239,16 +234,12 @@ Partial Public Class MenuStrip
 
                 trans.Commit()
                 trans.Dispose()
-                'A2.) update genre  of other items in tree view
-                'update HERE: select GENRES
 
                 MysqlDtGenres.Rows.Clear()
                 MysqlDtGenreslinkmovie.Rows.Clear()
                 MySqlDataAdapter10.Fill(MysqlDtGenres)
                 MySqlDataAdapter11.Fill(MysqlDtGenreslinkmovie)
 
-                'update HERE: select GENRELINK
-                'Loop it
 
                 trans = MysqlConn.BeginTransaction()
                 command.Transaction = trans
@@ -289,7 +280,6 @@ Partial Public Class MenuStrip
 
                 '----------------------------------------------
                 'retreive genres and repopulate datagridview------------------------------------
-                '3. refill treeview
                 TreeView1.Nodes.Clear()
                 fillTreeView_Frodo_Genres()
                 '----------------------------------------------
@@ -365,7 +355,6 @@ Partial Public Class MenuStrip
 
             '----------------------------------------------
             'retreive genres and repopulate datagridview------------------------------------
-            '3. refill treeview
             TreeView1.Nodes.Clear()
             fillTreeView_Frodo_Genres()
 
@@ -447,9 +436,6 @@ Partial Public Class MenuStrip
                     End If
                 Next
 
-                'A2.) update genre  of other items in tree view
-                'update HERE: select GENRELINK
-                'Loop it
                 trans1 = MysqlConn.BeginTransaction()
                 command.Transaction = trans1
                 command.CommandText = "DELETE FROM genrelinkmovie WHERE idGenre = ?idGenre AND idMovie = ?idMovie"

@@ -8,8 +8,6 @@ Partial Public Class MenuStrip
     Inherits System.Windows.Forms.Form
 
 
-    'declare sqlite
-
     'for genre tv shows
     Private Sub MenuClickhandler_SQLite_TV(sender As Object, e As EventArgs)
         ' Handles a genre menu item for TV shows. The sender's Tag holds the target genre id. A
