@@ -26,11 +26,11 @@ Partial Public Class MenuStrip
         Try
 
             Dim strIdGenre As String
-            Dim command As New SQLiteCommand, command1 As New SQLiteCommand
+            Dim command As New SQLiteCommand, linkCommand As New SQLiteCommand
 
             If Not TreeView1.SelectedNode Is Nothing Then
 
-                Dim strGenre As String = TreeView1.SelectedNode.Tag           'Selected node tag
+                Dim strNodeTag As String = TreeView1.SelectedNode.Tag           'Selected node tag
                 Dim strSelectedText As String = TreeView1.SelectedNode.Text   'Selected node text
                 Dim Index As Integer
 
@@ -40,10 +40,10 @@ Partial Public Class MenuStrip
                                     Select idShow = info(0),
                                            strGenreTVShow = info("c08")
 
-                If strGenre.Contains("|SETS") = True Then
+                If strNodeTag.Contains("|SETS") = True Then
 
-                    Index = strGenre.IndexOf("|")
-                    strIdGenre = strGenre.Substring(0, Index)
+                    Index = strNodeTag.IndexOf("|")
+                    strIdGenre = strNodeTag.Substring(0, Index)
 
                     ' Every show linked to the genre gets its genre text rewritten.
                     Dim query = From genre In MysqlDtGenreslinktvshow.Rows
@@ -60,29 +60,29 @@ Partial Public Class MenuStrip
                     For Each SelectedItemGenreLink In query
                         Dim strIdShow As String = SelectedItemGenreLink.idShow
 
-                        For Each Shows In (From entry In extractTvshow
+                        For Each showGenres In (From entry In extractTvshow
                                            Where entry.idShow = strIdShow
                                            Select entry.strGenreTVShow)
 
                             ' Text without "/" holds a single genre, which must be the one being
                             ' removed, so the Else branch writes Nothing.
-                            If Shows.ToString.Length > 0 And Shows.ToString().Contains("/") Then
+                            If showGenres.ToString.Length > 0 And showGenres.ToString().Contains("/") Then
                                 ' Removing the name leaves an empty slot. "Action / Drama /
                                 ' Comedy" without "Drama" becomes "Action /  / Comedy", and the
                                 ' next line collapses it to "Action / Comedy". Only the whole name
                                 ' is removed ("Dark Comedy" stays), without the tree's " (1 item)"
                                 ' suffix.
-                                Dim movieReplace As String = String.Join(" / ", Shows.ToString.Split(New String() {" / "}, StringSplitOptions.None).Select(Function(g) If(g = strSelectedText OrElse g & " (1 item)" = strSelectedText, "", g)))
-                                Dim movieReplaceEmpty As String = movieReplace.ToString.Replace("/  /", "/").Trim
-                                Dim movieReplaceEmptyFirst As String = movieReplaceEmpty.Substring(0, 1)
+                                Dim genreRemoved As String = String.Join(" / ", showGenres.ToString.Split(New String() {" / "}, StringSplitOptions.None).Select(Function(g) If(g = strSelectedText OrElse g & " (1 item)" = strSelectedText, "", g)))
+                                Dim genreCollapsed As String = genreRemoved.ToString.Replace("/  /", "/").Trim
+                                Dim firstChar As String = genreCollapsed.Substring(0, 1)
 
-                                Dim movieReplaceEmptyFirstCheck As String
+                                Dim withoutLeadingSlash As String
                                 ' Removing the first genre leaves a leading slash. " / Drama"
                                 ' trims to "/ Drama", which becomes "Drama".
-                                If movieReplaceEmptyFirst.Contains("/") Then
-                                    movieReplaceEmptyFirstCheck = movieReplaceEmpty.Substring(1, movieReplaceEmpty.Length - 1).Trim
+                                If firstChar.Contains("/") Then
+                                    withoutLeadingSlash = genreCollapsed.Substring(1, genreCollapsed.Length - 1).Trim
                                 Else
-                                    movieReplaceEmptyFirstCheck = movieReplaceEmpty
+                                    withoutLeadingSlash = genreCollapsed
                                 End If
 
                                 ' Removing the last genre leaves a trailing slash. "Action /" has
@@ -90,16 +90,16 @@ Partial Public Class MenuStrip
                                 ' dropped and the rest trimmed, giving "Action". This needs at
                                 ' least three characters, and shorter text raises an exception
                                 ' that goes to the Catch below.
-                                Dim movieReplaceEmptyLast As String = movieReplaceEmptyFirstCheck.Substring(movieReplaceEmptyFirstCheck.Length - 3, 3)
+                                Dim lastThreeChars As String = withoutLeadingSlash.Substring(withoutLeadingSlash.Length - 3, 3)
 
-                                Dim movieReplaceEmptyLastcheck As String
-                                If movieReplaceEmptyLast.Contains("/") Then
-                                    movieReplaceEmptyLastcheck = movieReplaceEmptyFirstCheck.Substring(0, movieReplaceEmptyFirstCheck.Length - 1).Trim
+                                Dim withoutTrailingSlash As String
+                                If lastThreeChars.Contains("/") Then
+                                    withoutTrailingSlash = withoutLeadingSlash.Substring(0, withoutLeadingSlash.Length - 1).Trim
                                 Else
-                                    movieReplaceEmptyLastcheck = movieReplaceEmptyFirstCheck
+                                    withoutTrailingSlash = withoutLeadingSlash
                                 End If
 
-                                command.Parameters.AddWithValue("@c08", movieReplaceEmptyLastcheck)
+                                command.Parameters.AddWithValue("@c08", withoutTrailingSlash)
                                 command.Parameters.AddWithValue("@idShow", SelectedItemGenreLink.idShow)
                                 command.ExecuteNonQuery()
                                 ' The same command is reused for every row, so its parameters are
@@ -137,22 +137,22 @@ Partial Public Class MenuStrip
                 End If
 
 
-                If strGenre.Contains("|ITEMS") = True Then
+                If strNodeTag.Contains("|ITEMS") = True Then
 
 
                     ' For an ITEMS node, the parent is the genre node. Its Text is the genre name
                     ' to strip, and its Tag holds the genre id. A node with no parent makes this
                     ' line throw.
                     Dim strParentTitle As String = TreeView1.SelectedNode.Parent.Text
-                    Index = strGenre.IndexOf("|")
+                    Index = strNodeTag.IndexOf("|")
                     ' Here the id before "|" is the show id, not a genre id, despite the variable
                     ' name.
-                    strIdGenre = strGenre.Substring(0, Index)
+                    strIdGenre = strNodeTag.Substring(0, Index)
 
-                    Dim query = From idshow In MysqlDtTVShow.Rows
-                                Where CInt(idshow(0)) = strIdGenre
-                                Select idMovie = idshow(0),
-                                       genremovie = idshow("c08")
+                    Dim query = From showRow In MysqlDtTVShow.Rows
+                                Where CInt(showRow(0)) = strIdGenre
+                                Select idShow = showRow(0),
+                                       genreShow = showRow("c08")
 
                     transaction = SQLconnect.BeginTransaction()
                     command.Transaction = transaction
@@ -163,27 +163,27 @@ Partial Public Class MenuStrip
                         For Each Item In query
 
                             If Item.ToString.Length > 0 And Item.ToString().Contains("/") Then
-                                Dim movieReplace As String = String.Join(" / ", Item.genremovie.ToString.Split(New String() {" / "}, StringSplitOptions.None).Select(Function(g) If(g = strParentTitle OrElse g & " (1 item)" = strParentTitle, "", g)))
-                                Dim movieReplaceEmpty As String = movieReplace.ToString.Replace("/  /", "/").Trim
-                                Dim movieReplaceEmptyFirst As String = movieReplaceEmpty.Substring(0, 1)
+                                Dim genreRemoved As String = String.Join(" / ", Item.genreShow.ToString.Split(New String() {" / "}, StringSplitOptions.None).Select(Function(g) If(g = strParentTitle OrElse g & " (1 item)" = strParentTitle, "", g)))
+                                Dim genreCollapsed As String = genreRemoved.ToString.Replace("/  /", "/").Trim
+                                Dim firstChar As String = genreCollapsed.Substring(0, 1)
 
-                                Dim movieReplaceEmptyFirstCheck As String
-                                If movieReplaceEmptyFirst.Contains("/") Then
-                                    movieReplaceEmptyFirstCheck = movieReplaceEmpty.Substring(1, movieReplaceEmpty.Length - 1).Trim
+                                Dim withoutLeadingSlash As String
+                                If firstChar.Contains("/") Then
+                                    withoutLeadingSlash = genreCollapsed.Substring(1, genreCollapsed.Length - 1).Trim
                                 Else
-                                    movieReplaceEmptyFirstCheck = movieReplaceEmpty
+                                    withoutLeadingSlash = genreCollapsed
                                 End If
 
-                                Dim movieReplaceEmptyLast As String = movieReplaceEmptyFirstCheck.Substring(movieReplaceEmptyFirstCheck.Length - 3, 3)
+                                Dim lastThreeChars As String = withoutLeadingSlash.Substring(withoutLeadingSlash.Length - 3, 3)
 
-                                Dim movieReplaceEmptyLastcheck As String
-                                If movieReplaceEmptyLast.Contains("/") Then
-                                    movieReplaceEmptyLastcheck = movieReplaceEmptyFirstCheck.Substring(0, movieReplaceEmptyFirstCheck.Length - 1).Trim
+                                Dim withoutTrailingSlash As String
+                                If lastThreeChars.Contains("/") Then
+                                    withoutTrailingSlash = withoutLeadingSlash.Substring(0, withoutLeadingSlash.Length - 1).Trim
                                 Else
-                                    movieReplaceEmptyLastcheck = movieReplaceEmptyFirstCheck
+                                    withoutTrailingSlash = withoutLeadingSlash
                                 End If
 
-                                command.Parameters.AddWithValue("@c08", movieReplaceEmptyLastcheck)
+                                command.Parameters.AddWithValue("@c08", withoutTrailingSlash)
                                 command.Parameters.AddWithValue("@idShow", strIdGenre)
                                 command.ExecuteNonQuery()
                                 command.Parameters.Clear()
@@ -198,21 +198,20 @@ Partial Public Class MenuStrip
                         transaction.Dispose()
 
                         Dim transaction1 As SQLiteTransaction = SQLconnect.BeginTransaction()
-                        command1.Transaction = transaction1
+                        linkCommand.Transaction = transaction1
                         ' Only the link between this one show and the parent genre is removed.
                         ' Other shows keep the genre.
-                        command1.CommandText = "DELETE FROM genrelinktvshow WHERE idGenre = @idGenre AND idShow = @idShow"
-                        command1.Connection = SQLconnect
+                        linkCommand.CommandText = "DELETE FROM genrelinktvshow WHERE idGenre = @idGenre AND idShow = @idShow"
+                        linkCommand.Connection = SQLconnect
 
-                    Dim SQlGenre As String = TreeView1.SelectedNode.Parent.Tag
-                    Dim Index1 As Integer = TreeView1.SelectedNode.Parent.Tag.IndexOf("|")
+                    Dim parentIndex As Integer = TreeView1.SelectedNode.Parent.Tag.IndexOf("|")
                     ' The genre id is the part of the parent tag before the first "|".
-                    Dim SQLGenreString As String = TreeView1.SelectedNode.Parent.Tag.Substring(0, Index1)
+                    Dim strParentIdGenre As String = TreeView1.SelectedNode.Parent.Tag.Substring(0, parentIndex)
 
-                    command1.Parameters.AddWithValue("@idGenre", SQLGenreString)
-                        command1.Parameters.AddWithValue("@idShow", strIdGenre)
-                        command1.ExecuteNonQuery()
-                        command1.Parameters.Clear()
+                    linkCommand.Parameters.AddWithValue("@idGenre", strParentIdGenre)
+                        linkCommand.Parameters.AddWithValue("@idShow", strIdGenre)
+                        linkCommand.ExecuteNonQuery()
+                        linkCommand.Parameters.Clear()
                         transaction1.Commit() 'commit transaction
                         transaction1.Dispose() 'dispose transaction
 
@@ -234,7 +233,7 @@ Partial Public Class MenuStrip
                     fillTreeView_Frodo_Genres_TV()
                 End If
 
-                strGenre = Nothing
+                strNodeTag = Nothing
                 Index = 0
                 strIdGenre = Nothing
             End If
@@ -261,7 +260,7 @@ Partial Public Class MenuStrip
 
             If Not TreeView1.SelectedNode Is Nothing Then
 
-                Dim strGenre As String = TreeView1.SelectedNode.Tag           'Selected node tag
+                Dim strNodeTag As String = TreeView1.SelectedNode.Tag           'Selected node tag
                 Dim strSelectedText As String = TreeView1.SelectedNode.Text   'Selected node text
                 Dim Index As Integer
 
@@ -270,11 +269,11 @@ Partial Public Class MenuStrip
                                            strGenreMovie = info("c14")
 
 
-                If strGenre.Contains("|SETS") = True Then
+                If strNodeTag.Contains("|SETS") = True Then
 
 
-                    Index = strGenre.IndexOf("|")
-                    strIdGenre = strGenre.Substring(0, Index)
+                    Index = strNodeTag.IndexOf("|")
+                    strIdGenre = strNodeTag.Substring(0, Index)
 
                     Dim query = From genre In MysqlDtGenreslinkmovie.Rows
                                 Where genre("idGenre") = strIdGenre
@@ -291,41 +290,41 @@ Partial Public Class MenuStrip
                         For Each SelectedItemGenreLink In query
                         Dim strIdMovie As String = SelectedItemGenreLink.idMovie
 
-                        For Each Shows In (From entry In extractMovie
+                        For Each movieGenres In (From entry In extractMovie
                                            Where entry.idMovie = strIdMovie
                                            Select entry.strGenreMovie)
 
                             ' Text without "/" holds only the genre being removed, so the Else
                             ' branch writes Nothing.
-                            If Shows.ToString.Length > 0 And Shows.ToString().Contains("/") Then
+                            If movieGenres.ToString.Length > 0 And movieGenres.ToString().Contains("/") Then
                                 ' "Action / Drama / Comedy" without "Drama" becomes "Action /  /
                                 ' Comedy", and the next line collapses it to "Action / Comedy".
                                 ' Only the whole name is removed ("Dark Comedy" stays), without
                                 ' the tree's " (1 item)" suffix.
-                                Dim movieReplace As String = String.Join(" / ", Shows.ToString.Split(New String() {" / "}, StringSplitOptions.None).Select(Function(g) If(g = strSelectedText OrElse g & " (1 item)" = strSelectedText, "", g)))
-                                Dim movieReplaceEmpty As String = movieReplace.ToString.Replace("/  /", "/").Trim
-                                Dim movieReplaceEmptyFirst As String = movieReplaceEmpty.Substring(0, 1)
+                                Dim genreRemoved As String = String.Join(" / ", movieGenres.ToString.Split(New String() {" / "}, StringSplitOptions.None).Select(Function(g) If(g = strSelectedText OrElse g & " (1 item)" = strSelectedText, "", g)))
+                                Dim genreCollapsed As String = genreRemoved.ToString.Replace("/  /", "/").Trim
+                                Dim firstChar As String = genreCollapsed.Substring(0, 1)
 
-                                Dim movieReplaceEmptyFirstCheck As String
-                                If movieReplaceEmptyFirst.Contains("/") Then
-                                    movieReplaceEmptyFirstCheck = movieReplaceEmpty.Substring(1, movieReplaceEmpty.Length - 1).Trim
+                                Dim withoutLeadingSlash As String
+                                If firstChar.Contains("/") Then
+                                    withoutLeadingSlash = genreCollapsed.Substring(1, genreCollapsed.Length - 1).Trim
                                 Else
-                                    movieReplaceEmptyFirstCheck = movieReplaceEmpty
+                                    withoutLeadingSlash = genreCollapsed
                                 End If
 
                                 ' If any of the last three characters is "/", only the last
                                 ' character is dropped. "Action /" becomes "Action". Text shorter
                                 ' than three characters throws into the Catch below.
-                                Dim movieReplaceEmptyLast As String = movieReplaceEmptyFirstCheck.Substring(movieReplaceEmptyFirstCheck.Length - 3, 3)
+                                Dim lastThreeChars As String = withoutLeadingSlash.Substring(withoutLeadingSlash.Length - 3, 3)
 
-                                Dim movieReplaceEmptyLastcheck As String
-                                If movieReplaceEmptyLast.Contains("/") Then
-                                    movieReplaceEmptyLastcheck = movieReplaceEmptyFirstCheck.Substring(0, movieReplaceEmptyFirstCheck.Length - 1).Trim
+                                Dim withoutTrailingSlash As String
+                                If lastThreeChars.Contains("/") Then
+                                    withoutTrailingSlash = withoutLeadingSlash.Substring(0, withoutLeadingSlash.Length - 1).Trim
                                 Else
-                                    movieReplaceEmptyLastcheck = movieReplaceEmptyFirstCheck
+                                    withoutTrailingSlash = withoutLeadingSlash
                                 End If
 
-                                command.Parameters.AddWithValue("?c14", movieReplaceEmptyLastcheck)
+                                command.Parameters.AddWithValue("?c14", withoutTrailingSlash)
                                 command.Parameters.AddWithValue("?idMovie", SelectedItemGenreLink.idMovie)
                                 command.ExecuteNonQuery()
                                 command.Parameters.Clear()
@@ -360,13 +359,13 @@ Partial Public Class MenuStrip
                 End If
 
 
-                If strGenre.Contains("|ITEMS") = True Then
+                If strNodeTag.Contains("|ITEMS") = True Then
 
 
                     Dim strParentTitle As String = TreeView1.SelectedNode.Parent.Text
-                    Index = strGenre.IndexOf("|")
+                    Index = strNodeTag.IndexOf("|")
                     ' In the ITEMS case, the part before "|" is the movie id.
-                    strIdGenre = strGenre.Substring(0, Index)
+                    strIdGenre = strNodeTag.Substring(0, Index)
 
                     ' Only the cached row for this movie is read. CInt compares the ids as
                     ' numbers.
@@ -383,27 +382,27 @@ Partial Public Class MenuStrip
                     For Each Item In query
 
                         If Item.ToString.Length > 0 And Item.ToString().Contains("/") Then
-                            Dim movieReplace As String = String.Join(" / ", Item.genremovie.ToString.Split(New String() {" / "}, StringSplitOptions.None).Select(Function(g) If(g = strParentTitle OrElse g & " (1 item)" = strParentTitle, "", g)))
-                            Dim movieReplaceEmpty As String = movieReplace.ToString.Replace("/  /", "/").Trim
-                            Dim movieReplaceEmptyFirst As String = movieReplaceEmpty.Substring(0, 1)
+                            Dim genreRemoved As String = String.Join(" / ", Item.genremovie.ToString.Split(New String() {" / "}, StringSplitOptions.None).Select(Function(g) If(g = strParentTitle OrElse g & " (1 item)" = strParentTitle, "", g)))
+                            Dim genreCollapsed As String = genreRemoved.ToString.Replace("/  /", "/").Trim
+                            Dim firstChar As String = genreCollapsed.Substring(0, 1)
 
-                            Dim movieReplaceEmptyFirstCheck As String
-                            If movieReplaceEmptyFirst.Contains("/") Then
-                                movieReplaceEmptyFirstCheck = movieReplaceEmpty.Substring(1, movieReplaceEmpty.Length - 1).Trim
+                            Dim withoutLeadingSlash As String
+                            If firstChar.Contains("/") Then
+                                withoutLeadingSlash = genreCollapsed.Substring(1, genreCollapsed.Length - 1).Trim
                             Else
-                                movieReplaceEmptyFirstCheck = movieReplaceEmpty
+                                withoutLeadingSlash = genreCollapsed
                             End If
 
-                            Dim movieReplaceEmptyLast As String = movieReplaceEmptyFirstCheck.Substring(movieReplaceEmptyFirstCheck.Length - 3, 3)
+                            Dim lastThreeChars As String = withoutLeadingSlash.Substring(withoutLeadingSlash.Length - 3, 3)
 
-                            Dim movieReplaceEmptyLastcheck As String
-                            If movieReplaceEmptyLast.Contains("/") Then
-                                movieReplaceEmptyLastcheck = movieReplaceEmptyFirstCheck.Substring(0, movieReplaceEmptyFirstCheck.Length - 1).Trim
+                            Dim withoutTrailingSlash As String
+                            If lastThreeChars.Contains("/") Then
+                                withoutTrailingSlash = withoutLeadingSlash.Substring(0, withoutLeadingSlash.Length - 1).Trim
                             Else
-                                movieReplaceEmptyLastcheck = movieReplaceEmptyFirstCheck
+                                withoutTrailingSlash = withoutLeadingSlash
                             End If
 
-                            command.Parameters.AddWithValue("?c14", movieReplaceEmptyLastcheck)
+                            command.Parameters.AddWithValue("?c14", withoutTrailingSlash)
                             command.Parameters.AddWithValue("?idMovie", strIdGenre)
                             command.ExecuteNonQuery()
                             command.Parameters.Clear()
@@ -424,12 +423,11 @@ Partial Public Class MenuStrip
                     ' node's tag, is deleted.
                     command1.CommandText = "DELETE FROM genrelinkmovie WHERE idGenre = ?idGenre AND idMovie = ?idMovie"
                     command1.Connection = MysqlConn
-                    Dim SQlGenre As String = TreeView1.SelectedNode.Parent.Tag
-                    Dim Index1 As Integer = TreeView1.SelectedNode.Parent.Tag.IndexOf("|")
-                    Dim SQLGenreString As String = TreeView1.SelectedNode.Parent.Tag.Substring(0, Index1)
+                    Dim parentIndex As Integer = TreeView1.SelectedNode.Parent.Tag.IndexOf("|")
+                    Dim strParentIdGenre As String = TreeView1.SelectedNode.Parent.Tag.Substring(0, parentIndex)
 
 
-                    command1.Parameters.AddWithValue("?idGenre", SQLGenreString)
+                    command1.Parameters.AddWithValue("?idGenre", strParentIdGenre)
                         command1.Parameters.AddWithValue("?idMovie", strIdGenre)
                         command1.ExecuteNonQuery()
                         command1.Parameters.Clear()
@@ -455,7 +453,7 @@ Partial Public Class MenuStrip
                     fillTreeView_Frodo_Genres()
                 End If
 
-                strGenre = Nothing
+                strNodeTag = Nothing
                 Index = 0
                 strIdGenre = Nothing
             End If
