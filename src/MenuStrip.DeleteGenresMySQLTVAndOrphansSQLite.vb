@@ -23,18 +23,18 @@ Partial Public Class MenuStrip
                 If tag.Contains("|SETS") Then
                     Index = tag.IndexOf("|")
                     genre_id = tag.Substring(0, Index)
-                    Dim SetsItems = From DbRow As DataRow In MysqlDtGenreslinktvshow.Rows Where DbRow("idgenre") = genre_id Select idShow = DbRow("idshow"), gen_id = DbRow("idgenre")
+                    Dim genreLinks = From DbRow As DataRow In MysqlDtGenreslinktvshow.Rows Where DbRow("idgenre") = genre_id Select idShow = DbRow("idshow"), gen_id = DbRow("idgenre")
                     ' All c08 updates for this genre share one transaction, which is committed
                     ' only after both loops finish.
                     trans = MysqlConn.BeginTransaction()
                     command.Transaction = trans
                     command.CommandText = "UPDATE tvshow SET c08 = ?c08 WHERE idShow = ?idShow"
                     command.Connection = MysqlConn
-                    For Each i In SetsItems
+                    For Each i In genreLinks
                         Dim idshow As String = i.idShow
-                        Dim genresetjoin = From row In tvShowList Where row.idShow = idshow Select row.c08
+                        Dim showGenres = From row In tvShowList Where row.idShow = idshow Select row.c08
 
-                        For Each genreitem In genresetjoin
+                        For Each genreitem In showGenres
                             ' Worked example: c08 "Drama / Comedy / Horror" minus "Comedy" gives
                             ' "Drama /  / Horror", which the "/  /" replace turns into "Drama /
                             ' Horror". If the genre comes first, " / Drama" trims to "/ Drama" and
@@ -43,29 +43,29 @@ Partial Public Class MenuStrip
                             ' removed ("Dark Comedy" stays), without the tree's " (1 item)" suffix.
                             If genreitem.ToString.Length > 0 And genreitem.ToString.Contains("/") Then
 
-                                Dim cCut As String
-                                cCut = String.Join(" / ", genreitem.ToString.Split(New String() {" / "}, StringSplitOptions.None).Select(Function(g) If(g = genre OrElse g & " (1 item)" = genre, "", g)))
-                                Dim tempStr As String
-                                tempStr = cCut.ToString.Replace("/  /", "/").Trim
+                                Dim genreRemoved As String
+                                genreRemoved = String.Join(" / ", genreitem.ToString.Split(New String() {" / "}, StringSplitOptions.None).Select(Function(g) If(g = genre OrElse g & " (1 item)" = genre, "", g)))
+                                Dim genreCollapsed As String
+                                genreCollapsed = genreRemoved.ToString.Replace("/  /", "/").Trim
 
-                                Dim tempSubstring As String
-                                Dim tempSubstring1 As String
-                                tempSubstring = tempStr.Substring(0, 1)
-                                If tempSubstring.Contains("/") Then
-                                    tempSubstring1 = tempStr.Substring(1, tempStr.Length - 1).Trim
-                                Else : tempSubstring1 = tempStr
+                                Dim firstChar As String
+                                Dim withoutLeadingSlash As String
+                                firstChar = genreCollapsed.Substring(0, 1)
+                                If firstChar.Contains("/") Then
+                                    withoutLeadingSlash = genreCollapsed.Substring(1, genreCollapsed.Length - 1).Trim
+                                Else : withoutLeadingSlash = genreCollapsed
                                 End If
-                                Dim tempSubstring3, tempSubstring4 As String
+                                Dim lastThreeChars, withoutTrailingSlash As String
                                 ' This needs at least three characters. A shorter string throws,
                                 ' and the outer Catch ends the whole run.
-                                tempSubstring3 = tempSubstring1.Substring(tempSubstring1.Length - 3, 3)
-                                If tempSubstring3.Contains("/") Then
-                                    tempSubstring4 = tempSubstring1.Substring(0, tempSubstring1.Length - 1).Trim
-                                Else : tempSubstring4 = tempSubstring1
+                                lastThreeChars = withoutLeadingSlash.Substring(withoutLeadingSlash.Length - 3, 3)
+                                If lastThreeChars.Contains("/") Then
+                                    withoutTrailingSlash = withoutLeadingSlash.Substring(0, withoutLeadingSlash.Length - 1).Trim
+                                Else : withoutTrailingSlash = withoutLeadingSlash
                                 End If
                                 ' Parameters are cleared after each execute so the same names can
                                 ' be added again for the next show.
-                                command.Parameters.AddWithValue("?c08", tempSubstring4)
+                                command.Parameters.AddWithValue("?c08", withoutTrailingSlash)
                                 command.Parameters.AddWithValue("?idShow", (i.idShow))
                                 command.ExecuteNonQuery()
                                 command.Parameters.Clear()
@@ -96,38 +96,38 @@ Partial Public Class MenuStrip
                 ' In this branch genre_id holds the show id, since it is bound to ?idShow below.
                 ' The genre id and genre name come from the parent node.
                 If tag.Contains("|ITEMS") Then
-                    Dim genre_name, Parent As String
+                    Dim genre_name As String
                     genre_name = TreeView1.SelectedNode.Parent.Text
                     Index = tag.IndexOf("|")
                     genre_id = tag.Substring(0, Index)
 
 
-                    Dim MysqlDTTVSHOWJoin = From item As DataRow In MysqlDtTVShow.Rows Where item("idshow") = genre_id Select idShow = item("idshow"), genreshow = item("c08")
+                    Dim showRows = From item As DataRow In MysqlDtTVShow.Rows Where item("idshow") = genre_id Select idShow = item("idshow"), genreshow = item("c08")
 
                     trans = MysqlConn.BeginTransaction()
                     command.Transaction = trans
                     command.CommandText = "UPDATE tvshow SET c08 = ?c08 WHERE idShow = ?idShow"
                     command.Connection = MysqlConn
 
-                    For Each item In MysqlDTTVSHOWJoin
+                    For Each item In showRows
                         If item.ToString.Length > 0 And item.ToString.Contains("/") Then
-                            Dim cCut As String
-                            cCut = String.Join(" / ", item.genreshow.ToString.Split(New String() {" / "}, StringSplitOptions.None).Select(Function(g) If(g = genre_name OrElse g & " (1 item)" = genre_name, "", g)))
-                            Dim tempStr As String
-                            tempStr = cCut.ToString.Replace("/  /", "/").Trim
-                            Dim tempSubstring, tempSubstring1 As String
-                            tempSubstring = tempStr.Substring(0, 1)
-                            If tempSubstring.Contains("/") Then
-                                tempSubstring1 = tempStr.Substring(1, tempStr.Length - 1).Trim
-                            Else : tempSubstring1 = tempStr
+                            Dim genreRemoved As String
+                            genreRemoved = String.Join(" / ", item.genreshow.ToString.Split(New String() {" / "}, StringSplitOptions.None).Select(Function(g) If(g = genre_name OrElse g & " (1 item)" = genre_name, "", g)))
+                            Dim genreCollapsed As String
+                            genreCollapsed = genreRemoved.ToString.Replace("/  /", "/").Trim
+                            Dim firstChar, withoutLeadingSlash As String
+                            firstChar = genreCollapsed.Substring(0, 1)
+                            If firstChar.Contains("/") Then
+                                withoutLeadingSlash = genreCollapsed.Substring(1, genreCollapsed.Length - 1).Trim
+                            Else : withoutLeadingSlash = genreCollapsed
                             End If
-                            Dim tempSubstring3, tempSubstring4 As String
-                            tempSubstring3 = tempSubstring1.Substring(tempSubstring1.Length - 3, 3)
-                            If tempSubstring3.Contains("/") Then
-                                tempSubstring4 = tempSubstring1.Substring(0, tempSubstring1.Length - 1).Trim
-                            Else : tempSubstring4 = tempSubstring1
+                            Dim lastThreeChars, withoutTrailingSlash As String
+                            lastThreeChars = withoutLeadingSlash.Substring(withoutLeadingSlash.Length - 3, 3)
+                            If lastThreeChars.Contains("/") Then
+                                withoutTrailingSlash = withoutLeadingSlash.Substring(0, withoutLeadingSlash.Length - 1).Trim
+                            Else : withoutTrailingSlash = withoutLeadingSlash
                             End If
-                            command.Parameters.AddWithValue("?c08", tempSubstring4)
+                            command.Parameters.AddWithValue("?c08", withoutTrailingSlash)
                             command.Parameters.AddWithValue("?idShow", (genre_id))
                             command.ExecuteNonQuery()
                             command.Parameters.Clear()
@@ -149,12 +149,11 @@ Partial Public Class MenuStrip
                     command1.Connection = MysqlConn
                     ' The parent tag must also contain "|". If it does not, IndexOf returns -1 and
                     ' Substring throws.
-                    Parent = TreeView1.SelectedNode.Parent.Tag
-                    Dim Index1 As Integer
-                    Index1 = TreeView1.SelectedNode.Parent.Tag.IndexOf("|")
-                    Dim genre_id1 As String
-                    genre_id1 = TreeView1.SelectedNode.Parent.Tag.Substring(0, Index1)
-                    command1.Parameters.AddWithValue("?idGenre", genre_id1)
+                    Dim parentIndex As Integer
+                    parentIndex = TreeView1.SelectedNode.Parent.Tag.IndexOf("|")
+                    Dim parentGenreId As String
+                    parentGenreId = TreeView1.SelectedNode.Parent.Tag.Substring(0, parentIndex)
+                    command1.Parameters.AddWithValue("?idGenre", parentGenreId)
                     command1.Parameters.AddWithValue("?idShow", genre_id)
                     command1.ExecuteNonQuery()
                     command1.Parameters.Clear()
@@ -191,19 +190,19 @@ Partial Public Class MenuStrip
     ''' in message boxes and deletes nothing.
     ''' </summary>
     Private Sub cleanOrphans_Sets_Frodo()
-        Dim setsList1 = From morow As DataRow In MysqlDtMovies.Rows Select idshow = morow("c18"), c01 = morow("c01"), c08 = morow("c08")
-        Dim setsList0 = From DBRow As DataRow In MysqlDtSets.Rows Select idSt = DBRow("idset"), setName = DBRow("strSet")
+        Dim movieRowList = From movieRow As DataRow In MysqlDtMovies.Rows Select c18 = movieRow("c18"), c01 = movieRow("c01"), c08 = movieRow("c08")
+        Dim setList = From DBRow As DataRow In MysqlDtSets.Rows Select idSet = DBRow("idset"), setName = DBRow("strSet")
 
-        Dim setmoviejoin = From m In setsList0 Join movieList In setsList1 On m.idSt Equals movieList.idshow Select m.idSt, m.setName, movieList.idshow
+        Dim setmoviejoin = From m In setList Join movieList In movieRowList On m.idSet Equals movieList.c18 Select m.idSet, m.setName, movieList.c18
         MsgBox("setmoviejoin = " & setmoviejoin.Count)
         ' Group Join with DefaultIfEmpty is a left outer join. A set with no movie gets Nothing
         ' for joined, hence the ?. below.
-        Dim leftjoin = From sets In setsList0 Group Join movies In setmoviejoin On movies.idSt Equals sets.idSt Into g = Group From joined In g.DefaultIfEmpty
+        Dim leftjoin = From sets In setList Group Join movies In setmoviejoin On movies.idSet Equals sets.idSet Into g = Group From joined In g.DefaultIfEmpty
         MsgBox("leftjoin = " & leftjoin.Count)
-        Dim emptyset = From l In leftjoin Where String.IsNullOrWhiteSpace(l.joined?.idshow) Select l.sets
+        Dim emptyset = From l In leftjoin Where String.IsNullOrWhiteSpace(l.joined?.c18) Select l.sets
         MsgBox("emptyset = " & emptyset.Count)
         For Each e In emptyset
-            MsgBox(e.idSt)
+            MsgBox(e.idSet)
         Next
 
     End Sub
@@ -265,12 +264,12 @@ Partial Public Class MenuStrip
         Try
             Dim command As SQLiteCommand = New SQLiteCommand
             Dim genreList0 = From DBRow As DataRow In MysqlDtGenres.Rows Order By DBRow("idgenre") Select idgenre = DBRow("idgenre"), value = DBRow("strGenre")
-            Dim genreMovieList0 = From DbRow As DataRow In MysqlDtGenreslinktvshow.Rows Select idgenre = DbRow("idgenre"), idmovie = DbRow("idshow")
-            Dim genremovieleftjoin = From g In genreList0 Group Join gm In genreMovieList0 On gm.idgenre Equals g.idgenre Into g1 = Group From g2 In g1.DefaultIfEmpty
-            Dim emptygenreList = From l In genremovieleftjoin Where String.IsNullOrWhiteSpace(l?.g2?.idgenre) AndAlso MysqlDtGenreslinkmovie.Select("idGenre = " & l.g.idgenre).Length = 0 Select l.g
+            Dim genreShowList0 = From DbRow As DataRow In MysqlDtGenreslinktvshow.Rows Select idgenre = DbRow("idgenre"), idmovie = DbRow("idshow")
+            Dim genreshowleftjoin = From g In genreList0 Group Join gm In genreShowList0 On gm.idgenre Equals g.idgenre Into g1 = Group From g2 In g1.DefaultIfEmpty
+            Dim emptygenreList = From l In genreshowleftjoin Where String.IsNullOrWhiteSpace(l?.g2?.idgenre) AndAlso MysqlDtGenreslinkmovie.Select("idGenre = " & l.g.idgenre).Length = 0 Select l.g
 
-            Dim moviegenreleftjoin = From h In genreMovieList0 Group Join gn In genreList0 On h.idgenre Equals gn.idgenre Into h1 = Group From g2 In h1.DefaultIfEmpty
-            Dim emptygenremovieList = From l In moviegenreleftjoin Where String.IsNullOrWhiteSpace(l?.g2?.idgenre) Select l.h
+            Dim showgenreleftjoin = From h In genreShowList0 Group Join gn In genreList0 On h.idgenre Equals gn.idgenre Into h1 = Group From g2 In h1.DefaultIfEmpty
+            Dim emptygenreshowList = From l In showgenreleftjoin Where String.IsNullOrWhiteSpace(l?.g2?.idgenre) Select l.h
 
             Dim trans As SQLiteTransaction
             trans = SQLconnect.BeginTransaction()
@@ -289,7 +288,7 @@ Partial Public Class MenuStrip
             command.Transaction = trans
             command.CommandText = "DELETE FROM genrelinktvshow WHERE idGenre = @idGenre"
             command.Connection = SQLconnect
-            For Each i In emptygenremovieList
+            For Each i In emptygenreshowList
                 command.Parameters.AddWithValue("@idGenre", i.idgenre)
                 command.ExecuteNonQuery()
                 command.Parameters.Clear()
