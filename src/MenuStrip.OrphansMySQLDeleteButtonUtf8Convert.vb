@@ -30,11 +30,11 @@ Partial Public Class MenuStrip
             ' the deletes below don't change what they return. Genres deleted in the first loop
             ' had no links, so they never show up in the second. Order By only sets the order of
             ' the deletes.
-            Dim query = From i As DataRow In MysqlDtGenres.Rows
+            Dim genreIds = From i As DataRow In MysqlDtGenres.Rows
                                 Order By i("strGenre")
                                 Select New With {.idgenre = i("idGenre")}
 
-            Dim query2 = From j As DataRow In MysqlDtGenreslinkmovie.Rows
+            Dim linkIds = From j As DataRow In MysqlDtGenreslinkmovie.Rows
                                        Select New With {.idgenre = j("idGenre")}
 
 
@@ -42,8 +42,8 @@ Partial Public Class MenuStrip
             ' yields Nothing for a genre without links, and only those pass the filter. The key is
             ' the boxed column value compared with Equals, so both tables must return idGenre as
             ' the same .NET type, or no ids match.
-            Dim query3 = From i In query
-                         Group Join j In query2 On i.idgenre Equals j.idgenre Into grp = Group
+            Dim unusedGenres = From i In genreIds
+                         Group Join j In linkIds On i.idgenre Equals j.idgenre Into grp = Group
                          From p In grp.DefaultIfEmpty()
                          Where p Is Nothing AndAlso MysqlDtGenreslinktvshow.Select("idGenre = " & i.idgenre).Length = 0
                          Select i
@@ -53,8 +53,8 @@ Partial Public Class MenuStrip
             ' Reverse anti-join: link rows whose idGenre is not in the genre table. A genre id
             ' linked several times appears once per link row, so the same DELETE can run more than
             ' once, and the later runs remove nothing.
-            Dim query4 = From j In query2
-                         Group Join i In query On j.idgenre Equals i.idgenre Into grp = Group
+            Dim orphanLinks = From j In linkIds
+                         Group Join i In genreIds On j.idgenre Equals i.idgenre Into grp = Group
                          From p In grp.DefaultIfEmpty()
                          Where p Is Nothing
                          Select j
@@ -69,7 +69,7 @@ Partial Public Class MenuStrip
             command.CommandText = "DELETE FROM genre WHERE idGenre = ?idGenre"
             command.Connection = MysqlConn
 
-            For Each row In query3
+            For Each row In unusedGenres
                 command.Parameters.AddWithValue("?idGenre", row.idgenre)
                 command.ExecuteNonQuery()
                 ' Clearing after each row keeps the next AddWithValue from adding a second
@@ -86,7 +86,7 @@ Partial Public Class MenuStrip
             command.CommandText = "DELETE FROM genrelinkmovie WHERE idGenre = ?idGenre"
             command.Connection = MysqlConn
 
-            For Each row In query4
+            For Each row In orphanLinks
                 command.Parameters.AddWithValue("?idGenre", row.idgenre)
                 command.ExecuteNonQuery()
                 command.Parameters.Clear()
@@ -110,24 +110,24 @@ Partial Public Class MenuStrip
         Try
 
 
-            Dim query = From i As DataRow In MysqlDtGenres.Rows
+            Dim genreIds = From i As DataRow In MysqlDtGenres.Rows
                                 Order By i("strGenre")
                                 Select New With {.idgenre = i("idGenre")}
 
-            Dim query2 = From j As DataRow In MysqlDtGenreslinktvshow.Rows
+            Dim linkIds = From j As DataRow In MysqlDtGenreslinktvshow.Rows
                                        Select New With {.idgenre = j("idGenre")}
 
 
-            Dim query3 = From i In query
-                         Group Join j In query2 On i.idgenre Equals j.idgenre Into grp = Group
+            Dim unusedGenres = From i In genreIds
+                         Group Join j In linkIds On i.idgenre Equals j.idgenre Into grp = Group
                          From p In grp.DefaultIfEmpty()
                          Where p Is Nothing AndAlso MysqlDtGenreslinkmovie.Select("idGenre = " & i.idgenre).Length = 0
                          Select i
 
 
 
-            Dim query4 = From j In query2
-                         Group Join i In query On j.idgenre Equals i.idgenre Into grp = Group
+            Dim orphanLinks = From j In linkIds
+                         Group Join i In genreIds On j.idgenre Equals i.idgenre Into grp = Group
                          From p In grp.DefaultIfEmpty()
                          Where p Is Nothing
                          Select j
@@ -140,7 +140,7 @@ Partial Public Class MenuStrip
             command.CommandText = "DELETE FROM genre WHERE idGenre = ?idGenre"
             command.Connection = MysqlConn
 
-            For Each row In query3
+            For Each row In unusedGenres
                 command.Parameters.AddWithValue("?idGenre", row.idgenre)
                 command.ExecuteNonQuery()
                 command.Parameters.Clear()
@@ -155,7 +155,7 @@ Partial Public Class MenuStrip
             command.CommandText = "DELETE FROM genrelinktvshow WHERE idGenre = ?idGenre"
             command.Connection = MysqlConn
 
-            For Each row In query4
+            For Each row In orphanLinks
                 command.Parameters.AddWithValue("?idGenre", row.idgenre)
                 command.ExecuteNonQuery()
                 command.Parameters.Clear()
@@ -181,28 +181,28 @@ Partial Public Class MenuStrip
 
             Dim idGenre As String
             Dim pos As Integer
-            Dim nodeName As String
+            Dim nodeTag As String
             If Me.TreeView1.SelectedNode Is Nothing = False Then
 
 
-                nodeName = CStr(Me.TreeView1.SelectedNode.Tag)
+                nodeTag = CStr(Me.TreeView1.SelectedNode.Tag)
                 ' The node Tag has the form "<id>|SETS" or "<id>|ITEMS", and the id is the text
                 ' before the first "|". Contains is checked first, so IndexOf always finds a "|"
                 ' here.
-                If nodeName.Contains("|SETS") Then
+                If nodeTag.Contains("|SETS") Then
 
-                    pos = nodeName.IndexOf("|")
-                    idGenre = nodeName.Substring(0, pos)
+                    pos = nodeTag.IndexOf("|")
+                    idGenre = nodeTag.Substring(0, pos)
                     'cannot insert sqlcommand inside linq, need two variables
 
 
-                    Dim query2 = From j As DataRow In MysqlDtGenreslinkmovie.Rows
+                    Dim movieLinks = From j As DataRow In MysqlDtGenreslinkmovie.Rows
                                  Where (CStr(j("idGenre")) = idGenre)
                                  Select New With {.idMovie = CStr(j("idMovie"))}
 
-                    ' query2 matches ids as strings and is lazy, so Count here and the loop below
+                    ' movieLinks matches ids as strings and is lazy, so Count here and the loop below
                     ' each run it over the DataTable again.
-                    MsgBox(query2.Count)
+                    MsgBox(movieLinks.Count)
 
                     ' Every movie linked to the genre gets c14 = "UPDATED" in one transaction, and
                     ' that commits before the genre and its links are removed.
@@ -212,7 +212,7 @@ Partial Public Class MenuStrip
                     command.CommandText = "UPDATE movie SET c14 = ?c14 WHERE idMovie = ?idMovie"
                     command.Connection = MysqlConn
 
-                    For Each row In query2
+                    For Each row In movieLinks
 
                         command.Parameters.Add(New MySqlParameter("?c14", "UPDATED"))
                         command.Parameters.AddWithValue("?idMovie", row.idMovie)
@@ -230,17 +230,17 @@ Partial Public Class MenuStrip
                     CreateMySqlCommand("DELETE FROM genrelinkmovie WHERE idGenre =" & CLng(Val(idGenre)), MysqlConn)
 
                 End If
-                If nodeName.Contains("|ITEMS") Then
+                If nodeTag.Contains("|ITEMS") Then
 
-                    pos = nodeName.IndexOf("|")
-                    idGenre = nodeName.Substring(0, pos)
+                    pos = nodeTag.IndexOf("|")
+                    idGenre = nodeTag.Substring(0, pos)
 
                     ' In the ITEMS branch the id before "|" is an idMovie, though it is held in
                     ' idGenre. It is bound as a parameter without Val.
-                    Dim command11 As MySqlCommand = New MySqlCommand("UPDATE movie SET c14 = ?c14 WHERE idMovie = ?idMovie", MysqlConn)
-                    command11.Parameters.AddWithValue("?c14", Nothing)
-                    command11.Parameters.AddWithValue("?idMovie", idGenre)
-                    command11.ExecuteNonQuery()
+                    Dim updateCommand As MySqlCommand = New MySqlCommand("UPDATE movie SET c14 = ?c14 WHERE idMovie = ?idMovie", MysqlConn)
+                    updateCommand.Parameters.AddWithValue("?c14", Nothing)
+                    updateCommand.Parameters.AddWithValue("?idMovie", idGenre)
+                    updateCommand.ExecuteNonQuery()
 
                 End If
 
@@ -263,7 +263,7 @@ Partial Public Class MenuStrip
             getAutocomplete_Genres()
             fillTreeView_Frodo_Genres()
 
-            nodeName = Nothing
+            nodeTag = Nothing
             pos = Nothing
             idGenre = Nothing
         Catch ex As Exception
@@ -272,35 +272,35 @@ Partial Public Class MenuStrip
 
     End Sub
 
-    Private Sub DeleteSQLite()
+    Private Sub DeleteSQLite_Sets()
         Try
 
             Dim pos As Integer
-            Dim nodeName As String
-            Dim variableId As String
+            Dim nodeTag As String
+            Dim nodeId As String
             If Me.TreeView1.SelectedNode Is Nothing = False Then
 
 
-                nodeName = CStr(Me.TreeView1.SelectedNode.Tag)
-                If nodeName.Contains("|SETS") Then
+                nodeTag = CStr(Me.TreeView1.SelectedNode.Tag)
+                If nodeTag.Contains("|SETS") Then
 
-                    pos = nodeName.IndexOf("|")
-                    variableId = nodeName.Substring(0, pos)
+                    pos = nodeTag.IndexOf("|")
+                    nodeId = nodeTag.Substring(0, pos)
 
                     ' Links are removed before the set row, so if the second statement fails no
                     ' setlinkmovie row is left pointing at a missing idSet.
-                    CreateSQLiteCommand("DELETE FROM setlinkmovie WHERE idSet =" & CLng(Val(variableId)), SQLconnect)
-                    CreateSQLiteCommand("DELETE FROM sets WHERE idSet =" & CLng(Val(variableId)), SQLconnect)
+                    CreateSQLiteCommand("DELETE FROM setlinkmovie WHERE idSet =" & CLng(Val(nodeId)), SQLconnect)
+                    CreateSQLiteCommand("DELETE FROM sets WHERE idSet =" & CLng(Val(nodeId)), SQLconnect)
 
                 End If
-                If nodeName.Contains("|ITEMS") Then
+                If nodeTag.Contains("|ITEMS") Then
 
-                    pos = nodeName.IndexOf("|")
-                    variableId = nodeName.Substring(0, pos)
+                    pos = nodeTag.IndexOf("|")
+                    nodeId = nodeTag.Substring(0, pos)
 
                     ' An ITEMS node removes the movie from every set it belongs to, and the set
                     ' itself stays.
-                    CreateSQLiteCommand("DELETE FROM setlinkmovie WHERE idMovie =" & CLng(Val(variableId)), SQLconnect)
+                    CreateSQLiteCommand("DELETE FROM setlinkmovie WHERE idMovie =" & CLng(Val(nodeId)), SQLconnect)
 
                 End If
 
@@ -321,9 +321,9 @@ Partial Public Class MenuStrip
                 fillTreeView_Frodo_Sets()
             End If
 
-            nodeName = Nothing
+            nodeTag = Nothing
             pos = Nothing
-            variableId = Nothing
+            nodeId = Nothing
 
         Catch ex As Exception
             MsgBox(ex.Message & "   " & ex.ToString)
@@ -462,7 +462,7 @@ Partial Public Class MenuStrip
     End Sub
 
     Private Sub Button2_Click_1(sender As System.Object, e As System.EventArgs) Handles Button2.Click
-        Dim lagisma() As String = {
+        Dim tvshowColumns() As String = {
                                "c01",
                                "c02",
                                "c03",
@@ -491,10 +491,10 @@ Partial Public Class MenuStrip
         ' MODIFY replaces the whole column definition, so each of c01 to c23 becomes TEXT utf8 and
         ' any NOT NULL or default it had is dropped. Each ALTER commits on its own, so a failure
         ' stops the loop with earlier columns already changed.
-        For Each i In lagisma
+        For Each i In tvshowColumns
 
-            Dim command11 As MySqlCommand = New MySqlCommand("ALTER TABLE tvshow MODIFY " & i & " TEXT CHARACTER SET utf8", MysqlConn)
-            command11.ExecuteNonQuery()
+            Dim alterCommand As MySqlCommand = New MySqlCommand("ALTER TABLE tvshow MODIFY " & i & " TEXT CHARACTER SET utf8", MysqlConn)
+            alterCommand.ExecuteNonQuery()
 
         Next i
 
@@ -504,12 +504,12 @@ Partial Public Class MenuStrip
     Private Sub Button6_Click(sender As System.Object, e As System.EventArgs) Handles Button6.Click
         Dim chrset As String = "utf8"
 
-        Dim command6 As MySqlCommand
-        Dim command5 As MySqlCommand
-        Dim command7 As MySqlCommand
+        Dim convertFilesCommand As MySqlCommand
+        Dim pathCommand As MySqlCommand
+        Dim convertPathCommand As MySqlCommand
 
-        Dim command11 As MySqlCommand
-        Dim strFileSize As Integer = 255
+        Dim fileNameCommand As MySqlCommand
+        Dim varcharLength As Integer = 255
 
 
         Dim toConvertList() As String = {
@@ -555,8 +555,8 @@ Partial Public Class MenuStrip
         ' ones untouched.
         For Each i In toConvertList
 
-            Dim command10 As MySqlCommand = New MySqlCommand("ALTER TABLE " & i & " CONVERT TO CHARACTER SET " & chrset, MysqlConn)
-            command10.ExecuteNonQuery()
+            Dim convertCommand As MySqlCommand = New MySqlCommand("ALTER TABLE " & i & " CONVERT TO CHARACTER SET " & chrset, MysqlConn)
+            convertCommand.ExecuteNonQuery()
             ' The label is set after the statement finishes, so during a long ALTER it still shows
             ' the previous table. Update repaints it at once because this loop blocks the UI
             ' thread.
@@ -564,29 +564,29 @@ Partial Public Class MenuStrip
             Me.Label1.Update()
         Next i
 
-        Me.Label1.Text = "Setting files.strFileName VARCHAR to " & strFileSize
+        Me.Label1.Text = "Setting files.strFileName VARCHAR to " & varcharLength
         Me.Label1.Update()
         ' strFileName and strPath get their width before their tables are converted. In MySQL utf8
         ' a character takes up to 3 bytes, so VARCHAR(255) can need 255 × 3 = 765 bytes. MODIFY
         ' drops any attribute not restated here.
-        command11 = New MySqlCommand("ALTER TABLE files MODIFY strFileName VARCHAR(" & strFileSize & ")", MysqlConn)
-        command11.ExecuteNonQuery()
+        fileNameCommand = New MySqlCommand("ALTER TABLE files MODIFY strFileName VARCHAR(" & varcharLength & ")", MysqlConn)
+        fileNameCommand.ExecuteNonQuery()
 
 
         Me.Label1.Text = "Converting: files"
         Me.Label1.Update()
-        command6 = New MySqlCommand("ALTER TABLE files CONVERT TO CHARACTER SET " & chrset, MysqlConn)
-        command6.ExecuteNonQuery()
+        convertFilesCommand = New MySqlCommand("ALTER TABLE files CONVERT TO CHARACTER SET " & chrset, MysqlConn)
+        convertFilesCommand.ExecuteNonQuery()
 
-        Me.Label1.Text = "Setting path.strPath VARCHAR to " & strFileSize
+        Me.Label1.Text = "Setting path.strPath VARCHAR to " & varcharLength
         Me.Label1.Update()
-        command5 = New MySqlCommand("ALTER TABLE path MODIFY strPath VARCHAR(" & strFileSize & ")", MysqlConn)
-        command5.ExecuteNonQuery()
+        pathCommand = New MySqlCommand("ALTER TABLE path MODIFY strPath VARCHAR(" & varcharLength & ")", MysqlConn)
+        pathCommand.ExecuteNonQuery()
 
         Me.Label1.Text = "Converting: path"
         Me.Label1.Update()
-        command7 = New MySqlCommand("ALTER TABLE path CONVERT TO CHARACTER SET " & chrset, MysqlConn)
-        command7.ExecuteNonQuery()
+        convertPathCommand = New MySqlCommand("ALTER TABLE path CONVERT TO CHARACTER SET " & chrset, MysqlConn)
+        convertPathCommand.ExecuteNonQuery()
 
 
         MsgBox("done")
