@@ -46,7 +46,7 @@ Partial Public Class MenuStrip
                                 Dim genreRemoved As String
                                 genreRemoved = String.Join(" / ", genreitem.ToString.Split(New String() {" / "}, StringSplitOptions.None).Select(Function(g) If(g = genre OrElse g & " (1 item)" = genre, "", g)))
                                 Dim genreCollapsed As String
-                                genreCollapsed = genreRemoved.ToString.Replace("/  /", "/").Trim
+                                genreCollapsed = genreRemoved.Replace("/  /", "/").Trim
 
                                 Dim firstChar As String
                                 Dim withoutLeadingSlash As String
@@ -114,7 +114,7 @@ Partial Public Class MenuStrip
                             Dim genreRemoved As String
                             genreRemoved = String.Join(" / ", item.genreshow.ToString.Split(New String() {" / "}, StringSplitOptions.None).Select(Function(g) If(g = genre_name OrElse g & " (1 item)" = genre_name, "", g)))
                             Dim genreCollapsed As String
-                            genreCollapsed = genreRemoved.ToString.Replace("/  /", "/").Trim
+                            genreCollapsed = genreRemoved.Replace("/  /", "/").Trim
                             Dim firstChar, withoutLeadingSlash As String
                             firstChar = genreCollapsed.Substring(0, 1)
                             If firstChar.Contains("/") Then

@@ -73,7 +73,7 @@ Partial Public Class MenuStrip
                                 ' is removed ("Dark Comedy" stays), without the tree's " (1 item)"
                                 ' suffix.
                                 Dim genreRemoved As String = String.Join(" / ", showGenres.ToString.Split(New String() {" / "}, StringSplitOptions.None).Select(Function(g) If(g = strSelectedText OrElse g & " (1 item)" = strSelectedText, "", g)))
-                                Dim genreCollapsed As String = genreRemoved.ToString.Replace("/  /", "/").Trim
+                                Dim genreCollapsed As String = genreRemoved.Replace("/  /", "/").Trim
                                 Dim firstChar As String = genreCollapsed.Substring(0, 1)
 
                                 Dim withoutLeadingSlash As String
@@ -164,7 +164,7 @@ Partial Public Class MenuStrip
 
                             If Item.ToString.Length > 0 And Item.ToString().Contains("/") Then
                                 Dim genreRemoved As String = String.Join(" / ", Item.genreShow.ToString.Split(New String() {" / "}, StringSplitOptions.None).Select(Function(g) If(g = strParentTitle OrElse g & " (1 item)" = strParentTitle, "", g)))
-                                Dim genreCollapsed As String = genreRemoved.ToString.Replace("/  /", "/").Trim
+                                Dim genreCollapsed As String = genreRemoved.Replace("/  /", "/").Trim
                                 Dim firstChar As String = genreCollapsed.Substring(0, 1)
 
                                 Dim withoutLeadingSlash As String
@@ -302,7 +302,7 @@ Partial Public Class MenuStrip
                                 ' Only the whole name is removed ("Dark Comedy" stays), without
                                 ' the tree's " (1 item)" suffix.
                                 Dim genreRemoved As String = String.Join(" / ", movieGenres.ToString.Split(New String() {" / "}, StringSplitOptions.None).Select(Function(g) If(g = strSelectedText OrElse g & " (1 item)" = strSelectedText, "", g)))
-                                Dim genreCollapsed As String = genreRemoved.ToString.Replace("/  /", "/").Trim
+                                Dim genreCollapsed As String = genreRemoved.Replace("/  /", "/").Trim
                                 Dim firstChar As String = genreCollapsed.Substring(0, 1)
 
                                 Dim withoutLeadingSlash As String
@@ -383,7 +383,7 @@ Partial Public Class MenuStrip
 
                         If Item.ToString.Length > 0 And Item.ToString().Contains("/") Then
                             Dim genreRemoved As String = String.Join(" / ", Item.genremovie.ToString.Split(New String() {" / "}, StringSplitOptions.None).Select(Function(g) If(g = strParentTitle OrElse g & " (1 item)" = strParentTitle, "", g)))
-                            Dim genreCollapsed As String = genreRemoved.ToString.Replace("/  /", "/").Trim
+                            Dim genreCollapsed As String = genreRemoved.Replace("/  /", "/").Trim
                             Dim firstChar As String = genreCollapsed.Substring(0, 1)
 
                             Dim withoutLeadingSlash As String

@@ -380,7 +380,7 @@ Partial Public Class MenuStrip
                 ' The list is reloaded even when no delete ran: filtered by the combo text when
                 ' there is some, otherwise in full.
                 Me.txtFind.Text = Nothing
-                If Me.cboMain.Text.ToString.Length > 0 Then
+                If Me.cboMain.Text.Length > 0 Then
                     loadListViewFromComboTV()
                 Else
                     fillListBox_Frodo_TV()
@@ -446,7 +446,7 @@ Partial Public Class MenuStrip
                     End If
                 End If
                 Me.txtFind.Text = Nothing
-                If Me.cboMain.Text.ToString.Length > 0 Then
+                If Me.cboMain.Text.Length > 0 Then
                     loadListViewFromCombo()
                 Else
                     fillListBox_Frodo()
