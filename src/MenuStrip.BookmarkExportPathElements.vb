@@ -11,7 +11,7 @@ Partial Public Class MenuStrip
         Dim xDec As XDeclaration
         Dim xDoc As XDocument
         Dim idFile, idPathBookmark, timeInSecondBookmark, totalTimeInSecondBookmark, playerBookmark, typeBookmark, idPathPathTarget As String
-        Dim pathnamefiles As New ArrayList
+        Dim bookmarkItems As New ArrayList
 
         ' Everything here runs on the UI thread, so Update() is needed to repaint the label right
         ' away; without it the text would not show until the method returns.
@@ -36,12 +36,11 @@ Partial Public Class MenuStrip
                         ' Ids are compared as text. A bookmark with no matching file adds nothing,
                         ' and one matching several file rows adds one item per match.
                         If idFile = idFileFiles Then
-                            Dim LvItem As New ListViewItem
                             ' Column layout: 0 idPath, 1 filename, 2 timeInSeconds, 3
                             ' totalTimeInSeconds, 4 player, 5 type, 6 strPath (filled below), 7
                             ' idFile, 8 playCount, 9 lastPlayed (filled when merging watched
                             ' rows).
-                            pathnamefiles.Add(New ListViewItem(New String() {idPath, filename, timeInSecondBookmark, totalTimeInSecondBookmark, playerBookmark, typeBookmark, Nothing, idFile, Nothing, Nothing}))
+                            bookmarkItems.Add(New ListViewItem(New String() {idPath, filename, timeInSecondBookmark, totalTimeInSecondBookmark, playerBookmark, typeBookmark, Nothing, idFile, Nothing, Nothing}))
                         End If
 
                     Next
@@ -60,9 +59,9 @@ Partial Public Class MenuStrip
         Label1.Text = "Please wait...Finding Path Name"
         Label1.Update()
 
-        For it As Integer = 0 To pathnamefiles.Count - 1
+        For it As Integer = 0 To bookmarkItems.Count - 1
             Dim strPath, idPath As String
-            idPathBookmark = pathnamefiles(it).SubItems(0).Text
+            idPathBookmark = bookmarkItems(it).SubItems(0).Text
 
             If Not MysqlDtPath.Rows.Count = 0 Then
                 For po As Integer = 0 To MysqlDtPath.Rows.Count - 1
@@ -71,7 +70,7 @@ Partial Public Class MenuStrip
                     ' If several path rows share an idPath, the last one wins. With no match,
                     ' column 6 stays empty.
                     If idPathBookmark = idPath Then
-                        pathnamefiles(it).SubItems(6).Text = strPath
+                        bookmarkItems(it).SubItems(6).Text = strPath
                     End If
                 Next
             End If
@@ -83,7 +82,7 @@ Partial Public Class MenuStrip
         Label1.Text = "Please wait...Finding Watched Status"
         Label1.Update()
 
-        Dim pathnameWatched As New ArrayList
+        Dim watchedItems As New ArrayList
         If Not MysqlDtFiles.Rows.Count = 0 Then
             For k As Integer = 0 To MysqlDtFiles.Rows.Count - 1
                 Dim filename, idFileWatched, idPath, playCount, lastPlayed As String
@@ -95,10 +94,9 @@ Partial Public Class MenuStrip
                 ' Comparing a String with Nothing in VB also treats "" as equal. A DBNull
                 ' playCount turns into "" through ToString, so files never played are left out.
                 If Not playCount = Nothing Then
-                    Dim LvItem1 As New ListViewItem
                     ' Column layout: 0 idFile, 1 idPath, 2 filename, 3 playCount, 4 lastPlayed, 5
                     ' strPath (filled below).
-                    pathnameWatched.Add(New ListViewItem(New String() {idFileWatched, idPath, filename, playCount, lastPlayed, Nothing}))
+                    watchedItems.Add(New ListViewItem(New String() {idFileWatched, idPath, filename, playCount, lastPlayed, Nothing}))
                 End If
                 idFileWatched = Nothing
                 idPath = Nothing
@@ -111,16 +109,16 @@ Partial Public Class MenuStrip
         Label1.Text = "Please wait...Finding Path Name for Watched Items"
         Label1.Update()
 
-        For q As Integer = 0 To pathnameWatched.Count - 1
+        For q As Integer = 0 To watchedItems.Count - 1
             Dim strPathName, idPathName As String
-            idPathPathTarget = pathnameWatched(q).SubItems(1).Text
+            idPathPathTarget = watchedItems(q).SubItems(1).Text
 
             If Not MysqlDtPath.Rows.Count = 0 Then
                 For w As Integer = 0 To MysqlDtPath.Rows.Count - 1
                     idPathName = MysqlDtPath.Rows(w).Item("idPath").ToString()
                     strPathName = MysqlDtPath.Rows(w).Item("strPath").ToString()
                     If idPathPathTarget = idPathName Then
-                        pathnameWatched(q).SubItems(5).Text = strPathName
+                        watchedItems(q).SubItems(5).Text = strPathName
                     End If
                 Next
             End If
@@ -132,24 +130,24 @@ Partial Public Class MenuStrip
         Label1.Text = "Please wait...Creating XML file"
         Label1.Update()
 
-        For r As Integer = 0 To pathnamefiles.Count - 1
+        For r As Integer = 0 To bookmarkItems.Count - 1
             Dim idFileBookmarkTarget, idFileWatchedTarget, idPathWatchedTarget, strPathFilenameWatchedTarget, strPathNameWatchedTarget, playCountWatchedTarget, lastPlayedWatchedTarget As String
-            idFileBookmarkTarget = pathnamefiles(r).SubItems(7).Text
+            idFileBookmarkTarget = bookmarkItems(r).SubItems(7).Text
             ' Copies the watched status onto every bookmark item of the same file. If several
             ' watched rows share an idFile, the last one's values are kept.
-            For l As Integer = 0 To pathnameWatched.Count - 1
-                idFileWatchedTarget = pathnameWatched(l).SubItems(0).Text
-                idPathWatchedTarget = pathnameWatched(l).SubItems(1).Text
-                strPathFilenameWatchedTarget = pathnameWatched(l).SubItems(2).Text
-                playCountWatchedTarget = pathnameWatched(l).SubItems(3).Text
-                lastPlayedWatchedTarget = pathnameWatched(l).SubItems(4).Text
-                strPathNameWatchedTarget = pathnameWatched(l).SubItems(5).Text
+            For l As Integer = 0 To watchedItems.Count - 1
+                idFileWatchedTarget = watchedItems(l).SubItems(0).Text
+                idPathWatchedTarget = watchedItems(l).SubItems(1).Text
+                strPathFilenameWatchedTarget = watchedItems(l).SubItems(2).Text
+                playCountWatchedTarget = watchedItems(l).SubItems(3).Text
+                lastPlayedWatchedTarget = watchedItems(l).SubItems(4).Text
+                strPathNameWatchedTarget = watchedItems(l).SubItems(5).Text
                 If idFileBookmarkTarget = idFileWatchedTarget Then
-                    pathnamefiles(r).SubItems(8).Text = playCountWatchedTarget
-                    pathnamefiles(r).SubItems(9).Text = lastPlayedWatchedTarget
+                    bookmarkItems(r).SubItems(8).Text = playCountWatchedTarget
+                    bookmarkItems(r).SubItems(9).Text = lastPlayedWatchedTarget
                     ' Clearing playCount marks this watched row as already merged, so the check at
                     ' the append step below skips it and the file is not written twice.
-                    pathnameWatched(l).SubItems(3).Text = Nothing
+                    watchedItems(l).SubItems(3).Text = Nothing
                 End If
             Next
             idFileWatchedTarget = Nothing
@@ -163,17 +161,17 @@ Partial Public Class MenuStrip
 
         ' Watched files that have no bookmark are added as extra items in the same 10-column
         ' layout, with the bookmark columns left empty.
-        For e As Integer = 0 To pathnameWatched.Count - 1
+        For e As Integer = 0 To watchedItems.Count - 1
             Dim idFileItem, idPathItem, filenameItem, playCountItem, lastPlayedItem, strPathItem As String
-            idFileItem = pathnameWatched(e).SubItems(0).Text
-            idPathItem = pathnameWatched(e).SubItems(1).Text
-            filenameItem = pathnameWatched(e).SubItems(2).Text
-            playCountItem = pathnameWatched(e).SubItems(3).Text
-            lastPlayedItem = pathnameWatched(e).SubItems(4).Text
-            strPathItem = pathnameWatched(e).SubItems(5).Text
+            idFileItem = watchedItems(e).SubItems(0).Text
+            idPathItem = watchedItems(e).SubItems(1).Text
+            filenameItem = watchedItems(e).SubItems(2).Text
+            playCountItem = watchedItems(e).SubItems(3).Text
+            lastPlayedItem = watchedItems(e).SubItems(4).Text
+            strPathItem = watchedItems(e).SubItems(5).Text
 
             If Not playCountItem = Nothing Then
-                pathnamefiles.Add(New ListViewItem(New String() {idPathItem, filenameItem, Nothing, Nothing, Nothing, Nothing, strPathItem, idFileItem, playCountItem, lastPlayedItem}))
+                bookmarkItems.Add(New ListViewItem(New String() {idPathItem, filenameItem, Nothing, Nothing, Nothing, Nothing, strPathItem, idFileItem, playCountItem, lastPlayedItem}))
             End If
 
             idFileItem = Nothing
@@ -188,7 +186,7 @@ Partial Public Class MenuStrip
         xDec = New XDeclaration("1.0", "utf-8", "yes")
 
         ' Create bookmarks element
-        xDoc = New XDocument(xDec, New XElement("bookmarks", From a As Object In pathnamefiles
+        xDoc = New XDocument(xDec, New XElement("bookmarks", From a As Object In bookmarkItems
                                                              Select New XElement("Path",
                                                                             New XAttribute("LastPlayedWatched", CType(a, ListViewItem).SubItems(9).Text),
                                                                             New XAttribute("playCountWatched", CType(a, ListViewItem).SubItems(8).Text),
@@ -205,11 +203,11 @@ Partial Public Class MenuStrip
         Dim now As DateTime = DateTime.Now
         ' Dots and an underscore are used because ':' is not allowed in Windows file names. "d"
         ' gives the day with no leading zero.
-        Dim [cstr] As String = "yyyy.MM.d_HH.mm.ss" ' add whatever format you want to this string
+        Dim format As String = "yyyy.MM.d_HH.mm.ss" ' add whatever format you want to this string
         ' The name only changes once per second, so two exports in the same second write to the
         ' same file. If Save throws, the method stops before the "done" message. The file goes to
         ' the user's documents folder, which a user without administrator rights can write.
-        xDoc.Save(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "bookmarks_" + now.ToString([cstr]) + ".xml"))
+        xDoc.Save(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "bookmarks_" + now.ToString(format) + ".xml"))
 
         MsgBox("done")
 
@@ -222,7 +220,7 @@ Partial Public Class MenuStrip
         Dim xDec As XDeclaration
         Dim xDoc As XDocument
         Dim idFile, idPathBookmark, timeInSecondBookmark, totalTimeInSecondBookmark, playerBookmark, typeBookmark As String
-        Dim pathnamefiles As New ArrayList
+        Dim bookmarkItems As New ArrayList
 
 
         If Not MysqlDtBookmark.Rows.Count = 0 Then
@@ -239,10 +237,9 @@ Partial Public Class MenuStrip
                         idPath = MysqlDtFiles.Rows(t).Item("idPath").ToString()
                         filename = MysqlDtFiles.Rows(t).Item("strFilename").ToString()
                         If idFile = idFileFiles Then
-                            Dim LvItem As New ListViewItem
                             ' Column layout: 0 idPath, 1 filename, 2 timeInSeconds, 3
                             ' totalTimeInSeconds, 4 player, 5 type, 6 strPath (filled below).
-                            pathnamefiles.Add(New ListViewItem(New String() {idPath, filename, timeInSecondBookmark, totalTimeInSecondBookmark, playerBookmark, typeBookmark, Nothing}))
+                            bookmarkItems.Add(New ListViewItem(New String() {idPath, filename, timeInSecondBookmark, totalTimeInSecondBookmark, playerBookmark, typeBookmark, Nothing}))
                         End If
 
                     Next
@@ -250,8 +247,8 @@ Partial Public Class MenuStrip
             Next
         End If
 
-        For it As Integer = 0 To pathnamefiles.Count - 1
-            idPathBookmark = pathnamefiles(it).SubItems(0).Text
+        For it As Integer = 0 To bookmarkItems.Count - 1
+            idPathBookmark = bookmarkItems(it).SubItems(0).Text
 
             If Not MysqlDtPath.Rows.Count = 0 Then
                 For po As Integer = 0 To MysqlDtPath.Rows.Count - 1
@@ -259,7 +256,7 @@ Partial Public Class MenuStrip
                     idPath = MysqlDtPath.Rows(po).Item("idPath").ToString()
                     strPath = MysqlDtPath.Rows(po).Item("strPath").ToString()
                     If idPathBookmark = idPath Then
-                        pathnamefiles(it).SubItems(6).Text = strPath
+                        bookmarkItems(it).SubItems(6).Text = strPath
                     End If
                 Next
             End If
@@ -269,7 +266,7 @@ Partial Public Class MenuStrip
         xDec = New XDeclaration("1.0", "utf-8", "yes")
 
         ' Create bookmarks element
-        xDoc = New XDocument(xDec, New XElement("bookmarks", From a As Object In pathnamefiles
+        xDoc = New XDocument(xDec, New XElement("bookmarks", From a As Object In bookmarkItems
                                                              Select New XElement("Path",
                                                                             New XAttribute("idPath", CType(a, ListViewItem).SubItems(0).Text),
                                                                               New XElement("idFilename", CType(a, ListViewItem).SubItems(1).Text),
