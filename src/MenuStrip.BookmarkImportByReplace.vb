@@ -15,7 +15,7 @@ Partial Public Class MenuStrip
 ''' play count and last played in the files table.
 ''' </summary>
 Private Sub importBookmarks0() 'Final Bookmark Import Procedure
-    Dim myList As New ArrayList 'Create an ArrayList variable that holds the bookmarks read from the XML file
+    Dim bookmarkItems As New ArrayList 'Create an ArrayList variable that holds the bookmarks read from the XML file
     Dim xmlDoc As New XmlDocument 'Create XMLDocument to receive XML Nodes
     Dim parentNode As XmlNode 'Create ParentNode to receive parent-child objects
 
@@ -88,23 +88,23 @@ Private Sub importBookmarks0() 'Final Bookmark Import Procedure
 
         ' SubItems layout: 0 name, 1 path, 2 timeinseconds, 3 totaltimeinseconds, 4 player, 5
         ' type, 6 idFile and 7 idPath (filled by later passes), 9 playCount, 10 lastPlayed.
-        myList.Add(New ListViewItem(New String() {name, path, timeinseconds, totaltimeinseconds, player, type, Nothing, Nothing, Nothing, playCount, lastPlayed}))
+        bookmarkItems.Add(New ListViewItem(New String() {name, path, timeinseconds, totaltimeinseconds, player, type, Nothing, Nothing, Nothing, playCount, lastPlayed}))
 
 
     Next
 
     Label1.Text = "Please Wait...Searching for File ID"
     Label1.Update()
-    For g As Integer = 0 To myList.Count - 1 'For strings without "VIDEO_TS.IFO", searches through files table
-        Dim strComp As String = myList(g).SubItems(0).Text 'for file path name
-        If strComp.Contains("VIDEO_TS.IFO") = False Then 'If there is no VIDEO_TS.IFO
+    For g As Integer = 0 To bookmarkItems.Count - 1 'For strings without "VIDEO_TS.IFO", searches through files table
+        Dim entryFilename As String = bookmarkItems(g).SubItems(0).Text 'for file path name
+        If entryFilename.Contains("VIDEO_TS.IFO") = False Then 'If there is no VIDEO_TS.IFO
             If (MysqlDtFiles.Rows.Count = 0) = False Then
                 ' No early exit, so if several rows share the name, the last one's idFile is kept.
                 For r As Integer = 0 To (MysqlDtFiles.Rows.Count - 1) 'Then the bookmark path and the DB file path will exactly match
-                    Dim mysqlfilePath As String = MysqlDtFiles.Rows(r).Item("strFilename").ToString 'Assign variable to DB file path (strFilename)
+                    Dim dbFilename As String = MysqlDtFiles.Rows(r).Item("strFilename").ToString 'Assign variable to DB file path (strFilename)
                     Dim file_ID As String = MysqlDtFiles.Rows(r).Item("idFile").ToString 'fileId that will be added to the bookmark idFile field
-                    If strComp = mysqlfilePath Then ' If they match then update the IdFile field in the bookmark table
-                        myList(g).SubItems(6).Text = file_ID
+                    If entryFilename = dbFilename Then ' If they match then update the IdFile field in the bookmark table
+                        bookmarkItems(g).SubItems(6).Text = file_ID
                     End If
                 Next
             End If
@@ -113,13 +113,13 @@ Private Sub importBookmarks0() 'Final Bookmark Import Procedure
 
     Label1.Text = "Please Wait...Searching for DVD File ID"
     Label1.Update()
-    For g As Integer = 0 To myList.Count - 1 'For strings with "VIDEO_TS.IFO", searches through path table
-        Dim strComp As String = myList(g).SubItems(0).Text 'for file path name
-        Dim strComplast As String = myList(g).SubItems(1).Text 'for path
-        If strComp.LastIndexOf("VIDEO_TS.IFO") <> -1 Then
-            Dim strLen As Integer = strComplast.Length
-            Dim iPos As Integer = strComplast.IndexOf("/VIDEO_TS")
-            Dim str As String = strComplast.Substring(0, iPos)
+    For g As Integer = 0 To bookmarkItems.Count - 1 'For strings with "VIDEO_TS.IFO", searches through path table
+        Dim entryFilename As String = bookmarkItems(g).SubItems(0).Text 'for file path name
+        Dim entryPath As String = bookmarkItems(g).SubItems(1).Text 'for path
+        If entryFilename.LastIndexOf("VIDEO_TS.IFO") <> -1 Then
+            Dim strLen As Integer = entryPath.Length
+            Dim iPos As Integer = entryPath.IndexOf("/VIDEO_TS")
+            Dim str As String = entryPath.Substring(0, iPos)
             Dim iPos2 As Integer = str.LastIndexOf("/")
             ' For "/Movies/Alien/VIDEO_TS/VIDEO_TS.IFO", str is "/Movies/Alien" and str2 is
             ' "Alien/VIDEO_TS/", the end of the DVD's folder path, which is searched for inside strPath.
@@ -130,7 +130,7 @@ Private Sub importBookmarks0() 'Final Bookmark Import Procedure
                     Dim path_ID As String = MysqlDtPath.Rows(x).Item("idPath").ToString 'pathId that will be added to the bookmark idPath field
                     ' This is a substring test, so the last path row containing str2 sets idPath.
                     If mysql_Path.Contains(str2) = True Then ' If they match then update the IdPath field of the bookmark
-                        myList(g).SubItems(7).Text = path_ID
+                        bookmarkItems(g).SubItems(7).Text = path_ID
                     End If
                 Next
             End If
@@ -141,22 +141,22 @@ Private Sub importBookmarks0() 'Final Bookmark Import Procedure
     Label1.Update()
     ' This pass runs after the exact file match, so for DVD entries an idFile found through idPath
     ' replaces whatever the first pass set.
-    For y As Integer = 0 To myList.Count - 1 'For boomark paths with exact path
-        Dim strComp As String = myList(y).SubItems(0).Text 'for file path name
-        Dim strComppath As String = myList(y).SubItems(7).Text 'for idpath
+    For y As Integer = 0 To bookmarkItems.Count - 1 'For boomark paths with exact path
+        Dim entryFilename As String = bookmarkItems(y).SubItems(0).Text 'for file path name
+        Dim entryIdPath As String = bookmarkItems(y).SubItems(7).Text 'for idpath
         ' VB string comparison treats Nothing and "" alike, so entries without an idPath skip this
         ' pass.
-        If strComppath <> Nothing Then
+        If entryIdPath <> Nothing Then
             If (MysqlDtFiles.Rows.Count = 0) = False Then
                 ' Every matching row overwrites slot 6, so the last files row with this idPath
                 ' wins.
                 For t As Integer = 0 To (MysqlDtFiles.Rows.Count - 1) 'Then the bookmark idPath will match the DB file idPath field exactly
-                    Dim file_Path As String = MysqlDtFiles.Rows(t).Item("idPath").ToString 'Assign variable to DB file path ID (idPath)
+                    Dim fileIdPath As String = MysqlDtFiles.Rows(t).Item("idPath").ToString 'Assign variable to DB file path ID (idPath)
                     Dim file_ID As String = MysqlDtFiles.Rows(t).Item("idFile").ToString 'fileId that will be added to the bookmark idFile field
-                    If strComppath = file_Path Then ' If they match then update the IdFile field of the bookmark
-                        myList(y).SubItems(6).Text = file_ID
+                    If entryIdPath = fileIdPath Then ' If they match then update the IdFile field of the bookmark
+                        bookmarkItems(y).SubItems(6).Text = file_ID
                     Else
-                        myList(y).SubItems(6).Text = myList(y).SubItems(6).Text
+                        bookmarkItems(y).SubItems(6).Text = bookmarkItems(y).SubItems(6).Text
                     End If
                 Next
             End If
@@ -164,47 +164,47 @@ Private Sub importBookmarks0() 'Final Bookmark Import Procedure
     Next
 
 
-    Dim list1 As New ArrayList 'Bookmarks with a file ID and a player that will be written to the bookmark table
+    Dim bookmarkRows As New ArrayList 'Bookmarks with a file ID and a player that will be written to the bookmark table
 
-    For u As Integer = 0 To myList.Count - 1
-        Dim mfile As String = myList(u).SubItems(6).Text
-        Dim mtime As String = myList(u).SubItems(2).Text
-        Dim mtotal As String = myList(u).SubItems(3).Text
-        Dim mplayer As String = myList(u).SubItems(4).Text
-        Dim mtype As String = myList(u).SubItems(5).Text
+    For u As Integer = 0 To bookmarkItems.Count - 1
+        Dim mfile As String = bookmarkItems(u).SubItems(6).Text
+        Dim mtime As String = bookmarkItems(u).SubItems(2).Text
+        Dim mtotal As String = bookmarkItems(u).SubItems(3).Text
+        Dim mplayer As String = bookmarkItems(u).SubItems(4).Text
+        Dim mtype As String = bookmarkItems(u).SubItems(5).Text
 
         ' Only bookmarks with both a player and a resolved idFile are written to the bookmark
         ' table.
         If mplayer <> Nothing Then
             If mfile <> Nothing Then
-                list1.Add(New ListViewItem(New String() {mfile, mtime, mtotal, mplayer, mtype}))
+                bookmarkRows.Add(New ListViewItem(New String() {mfile, mtime, mtotal, mplayer, mtype}))
             End If
         End If
     Next
 
-    Dim list2 As New ArrayList 'The second array will be for the watched status (play count and last played)
+    Dim watchedRows As New ArrayList 'The second array will be for the watched status (play count and last played)
 
-    For u As Integer = 0 To myList.Count - 1
-        Dim fpbfile As String = myList(u).SubItems(6).Text
-        Dim fpbtime As String = myList(u).SubItems(9).Text
-        Dim fpbtype As String = myList(u).SubItems(10).Text
+    For u As Integer = 0 To bookmarkItems.Count - 1
+        Dim watchedFile As String = bookmarkItems(u).SubItems(6).Text
+        Dim watchedPlayCount As String = bookmarkItems(u).SubItems(9).Text
+        Dim watchedLastPlayed As String = bookmarkItems(u).SubItems(10).Text
         ' Watched status is kept only when lastPlayed has a value.
-        If fpbtype <> Nothing Then
-            list2.Add(New ListViewItem(New String() {fpbfile, fpbtime, fpbtype}))
+        If watchedLastPlayed <> Nothing Then
+            watchedRows.Add(New ListViewItem(New String() {watchedFile, watchedPlayCount, watchedLastPlayed}))
         End If
     Next
     Label1.Text = "Please Wait...Updating bookmarks"
     Label1.Update()
     ' All deletes run before any insert. If they were interleaved, a second bookmark for the same
     ' idFile would delete the row just inserted for the first one.
-    For u As Integer = 0 To list1.Count - 1
+    For u As Integer = 0 To bookmarkRows.Count - 1
 
 
-        Dim fbfile As String = list1(u).SubItems(0).Text
-        Dim fbtime As String = list1(u).SubItems(1).Text
-        Dim fbtotal As String = list1(u).SubItems(2).Text
-        Dim fbplayer As String = list1(u).SubItems(3).Text
-        Dim fbtype As String = list1(u).SubItems(4).Text
+        Dim fbfile As String = bookmarkRows(u).SubItems(0).Text
+        Dim fbtime As String = bookmarkRows(u).SubItems(1).Text
+        Dim fbtotal As String = bookmarkRows(u).SubItems(2).Text
+        Dim fbplayer As String = bookmarkRows(u).SubItems(3).Text
+        Dim fbtype As String = bookmarkRows(u).SubItems(4).Text
 
         ' The delete is skipped when the loaded bookmark table has no rows, since there is nothing
         ' to replace.
@@ -214,14 +214,14 @@ Private Sub importBookmarks0() 'Final Bookmark Import Procedure
             commandb1.ExecuteNonQuery()
         End If
     Next
-    For u As Integer = 0 To list1.Count - 1
+    For u As Integer = 0 To bookmarkRows.Count - 1
 
 
-        Dim fbfile As String = list1(u).SubItems(0).Text
-        Dim fbtime As String = list1(u).SubItems(1).Text
-        Dim fbtotal As String = list1(u).SubItems(2).Text
-        Dim fbplayer As String = list1(u).SubItems(3).Text
-        Dim fbtype As String = list1(u).SubItems(4).Text
+        Dim fbfile As String = bookmarkRows(u).SubItems(0).Text
+        Dim fbtime As String = bookmarkRows(u).SubItems(1).Text
+        Dim fbtotal As String = bookmarkRows(u).SubItems(2).Text
+        Dim fbplayer As String = bookmarkRows(u).SubItems(3).Text
+        Dim fbtype As String = bookmarkRows(u).SubItems(4).Text
 
                 Dim command2 As New MySqlCommand("INSERT INTO bookmark (idFile,timeInSeconds,totalTimeInSeconds,player,type) VALUES (?idFile, ?timeInSeconds,?totalTimeInSeconds,?player,?type)", MysqlConn)
 
@@ -240,24 +240,24 @@ Private Sub importBookmarks0() 'Final Bookmark Import Procedure
     Next
     Label1.Text = "Please Wait...Updating watched status"
     Label1.Update()
-    For t As Integer = 0 To list2.Count - 1
+    For t As Integer = 0 To watchedRows.Count - 1
 
-        Dim wfile As String = list2(t).SubItems(0).Text
-        Dim pc As String = list2(t).SubItems(1).Text
-        Dim lp As String = list2(t).SubItems(2).Text
+        Dim wfile As String = watchedRows(t).SubItems(0).Text
+        Dim playCount As String = watchedRows(t).SubItems(1).Text
+        Dim lastPlayed As String = watchedRows(t).SubItems(2).Text
         ' The update runs only when the loaded files table has rows.
         If (MysqlDtFiles.Rows.Count = 0) = False Then
             Dim commandb1 As New MySqlCommand("UPDATE files SET playCount =?playCount ,lastPlayed = ?lastPlayed WHERE idFile = ?idFile", MysqlConn)
             commandb1.Parameters.AddWithValue("?idFile", wfile)
-            commandb1.Parameters.AddWithValue("?playCount", pc)
-            commandb1.Parameters.AddWithValue("?lastPlayed", lp)
+            commandb1.Parameters.AddWithValue("?playCount", playCount)
+            commandb1.Parameters.AddWithValue("?lastPlayed", lastPlayed)
             commandb1.ExecuteNonQuery()
         End If
 
     Next
-    myList.Clear()
-    list1.Clear()
-    list2.Clear()
+    bookmarkItems.Clear()
+    bookmarkRows.Clear()
+    watchedRows.Clear()
     Label1.Text = "Job Completed"
     Label1.Update()
     MsgBox("done")

@@ -9,9 +9,9 @@ Partial Public Class MenuStrip
     'declare the connection 
 
     Private Sub importBookmarks() 'allows user to import bookmarks from previously grabbed Xml file. reads xml then searches for path and file ids then enters in to database
-        Dim tempid As String
+        Dim entryFilename As String
         Dim xmlid As String
-        Dim idpath As String
+        Dim dbIdFile As String
         Dim xmlpath As String
         Dim totalTimeInSeconds As String
         Dim timeInSeconds As String
@@ -19,7 +19,7 @@ Partial Public Class MenuStrip
         Dim type As String
         Dim playCount As String
         Dim lastPlayed As String
-        Dim tempitem As New ArrayList
+        Dim bookmarkItems As New ArrayList
         Dim doc As New XmlDocument
         doc.Load("C:\bookmarks_2013.07.9_11.14.18.xml")
         Label1.Text = "Please Wait...Reading XML file"
@@ -41,22 +41,22 @@ Partial Public Class MenuStrip
             ' Slot layout: 0 name, 1 path, 2 time, 3 total time, 4 player, 5 type, 6 idFile, 7
             ' idPath, 9 playCount, 10 lastPlayed. Slots 6 and 7 start blank and are filled by the
             ' search passes below.
-            tempitem.Add(New ListViewItem(New String() {name, path, timeInSeconds1, totalTimeInSeconds1, player1, type1, Nothing, Nothing, Nothing, playCount1, lastPlayed1}))
+            bookmarkItems.Add(New ListViewItem(New String() {name, path, timeInSeconds1, totalTimeInSeconds1, player1, type1, Nothing, Nothing, Nothing, playCount1, lastPlayed1}))
         Next
 
         Label1.Text = "Please Wait...Searching for File ID"
         Label1.Update()
-        For i As Integer = 0 To tempitem.Count - 1
-            tempid = tempitem(i).SubItems(0).Text
+        For i As Integer = 0 To bookmarkItems.Count - 1
+            entryFilename = bookmarkItems(i).SubItems(0).Text
             ' Entries that are not DVDs are matched by exact file name. DVD entries are resolved
             ' by path in the next two passes.
-            If Not tempid.Contains("VIDEO_TS.IFO") Then
+            If Not entryFilename.Contains("VIDEO_TS.IFO") Then
                 If Not MysqlDtFiles.Rows.Count = 0 Then  'gets temp files from the xml list and compares them to database so we can change the xml to contain fileid. also does the same thing for path id and dvd file id.
                     For b As Integer = 0 To MysqlDtFiles.Rows.Count - 1
                         xmlid = MysqlDtFiles.Rows(b)("strFilename").ToString
-                        idpath = MysqlDtFiles.Rows(b)("idFile").ToString
-                        If tempid = xmlid Then
-                            tempitem(i).SubItems(6).Text = idpath ' change subitem depending on what needs to be imported. in this case changes id subitem where match is found
+                        dbIdFile = MysqlDtFiles.Rows(b)("idFile").ToString
+                        If entryFilename = xmlid Then
+                            bookmarkItems(i).SubItems(6).Text = dbIdFile ' change subitem depending on what needs to be imported. in this case changes id subitem where match is found
 
                         End If
                     Next
@@ -66,10 +66,10 @@ Partial Public Class MenuStrip
 
         Label1.Text = "Please Wait...Searching for DVD File ID" ' need to search for path ids but dvd paths do not contain same ending their paths end as VIDEO_TS dumb i know but gets the path and VIDEO_TS and finds last / from the end of path ex C:/movies/SCIFI/ gets later so no need to search for VIDEO_TS AVSEQ.
         Label1.Update()
-        For i As Integer = 0 To tempitem.Count - 1
-            tempid = tempitem(i).SubItems(0).Text
-            xmlpath = tempitem(i).SubItems(1).Text
-            If Not tempid.LastIndexOf("VIDEO_TS.IFO") = -1 Then
+        For i As Integer = 0 To bookmarkItems.Count - 1
+            entryFilename = bookmarkItems(i).SubItems(0).Text
+            xmlpath = bookmarkItems(i).SubItems(1).Text
+            If Not entryFilename.LastIndexOf("VIDEO_TS.IFO") = -1 Then
                 Dim lengthofpath As Integer
                 Dim endpath As Integer
                 Dim cutstring As String
@@ -94,7 +94,7 @@ Partial Public Class MenuStrip
                         ' last matching row wins. The same holds at the file name and path id
                         ' matches.
                         If pathcheck.Contains(actualpath) Then
-                            tempitem(i).SubItems(7).Text = idpath2
+                            bookmarkItems(i).SubItems(7).Text = idpath2
                         End If
                     Next
 
@@ -106,9 +106,9 @@ Partial Public Class MenuStrip
         Label1.Update()
         ' This pass must run after the DVD pass, because it reads the idPath stored in slot 7 and
         ' writes the matching idFile into slot 6, replacing any file name match.
-        For i As Integer = 0 To tempitem.Count - 1
-            tempid = tempitem(i).SubItems(0).Text
-            xmlpath = tempitem(i).SubItems(7).Text
+        For i As Integer = 0 To bookmarkItems.Count - 1
+            entryFilename = bookmarkItems(i).SubItems(0).Text
+            xmlpath = bookmarkItems(i).SubItems(7).Text
             ' In VB, comparing a string with Nothing treats Nothing as "", so blank ids are
             ' skipped here too.
             If Not xmlpath = Nothing Then
@@ -121,7 +121,7 @@ Partial Public Class MenuStrip
                         filepathid = MysqlDtFiles.Rows(c)("idFile").ToString
 
                         If xmlpath = pathid Then
-                            tempitem(i).SubItems(6).Text = filepathid
+                            bookmarkItems(i).SubItems(6).Text = filepathid
                         End If
 
                     Next
@@ -133,12 +133,12 @@ Partial Public Class MenuStrip
 
         Label1.Text = "Please Wait...Updating bookmarks"
         Label1.Update()
-        For i As Integer = 0 To tempitem.Count - 1 'goes through files
-            xmlid = tempitem(i).SubItems(6).Text
-            timeInSeconds = tempitem(i).SubItems(2).Text
-            totalTimeInSeconds = tempitem(i).SubItems(3).Text
-            player = tempitem(i).SubItems(4).Text
-            type = tempitem(i).SubItems(5).Text
+        For i As Integer = 0 To bookmarkItems.Count - 1 'goes through files
+            xmlid = bookmarkItems(i).SubItems(6).Text
+            timeInSeconds = bookmarkItems(i).SubItems(2).Text
+            totalTimeInSeconds = bookmarkItems(i).SubItems(3).Text
+            player = bookmarkItems(i).SubItems(4).Text
+            type = bookmarkItems(i).SubItems(5).Text
 
 
             ' Each bookmark row with this idFile runs the UPDATE again, and every run updates all
@@ -184,10 +184,10 @@ Partial Public Class MenuStrip
         'update movie watched status
         Label1.Text = "Please Wait...Updating watched status"
         Label1.Update()
-        For i As Integer = 0 To tempitem.Count - 1
-            xmlid = tempitem(i).SubItems(6).Text
-            playCount = tempitem(i).SubItems(9).Text
-            lastPlayed = tempitem(i).SubItems(10).Text
+        For i As Integer = 0 To bookmarkItems.Count - 1
+            xmlid = bookmarkItems(i).SubItems(6).Text
+            playCount = bookmarkItems(i).SubItems(9).Text
+            lastPlayed = bookmarkItems(i).SubItems(10).Text
             ' A blank playCount skips the item.
             If Not playCount = Nothing Then
                 For z As Integer = 0 To MysqlDtFiles.Rows.Count - 1
