@@ -83,146 +83,146 @@ Partial Public Class MenuStrip
         CreateSQLiteCommand("DROP TABLE genrelinkmovie", SQLconnect)
         CreateSQLiteCommand("CREATE TABLE genrelinkmovie(idGenre integer, idMovie integer)", SQLconnect)
 
-        Dim transaction3 As SQLiteTransaction
-        transaction3 = SQLconnect.BeginTransaction
+        Dim transaction As SQLiteTransaction
+        transaction = SQLconnect.BeginTransaction
         ' Command is reused for every block, so Transaction must be set again each time. The
         ' previous transaction is already disposed.
-        Command.Transaction = transaction3
+        Command.Transaction = transaction
         Command.CommandText = "INSERT INTO genre (idGenre,strGenre) VALUES (@idGenre,@strGenre)"
         Command.Connection = SQLconnect
-        For Each c3 In genres
-            Command.Parameters.AddWithValue("@idGenre", c3.bidgenre)
-            Command.Parameters.AddWithValue("@strGenre", c3.bstrGenre)
+        For Each item In genres
+            Command.Parameters.AddWithValue("@idGenre", item.bidgenre)
+            Command.Parameters.AddWithValue("@strGenre", item.bstrGenre)
 
             Command.ExecuteNonQuery()
             ' AddWithValue appends, so without Clear the next row would add a second parameter of
             ' the same name.
             Command.Parameters.Clear()
         Next
-        transaction3.Commit()
-        transaction3.Dispose()
+        transaction.Commit()
+        transaction.Dispose()
 
         Label19.Text = "Status: Importing changes"
         Label19.Update()
         ProgressBar1.Value += 1
 
-        transaction3 = SQLconnect.BeginTransaction
-        Command.Transaction = transaction3
+        transaction = SQLconnect.BeginTransaction
+        Command.Transaction = transaction
         Command.CommandText = "INSERT INTO genrelinkmovie (idGenre,idMovie) VALUES (@idGenre,@idMovie)"
         Command.Connection = SQLconnect
-        For Each c3 In genreLinkMovie1
-            Command.Parameters.AddWithValue("@idGenre", c3.bidgenre)
-            Command.Parameters.AddWithValue("@idMovie", c3.bidMovie)
+        For Each item In genreLinkMovie1
+            Command.Parameters.AddWithValue("@idGenre", item.bidgenre)
+            Command.Parameters.AddWithValue("@idMovie", item.bidMovie)
 
             Command.ExecuteNonQuery()
             Command.Parameters.Clear()
         Next
-        transaction3.Commit()
-        transaction3.Dispose()
+        transaction.Commit()
+        transaction.Dispose()
 
         Label19.Text = "Status: Importing changes"
         Label19.Update()
         ProgressBar1.Value += 1
 
-        transaction3 = SQLconnect.BeginTransaction
-        Command.Transaction = transaction3
+        transaction = SQLconnect.BeginTransaction
+        Command.Transaction = transaction
         Command.CommandText = "INSERT INTO bookmark (idBookmark,idFile,timeInSeconds,totalTimeInSeconds,player,playerState,type) VALUES (@idBookmark,@idFile,@timeInSeconds,@totalTimeInSeconds,@player,@playerState,@type)"
         Command.Connection = SQLconnect
-        For Each c3 In bookmark
-            Command.Parameters.AddWithValue("@idBookmark", c3.bidBookmark)
-            Command.Parameters.AddWithValue("@idFile", c3.bidFile)
-            Command.Parameters.AddWithValue("@timeInSeconds", c3.btimeInSeconds)
-            Command.Parameters.AddWithValue("@totalTimeInSeconds", c3.btotalTimeInSeconds)
-            Command.Parameters.AddWithValue("@player", c3.bplayer)
-            Command.Parameters.AddWithValue("@playerState", c3.bplayerState)
-            Command.Parameters.AddWithValue("@type", c3.btype)
+        For Each item In bookmark
+            Command.Parameters.AddWithValue("@idBookmark", item.bidBookmark)
+            Command.Parameters.AddWithValue("@idFile", item.bidFile)
+            Command.Parameters.AddWithValue("@timeInSeconds", item.btimeInSeconds)
+            Command.Parameters.AddWithValue("@totalTimeInSeconds", item.btotalTimeInSeconds)
+            Command.Parameters.AddWithValue("@player", item.bplayer)
+            Command.Parameters.AddWithValue("@playerState", item.bplayerState)
+            Command.Parameters.AddWithValue("@type", item.btype)
 
             Command.ExecuteNonQuery()
             Command.Parameters.Clear()
         Next
-        transaction3.Commit()
-        transaction3.Dispose()
+        transaction.Commit()
+        transaction.Dispose()
 
         Label19.Text = "Status: Importing changes"
         Label19.Update()
         ProgressBar1.Value += 1
 
-        transaction3 = SQLconnect.BeginTransaction
-        Command.Transaction = transaction3
+        transaction = SQLconnect.BeginTransaction
+        Command.Transaction = transaction
         Command.CommandText = "INSERT INTO sets (idSet,strSet) VALUES (@idSet,@strSet)"
         Command.Connection = SQLconnect
         ' Sets are reinserted before the movie update so the idSet values written there refer to
         ' rows that exist again.
-        For Each c3 In setcurated
-            Command.Parameters.AddWithValue("@idSet", c3.bidSet)
-            Command.Parameters.AddWithValue("@strSet", c3.bstrSet)
+        For Each item In setcurated
+            Command.Parameters.AddWithValue("@idSet", item.bidSet)
+            Command.Parameters.AddWithValue("@strSet", item.bstrSet)
 
             Command.ExecuteNonQuery()
             Command.Parameters.Clear()
         Next
-        transaction3.Commit()
-        transaction3.Dispose()
+        transaction.Commit()
+        transaction.Dispose()
 
         Label19.Text = "Status: Importing changes"
         Label19.Update()
         ProgressBar1.Value += 1
 
-        transaction3 = SQLconnect.BeginTransaction
-        Command.Transaction = transaction3
+        transaction = SQLconnect.BeginTransaction
+        Command.Transaction = transaction
         ' Rows whose idMovie is not in the database update nothing and raise no error. The same
         ' holds for the episode and files updates.
         Command.CommandText = "UPDATE movie SET c14 = @c14, c18 = @c18, c21 = @c21, idSet = @idSet WHERE idMovie = @idMovie"
         Command.Connection = SQLconnect
-        For Each c3 In moviecurated
-            Command.Parameters.AddWithValue("@c14", c3.bc14)
-            Command.Parameters.AddWithValue("@c18", c3.bc18)
-            Command.Parameters.AddWithValue("@c21", c3.bc21)
-            Command.Parameters.AddWithValue("@idSet", c3.bidSet)
-            Command.Parameters.AddWithValue("@idMovie", c3.bidMovie)
+        For Each item In moviecurated
+            Command.Parameters.AddWithValue("@c14", item.bc14)
+            Command.Parameters.AddWithValue("@c18", item.bc18)
+            Command.Parameters.AddWithValue("@c21", item.bc21)
+            Command.Parameters.AddWithValue("@idSet", item.bidSet)
+            Command.Parameters.AddWithValue("@idMovie", item.bidMovie)
 
             Command.ExecuteNonQuery()
             Command.Parameters.Clear()
         Next
-        transaction3.Commit()
-        transaction3.Dispose()
+        transaction.Commit()
+        transaction.Dispose()
 
         Label19.Text = "Status: Importing changes"
         Label19.Update()
         ProgressBar1.Value += 1
 
-        transaction3 = SQLconnect.BeginTransaction
-        Command.Transaction = transaction3
+        transaction = SQLconnect.BeginTransaction
+        Command.Transaction = transaction
         ' Matches on idFile, so every episode row sharing that file gets the same c17.
         Command.CommandText = "UPDATE episode SET c17 = @c17 WHERE idFile = @idFile"
         Command.Connection = SQLconnect
-        For Each c3 In episode
-            Command.Parameters.AddWithValue("@c17", c3.bc17)
-            Command.Parameters.AddWithValue("@idFile", c3.bidFile)
+        For Each item In episode
+            Command.Parameters.AddWithValue("@c17", item.bc17)
+            Command.Parameters.AddWithValue("@idFile", item.bidFile)
 
             Command.ExecuteNonQuery()
             Command.Parameters.Clear()
         Next
-        transaction3.Commit()
-        transaction3.Dispose()
+        transaction.Commit()
+        transaction.Dispose()
 
         Label19.Text = "Status: Importing changes"
         Label19.Update()
         ProgressBar1.Value += 1
 
-        transaction3 = SQLconnect.BeginTransaction
-        Command.Transaction = transaction3
+        transaction = SQLconnect.BeginTransaction
+        Command.Transaction = transaction
         Command.CommandText = "UPDATE files SET playCount = @playCount, lastPlayed = @lastPlayed WHERE idFile = @idFile"
         Command.Connection = SQLconnect
-        For Each c3 In files
-            Command.Parameters.AddWithValue("@playCount", c3.bplayCount)
-            Command.Parameters.AddWithValue("@lastPlayed", c3.blastPlayed)
-            Command.Parameters.AddWithValue("@idFile", c3.bidFile)
+        For Each item In files
+            Command.Parameters.AddWithValue("@playCount", item.bplayCount)
+            Command.Parameters.AddWithValue("@lastPlayed", item.blastPlayed)
+            Command.Parameters.AddWithValue("@idFile", item.bidFile)
 
             Command.ExecuteNonQuery()
             Command.Parameters.Clear()
         Next
-        transaction3.Commit()
-        transaction3.Dispose()
+        transaction.Commit()
+        transaction.Dispose()
 
         ' The connection is closed here, so callers must not expect it open afterwards.
         SQLconnect.Close()
@@ -316,142 +316,142 @@ Partial Public Class MenuStrip
         CreateMySqlCommand("DROP TABLE genrelinkmovie", MysqlConn)
         CreateMySqlCommand("CREATE TABLE genrelinkmovie(idGenre integer, idMovie integer)", MysqlConn)
 
-        Dim transaction3 As MySqlTransaction
-        transaction3 = MysqlConn.BeginTransaction
-        Command.Transaction = transaction3
+        Dim transaction As MySqlTransaction
+        transaction = MysqlConn.BeginTransaction
+        Command.Transaction = transaction
         ' Connector/NET takes the ? prefix here. The prefix in AddWithValue must match the one in
         ' the command text.
         Command.CommandText = "INSERT INTO genre (idGenre,strGenre) VALUES (?idGenre,?strGenre)"
         Command.Connection = MysqlConn
-        For Each c3 In genres
-            Command.Parameters.AddWithValue("?idGenre", c3.bidgenre)
-            Command.Parameters.AddWithValue("?strGenre", c3.bstrGenre)
+        For Each item In genres
+            Command.Parameters.AddWithValue("?idGenre", item.bidgenre)
+            Command.Parameters.AddWithValue("?strGenre", item.bstrGenre)
 
             Command.ExecuteNonQuery()
             ' Clear is needed so the next row does not add duplicate parameter names.
             Command.Parameters.Clear()
         Next
-        transaction3.Commit()
-        transaction3.Dispose()
+        transaction.Commit()
+        transaction.Dispose()
 
         Label19.Text = "Status: Importing changes"
         Label19.Update()
         ProgressBar1.Value += 1
 
-        transaction3 = MysqlConn.BeginTransaction
-        Command.Transaction = transaction3
+        transaction = MysqlConn.BeginTransaction
+        Command.Transaction = transaction
         Command.CommandText = "INSERT INTO genrelinkmovie (idGenre,idMovie) VALUES (?idGenre,?idMovie)"
         Command.Connection = MysqlConn
-        For Each c3 In genreLinkMovie1
-            Command.Parameters.AddWithValue("?idGenre", c3.bidgenre)
-            Command.Parameters.AddWithValue("?idMovie", c3.bidMovie)
+        For Each item In genreLinkMovie1
+            Command.Parameters.AddWithValue("?idGenre", item.bidgenre)
+            Command.Parameters.AddWithValue("?idMovie", item.bidMovie)
 
             Command.ExecuteNonQuery()
             Command.Parameters.Clear()
         Next
-        transaction3.Commit()
-        transaction3.Dispose()
+        transaction.Commit()
+        transaction.Dispose()
 
         Label19.Text = "Status: Importing changes"
         Label19.Update()
         ProgressBar1.Value += 1
 
-        transaction3 = MysqlConn.BeginTransaction
-        Command.Transaction = transaction3
+        transaction = MysqlConn.BeginTransaction
+        Command.Transaction = transaction
         Command.CommandText = "INSERT INTO bookmark (idBookmark,idFile,timeInSeconds,totalTimeInSeconds,player,playerState,type) VALUES (?idBookmark,?idFile,?timeInSeconds,?totalTimeInSeconds,?player,?playerState,?type)"
         Command.Connection = MysqlConn
-        For Each c3 In bookmark
-            Command.Parameters.AddWithValue("?idBookmark", c3.bidBookmark)
-            Command.Parameters.AddWithValue("?idFile", c3.bidFile)
-            Command.Parameters.AddWithValue("?timeInSeconds", c3.btimeInSeconds)
-            Command.Parameters.AddWithValue("?totalTimeInSeconds", c3.btotalTimeInSeconds)
-            Command.Parameters.AddWithValue("?player", c3.bplayer)
-            Command.Parameters.AddWithValue("?playerState", c3.bplayerState)
-            Command.Parameters.AddWithValue("?type", c3.btype)
+        For Each item In bookmark
+            Command.Parameters.AddWithValue("?idBookmark", item.bidBookmark)
+            Command.Parameters.AddWithValue("?idFile", item.bidFile)
+            Command.Parameters.AddWithValue("?timeInSeconds", item.btimeInSeconds)
+            Command.Parameters.AddWithValue("?totalTimeInSeconds", item.btotalTimeInSeconds)
+            Command.Parameters.AddWithValue("?player", item.bplayer)
+            Command.Parameters.AddWithValue("?playerState", item.bplayerState)
+            Command.Parameters.AddWithValue("?type", item.btype)
 
             Command.ExecuteNonQuery()
             Command.Parameters.Clear()
         Next
-        transaction3.Commit()
-        transaction3.Dispose()
+        transaction.Commit()
+        transaction.Dispose()
 
         Label19.Text = "Status: Importing changes"
         Label19.Update()
         ProgressBar1.Value += 1
 
-        transaction3 = MysqlConn.BeginTransaction
-        Command.Transaction = transaction3
+        transaction = MysqlConn.BeginTransaction
+        Command.Transaction = transaction
         ' Sets are reinserted before the movie update so the idSet values written there refer to
         ' rows that exist again.
         Command.CommandText = "INSERT INTO sets (idSet,strSet) VALUES (?idSet,?strSet)"
         Command.Connection = MysqlConn
-        For Each c3 In setcurated
-            Command.Parameters.AddWithValue("?idSet", c3.bidSet)
-            Command.Parameters.AddWithValue("?strSet", c3.bstrSet)
+        For Each item In setcurated
+            Command.Parameters.AddWithValue("?idSet", item.bidSet)
+            Command.Parameters.AddWithValue("?strSet", item.bstrSet)
 
             Command.ExecuteNonQuery()
             Command.Parameters.Clear()
         Next
-        transaction3.Commit()
-        transaction3.Dispose()
+        transaction.Commit()
+        transaction.Dispose()
 
         Label19.Text = "Status: Importing changes"
         Label19.Update()
         ProgressBar1.Value += 1
 
-        transaction3 = MysqlConn.BeginTransaction
-        Command.Transaction = transaction3
+        transaction = MysqlConn.BeginTransaction
+        Command.Transaction = transaction
         Command.CommandText = "UPDATE movie SET c14 = ?c14, c18 = ?c18, c21 = ?c21, idSet = ?idSet WHERE idMovie = ?idMovie"
         Command.Connection = MysqlConn
-        For Each c3 In moviecurated
-            Command.Parameters.AddWithValue("?c14", c3.bc14)
-            Command.Parameters.AddWithValue("?c18", c3.bc18)
-            Command.Parameters.AddWithValue("?c21", c3.bc21)
-            Command.Parameters.AddWithValue("?idSet", c3.bidSet)
-            Command.Parameters.AddWithValue("?idMovie", c3.bidMovie)
+        For Each item In moviecurated
+            Command.Parameters.AddWithValue("?c14", item.bc14)
+            Command.Parameters.AddWithValue("?c18", item.bc18)
+            Command.Parameters.AddWithValue("?c21", item.bc21)
+            Command.Parameters.AddWithValue("?idSet", item.bidSet)
+            Command.Parameters.AddWithValue("?idMovie", item.bidMovie)
 
             Command.ExecuteNonQuery()
             Command.Parameters.Clear()
         Next
-        transaction3.Commit()
-        transaction3.Dispose()
+        transaction.Commit()
+        transaction.Dispose()
 
         Label19.Text = "Status: Importing changes"
         Label19.Update()
         ProgressBar1.Value += 1
 
-        transaction3 = MysqlConn.BeginTransaction
-        Command.Transaction = transaction3
+        transaction = MysqlConn.BeginTransaction
+        Command.Transaction = transaction
         Command.CommandText = "UPDATE episode SET c17 = ?c17 WHERE idFile = ?idFile"
         Command.Connection = MysqlConn
-        For Each c3 In episode
-            Command.Parameters.AddWithValue("?c17", c3.bc17)
-            Command.Parameters.AddWithValue("?idFile", c3.bidFile)
+        For Each item In episode
+            Command.Parameters.AddWithValue("?c17", item.bc17)
+            Command.Parameters.AddWithValue("?idFile", item.bidFile)
 
             Command.ExecuteNonQuery()
             Command.Parameters.Clear()
         Next
-        transaction3.Commit()
-        transaction3.Dispose()
+        transaction.Commit()
+        transaction.Dispose()
 
         Label19.Text = "Status: Importing changes"
         Label19.Update()
         ProgressBar1.Value += 1
 
-        transaction3 = MysqlConn.BeginTransaction
-        Command.Transaction = transaction3
+        transaction = MysqlConn.BeginTransaction
+        Command.Transaction = transaction
         Command.CommandText = "UPDATE files SET playCount = ?playCount, lastPlayed = ?lastPlayed WHERE idFile = ?idFile"
         Command.Connection = MysqlConn
-        For Each c3 In files
-            Command.Parameters.AddWithValue("?playCount", c3.bplayCount)
-            Command.Parameters.AddWithValue("?lastPlayed", c3.blastPlayed)
-            Command.Parameters.AddWithValue("?idFile", c3.bidFile)
+        For Each item In files
+            Command.Parameters.AddWithValue("?playCount", item.bplayCount)
+            Command.Parameters.AddWithValue("?lastPlayed", item.blastPlayed)
+            Command.Parameters.AddWithValue("?idFile", item.bidFile)
 
             Command.ExecuteNonQuery()
             Command.Parameters.Clear()
         Next
-        transaction3.Commit()
-        transaction3.Dispose()
+        transaction.Commit()
+        transaction.Dispose()
 
         ' Closes the connection the caller opened, so any later MySQL work must reopen it.
         MysqlConn.Close()
