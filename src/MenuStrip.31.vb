@@ -24,7 +24,7 @@ Partial Public Class MenuStrip
         SQLconnectBackup = New SQLiteConnection
         command = New MySqlCommand
         command1 = New MySqlCommand
-        SLitecommand = New SQLiteCommand
+        SQLiteBackupCommand = New SQLiteCommand
         myNodes = New ArrayList
         myArrayProfiles = New ArrayList
         myArray = New ArrayList

@@ -158,137 +158,137 @@ Partial Public Class MenuStrip
 
                 ' Each table is inserted in its own transaction. If a later table throws, the
                 ' tables already committed remain in the backup file.
-                SLiteTrans = SQLconnectBackup.BeginTransaction
-                ' SLitecommand and SQLconnectBackup are class fields that this method only
+                SQLiteBackupTransaction = SQLconnectBackup.BeginTransaction
+                ' SQLiteBackupCommand and SQLconnectBackup are class fields that this method only
                 ' configures. Both must already be constructed before it runs.
-                SLitecommand.Transaction = SLiteTrans
-                SLitecommand.CommandText = "INSERT INTO genre (idGenre,strGenre) VALUES (@idGenre,@strGenre)"
-                SLitecommand.Connection = SQLconnectBackup
+                SQLiteBackupCommand.Transaction = SQLiteBackupTransaction
+                SQLiteBackupCommand.CommandText = "INSERT INTO genre (idGenre,strGenre) VALUES (@idGenre,@strGenre)"
+                SQLiteBackupCommand.Connection = SQLconnectBackup
                 ' These LINQ queries are deferred. The source DataTables are read here, during
                 ' enumeration, not where the queries were declared.
                 For Each rowtobackup In genresrowtobackup
-                    SLitecommand.Parameters.AddWithValue("@idGenre", rowtobackup.idgenre)
-                    SLitecommand.Parameters.AddWithValue("@strGenre", rowtobackup.strGenre)
-                    SLitecommand.ExecuteNonQuery()
+                    SQLiteBackupCommand.Parameters.AddWithValue("@idGenre", rowtobackup.idgenre)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@strGenre", rowtobackup.strGenre)
+                    SQLiteBackupCommand.ExecuteNonQuery()
                     ' AddWithValue appends to the collection. Without the clear, the next row
                     ' would add a second set of parameters with the same names.
-                    SLitecommand.Parameters.Clear()
+                    SQLiteBackupCommand.Parameters.Clear()
                 Next
-                SLiteTrans.Commit()
-                SLiteTrans.Dispose()
+                SQLiteBackupTransaction.Commit()
+                SQLiteBackupTransaction.Dispose()
 
-                SLiteTrans = SQLconnectBackup.BeginTransaction
-                SLitecommand.Transaction = SLiteTrans
-                SLitecommand.CommandText = "INSERT INTO genrelinkmovie (idGenre,idMovie) VALUES (@idGenre,@idMovie)"
-                SLitecommand.Connection = SQLconnectBackup
+                SQLiteBackupTransaction = SQLconnectBackup.BeginTransaction
+                SQLiteBackupCommand.Transaction = SQLiteBackupTransaction
+                SQLiteBackupCommand.CommandText = "INSERT INTO genrelinkmovie (idGenre,idMovie) VALUES (@idGenre,@idMovie)"
+                SQLiteBackupCommand.Connection = SQLconnectBackup
                 For Each rowtobackup In genrelinkmovierowtobackup
-                    SLitecommand.Parameters.AddWithValue("@idGenre", rowtobackup.idgenre)
-                    SLitecommand.Parameters.AddWithValue("@idMovie", rowtobackup.idMovie)
-                    SLitecommand.ExecuteNonQuery()
-                    SLitecommand.Parameters.Clear()
+                    SQLiteBackupCommand.Parameters.AddWithValue("@idGenre", rowtobackup.idgenre)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@idMovie", rowtobackup.idMovie)
+                    SQLiteBackupCommand.ExecuteNonQuery()
+                    SQLiteBackupCommand.Parameters.Clear()
                 Next
-                SLiteTrans.Commit()
-                SLiteTrans.Dispose()
+                SQLiteBackupTransaction.Commit()
+                SQLiteBackupTransaction.Dispose()
 
-                SLiteTrans = SQLconnectBackup.BeginTransaction
-                SLitecommand.Transaction = SLiteTrans
-                SLitecommand.CommandText = "INSERT INTO bookmark (idBookmark,idFile,timeInSeconds,totalTimeInSeconds,player,playerState,type) VALUES (@idBookmark,@idFile,@timeInSeconds,@totalTimeInSeconds,@player,@playerState,@type)"
-                SLitecommand.Connection = SQLconnectBackup
+                SQLiteBackupTransaction = SQLconnectBackup.BeginTransaction
+                SQLiteBackupCommand.Transaction = SQLiteBackupTransaction
+                SQLiteBackupCommand.CommandText = "INSERT INTO bookmark (idBookmark,idFile,timeInSeconds,totalTimeInSeconds,player,playerState,type) VALUES (@idBookmark,@idFile,@timeInSeconds,@totalTimeInSeconds,@player,@playerState,@type)"
+                SQLiteBackupCommand.Connection = SQLconnectBackup
                 For Each rowtobackup In bookmarkrowtobackup
-                    SLitecommand.Parameters.AddWithValue("@idBookmark", rowtobackup.idBookmark)
-                    SLitecommand.Parameters.AddWithValue("@idFile", rowtobackup.idFile)
-                    SLitecommand.Parameters.AddWithValue("@timeInSeconds", rowtobackup.timeInSeconds)
-                    SLitecommand.Parameters.AddWithValue("@totalTimeInSeconds", rowtobackup.totalTimeInSeconds)
-                    SLitecommand.Parameters.AddWithValue("@player", rowtobackup.player)
-                    SLitecommand.Parameters.AddWithValue("@playerState", rowtobackup.playerState)
-                    SLitecommand.Parameters.AddWithValue("@type", rowtobackup.type)
-                    SLitecommand.ExecuteNonQuery()
-                    SLitecommand.Parameters.Clear()
+                    SQLiteBackupCommand.Parameters.AddWithValue("@idBookmark", rowtobackup.idBookmark)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@idFile", rowtobackup.idFile)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@timeInSeconds", rowtobackup.timeInSeconds)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@totalTimeInSeconds", rowtobackup.totalTimeInSeconds)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@player", rowtobackup.player)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@playerState", rowtobackup.playerState)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@type", rowtobackup.type)
+                    SQLiteBackupCommand.ExecuteNonQuery()
+                    SQLiteBackupCommand.Parameters.Clear()
                 Next
-                SLiteTrans.Commit()
-                SLiteTrans.Dispose()
+                SQLiteBackupTransaction.Commit()
+                SQLiteBackupTransaction.Dispose()
 
 
-                SLiteTrans = SQLconnectBackup.BeginTransaction
-                SLitecommand.Transaction = SLiteTrans
-                SLitecommand.CommandText = "INSERT INTO sets (idSet,strSet) VALUES (@idSet,@strSet)"
-                SLitecommand.Connection = SQLconnectBackup
+                SQLiteBackupTransaction = SQLconnectBackup.BeginTransaction
+                SQLiteBackupCommand.Transaction = SQLiteBackupTransaction
+                SQLiteBackupCommand.CommandText = "INSERT INTO sets (idSet,strSet) VALUES (@idSet,@strSet)"
+                SQLiteBackupCommand.Connection = SQLconnectBackup
                 For Each rowtobackup In setsrowtobackup
-                    SLitecommand.Parameters.AddWithValue("@idSet", rowtobackup.idset)
-                    SLitecommand.Parameters.AddWithValue("@strSet", rowtobackup.strSet)
-                    SLitecommand.ExecuteNonQuery()
-                    SLitecommand.Parameters.Clear()
+                    SQLiteBackupCommand.Parameters.AddWithValue("@idSet", rowtobackup.idset)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@strSet", rowtobackup.strSet)
+                    SQLiteBackupCommand.ExecuteNonQuery()
+                    SQLiteBackupCommand.Parameters.Clear()
                 Next
-                SLiteTrans.Commit()
-                SLiteTrans.Dispose()
+                SQLiteBackupTransaction.Commit()
+                SQLiteBackupTransaction.Dispose()
 
 
-                SLiteTrans = SQLconnectBackup.BeginTransaction
-                SLitecommand.Transaction = SLiteTrans
-                SLitecommand.CommandText = "INSERT INTO movie (idMovie,idFile,c00,c07,c14,c18,c21,idSet) VALUES (@idMovie,@idFile,@c00,@c07,@c14,@c18,@c21,@idSet)"
-                SLitecommand.Connection = SQLconnectBackup
+                SQLiteBackupTransaction = SQLconnectBackup.BeginTransaction
+                SQLiteBackupCommand.Transaction = SQLiteBackupTransaction
+                SQLiteBackupCommand.CommandText = "INSERT INTO movie (idMovie,idFile,c00,c07,c14,c18,c21,idSet) VALUES (@idMovie,@idFile,@c00,@c07,@c14,@c18,@c21,@idSet)"
+                SQLiteBackupCommand.Connection = SQLconnectBackup
                 For Each rowtobackup In moviesrowtobackup
-                    SLitecommand.Parameters.AddWithValue("@idMovie", rowtobackup.idMovie)
-                    SLitecommand.Parameters.AddWithValue("@idFile", rowtobackup.idFile)
-                    SLitecommand.Parameters.AddWithValue("@c00", rowtobackup.c00)
-                    SLitecommand.Parameters.AddWithValue("@c07", rowtobackup.c07)
-                    SLitecommand.Parameters.AddWithValue("@c14", rowtobackup.c14)
-                    SLitecommand.Parameters.AddWithValue("@c18", rowtobackup.c18)
-                    SLitecommand.Parameters.AddWithValue("@c21", rowtobackup.c21)
-                    SLitecommand.Parameters.AddWithValue("@idSet", rowtobackup.idSet)
-                    SLitecommand.ExecuteNonQuery()
-                    SLitecommand.Parameters.Clear()
+                    SQLiteBackupCommand.Parameters.AddWithValue("@idMovie", rowtobackup.idMovie)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@idFile", rowtobackup.idFile)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@c00", rowtobackup.c00)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@c07", rowtobackup.c07)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@c14", rowtobackup.c14)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@c18", rowtobackup.c18)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@c21", rowtobackup.c21)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@idSet", rowtobackup.idSet)
+                    SQLiteBackupCommand.ExecuteNonQuery()
+                    SQLiteBackupCommand.Parameters.Clear()
                 Next
-                SLiteTrans.Commit()
-                SLiteTrans.Dispose()
+                SQLiteBackupTransaction.Commit()
+                SQLiteBackupTransaction.Dispose()
 
 
-                SLiteTrans = SQLconnectBackup.BeginTransaction
-                SLitecommand.Transaction = SLiteTrans
-                SLitecommand.CommandText = "INSERT INTO path (idPath,strPath) VALUES (@idPath,@strPath)"
-                SLitecommand.Connection = SQLconnectBackup
+                SQLiteBackupTransaction = SQLconnectBackup.BeginTransaction
+                SQLiteBackupCommand.Transaction = SQLiteBackupTransaction
+                SQLiteBackupCommand.CommandText = "INSERT INTO path (idPath,strPath) VALUES (@idPath,@strPath)"
+                SQLiteBackupCommand.Connection = SQLconnectBackup
                 For Each rowtobackup In pathrowtobackup
-                    SLitecommand.Parameters.AddWithValue("@idPath", rowtobackup.idPath)
-                    SLitecommand.Parameters.AddWithValue("@strPath", rowtobackup.strPath)
-                    SLitecommand.ExecuteNonQuery()
-                    SLitecommand.Parameters.Clear()
+                    SQLiteBackupCommand.Parameters.AddWithValue("@idPath", rowtobackup.idPath)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@strPath", rowtobackup.strPath)
+                    SQLiteBackupCommand.ExecuteNonQuery()
+                    SQLiteBackupCommand.Parameters.Clear()
                 Next
-                SLiteTrans.Commit()
-                SLiteTrans.Dispose()
+                SQLiteBackupTransaction.Commit()
+                SQLiteBackupTransaction.Dispose()
 
 
-                SLiteTrans = SQLconnectBackup.BeginTransaction
-                SLitecommand.Transaction = SLiteTrans
-                SLitecommand.CommandText = "INSERT INTO files (idFile,idPath,strFilename,playCount,lastPlayed,fileCount) VALUES (@idFile,@idPath,@strFilename,@playCount,@lastPlayed,@fileCount)"
-                SLitecommand.Connection = SQLconnectBackup
+                SQLiteBackupTransaction = SQLconnectBackup.BeginTransaction
+                SQLiteBackupCommand.Transaction = SQLiteBackupTransaction
+                SQLiteBackupCommand.CommandText = "INSERT INTO files (idFile,idPath,strFilename,playCount,lastPlayed,fileCount) VALUES (@idFile,@idPath,@strFilename,@playCount,@lastPlayed,@fileCount)"
+                SQLiteBackupCommand.Connection = SQLconnectBackup
                 For Each rowtobackup In filesrowtobackup
-                    SLitecommand.Parameters.AddWithValue("@idFile", rowtobackup.idFile)
-                    SLitecommand.Parameters.AddWithValue("@idPath", rowtobackup.idPath)
-                    SLitecommand.Parameters.AddWithValue("@strFilename", rowtobackup.strFilename)
-                    SLitecommand.Parameters.AddWithValue("@playCount", rowtobackup.playCount)
-                    SLitecommand.Parameters.AddWithValue("@lastPlayed", rowtobackup.lastPlayed)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@idFile", rowtobackup.idFile)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@idPath", rowtobackup.idPath)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@strFilename", rowtobackup.strFilename)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@playCount", rowtobackup.playCount)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@lastPlayed", rowtobackup.lastPlayed)
                     ' Every backed-up file row gets the literal "#" in fileCount.
-                    SLitecommand.Parameters.AddWithValue("@fileCount", "#")
-                    SLitecommand.ExecuteNonQuery()
-                    SLitecommand.Parameters.Clear()
+                    SQLiteBackupCommand.Parameters.AddWithValue("@fileCount", "#")
+                    SQLiteBackupCommand.ExecuteNonQuery()
+                    SQLiteBackupCommand.Parameters.Clear()
                 Next
-                SLiteTrans.Commit()
-                SLiteTrans.Dispose()
+                SQLiteBackupTransaction.Commit()
+                SQLiteBackupTransaction.Dispose()
 
-                SLiteTrans = SQLconnectBackup.BeginTransaction
-                SLitecommand.Transaction = SLiteTrans
-                SLitecommand.CommandText = "INSERT INTO episode (idEpisode,idFile,c00,c17) VALUES (@idEpisode,@idFile,@c00,@c17)"
-                SLitecommand.Connection = SQLconnectBackup
+                SQLiteBackupTransaction = SQLconnectBackup.BeginTransaction
+                SQLiteBackupCommand.Transaction = SQLiteBackupTransaction
+                SQLiteBackupCommand.CommandText = "INSERT INTO episode (idEpisode,idFile,c00,c17) VALUES (@idEpisode,@idFile,@c00,@c17)"
+                SQLiteBackupCommand.Connection = SQLconnectBackup
                 For Each rowtobackup In episoderowtobackup
-                    SLitecommand.Parameters.AddWithValue("@idEpisode", rowtobackup.idEpisode)
-                    SLitecommand.Parameters.AddWithValue("@idFile", rowtobackup.idFile)
-                    SLitecommand.Parameters.AddWithValue("@c00", rowtobackup.c00)
-                    SLitecommand.Parameters.AddWithValue("@c17", rowtobackup.c17)
-                    SLitecommand.ExecuteNonQuery()
-                    SLitecommand.Parameters.Clear()
+                    SQLiteBackupCommand.Parameters.AddWithValue("@idEpisode", rowtobackup.idEpisode)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@idFile", rowtobackup.idFile)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@c00", rowtobackup.c00)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@c17", rowtobackup.c17)
+                    SQLiteBackupCommand.ExecuteNonQuery()
+                    SQLiteBackupCommand.Parameters.Clear()
                 Next
-                SLiteTrans.Commit()
-                SLiteTrans.Dispose()
+                SQLiteBackupTransaction.Commit()
+                SQLiteBackupTransaction.Dispose()
 
 
                 ' The connection is closed, not disposed: the next backup and the restore reuse it.

@@ -7,17 +7,17 @@ Imports System.Environment
 Partial Public Class MenuStrip
     Inherits System.Windows.Forms.Form
 
-    Private myAdapter4 As SQLiteDataAdapter
-    Private myAdapter5 As SQLiteDataAdapter
-    Private myAdapter6 As SQLiteDataAdapter
-    Private myAdapter7 As SQLiteDataAdapter
-    Private myAdapter8 As SQLiteDataAdapter
-    Private myAdapter9 As SQLiteDataAdapter
-    Private myAdapter13 As SQLiteDataAdapter
-    Private myAdapter14 As SQLiteDataAdapter
-    Private myAdapter16 As SQLiteDataAdapter
-    Private SLitecommand As SQLiteCommand
-    Private SLiteTrans As SQLiteTransaction
+    Private SQLiteAdapterFiles As SQLiteDataAdapter
+    Private SQLiteAdapterPath As SQLiteDataAdapter
+    Private SQLiteAdapterBookmark As SQLiteDataAdapter
+    Private SQLiteAdapterEpisode As SQLiteDataAdapter
+    Private SQLiteAdapterActors As SQLiteDataAdapter
+    Private SQLiteAdapterActorLinkMovie As SQLiteDataAdapter
+    Private SQLiteAdapterTVShowLinkPath As SQLiteDataAdapter
+    Private SQLiteAdapterSeasons As SQLiteDataAdapter
+    Private SQLiteAdapterActorLinkTVShow As SQLiteDataAdapter
+    Private SQLiteBackupCommand As SQLiteCommand
+    Private SQLiteBackupTransaction As SQLiteTransaction
 
     Private MysqlDtTVShowlinkpath As DataTable
     Private MysqlDtTVSeasons As DataTable
@@ -114,36 +114,36 @@ Partial Public Class MenuStrip
         CommandSQL.ExecuteNonQuery()
         ' Each table's updates share one transaction, so there is one commit per batch instead of
         ' the one per row that SQLite autocommit would do.
-        SLiteTrans = SQLconnectBackup.BeginTransaction()
-        SLitecommand.Transaction = SLiteTrans
-        SLitecommand.CommandText = "UPDATE files SET idFileNew = @idFileNew WHERE idFile = @idFile"
-        SLitecommand.Connection = SQLconnectBackup
+        SQLiteBackupTransaction = SQLconnectBackup.BeginTransaction()
+        SQLiteBackupCommand.Transaction = SQLiteBackupTransaction
+        SQLiteBackupCommand.CommandText = "UPDATE files SET idFileNew = @idFileNew WHERE idFile = @idFile"
+        SQLiteBackupCommand.Connection = SQLconnectBackup
         ' AddWithValue appends to the collection, so the parameters are cleared after each row.
         ' Otherwise the next row would add a second @idFileNew and @idFile.
         For Each row2 In InnerJoinFiles
-            SLitecommand.Parameters.AddWithValue("@idFileNew", row2.idFile)
-            SLitecommand.Parameters.AddWithValue("@idFile", row2.bidFile)
-            SLitecommand.ExecuteNonQuery()
-            SLitecommand.Parameters.Clear()
+            SQLiteBackupCommand.Parameters.AddWithValue("@idFileNew", row2.idFile)
+            SQLiteBackupCommand.Parameters.AddWithValue("@idFile", row2.bidFile)
+            SQLiteBackupCommand.ExecuteNonQuery()
+            SQLiteBackupCommand.Parameters.Clear()
         Next
-        SLiteTrans.Commit()
-        SLiteTrans.Dispose()
+        SQLiteBackupTransaction.Commit()
+        SQLiteBackupTransaction.Dispose()
 
         ProgressBar1.Value += 1
 
-        SLiteTrans = SQLconnectBackup.BeginTransaction()
-        SLitecommand.Transaction = SLiteTrans
-        SLitecommand.CommandText = "UPDATE files SET idFileNew = @idFileNew WHERE idFile = @idFile"
-        SLitecommand.Connection = SQLconnectBackup
+        SQLiteBackupTransaction = SQLconnectBackup.BeginTransaction()
+        SQLiteBackupCommand.Transaction = SQLiteBackupTransaction
+        SQLiteBackupCommand.CommandText = "UPDATE files SET idFileNew = @idFileNew WHERE idFile = @idFile"
+        SQLiteBackupCommand.Connection = SQLconnectBackup
         ' The two passes cover disjoint idPath ranges, so neither overwrites what the other wrote.
         For Each row2 In InnerJoinMovieNew
-            SLitecommand.Parameters.AddWithValue("@idFileNew", row2.idFile)
-            SLitecommand.Parameters.AddWithValue("@idFile", row2.bidFile)
-            SLitecommand.ExecuteNonQuery()
-            SLitecommand.Parameters.Clear()
+            SQLiteBackupCommand.Parameters.AddWithValue("@idFileNew", row2.idFile)
+            SQLiteBackupCommand.Parameters.AddWithValue("@idFile", row2.bidFile)
+            SQLiteBackupCommand.ExecuteNonQuery()
+            SQLiteBackupCommand.Parameters.Clear()
         Next
-        SLiteTrans.Commit()
-        SLiteTrans.Dispose()
+        SQLiteBackupTransaction.Commit()
+        SQLiteBackupTransaction.Dispose()
 
         ProgressBar1.Value += 1
 
@@ -157,66 +157,66 @@ Partial Public Class MenuStrip
         Dim JoinFiles = From catalog As DataRow In DtFiles.Rows _
                                    Select bidFileNew = catalog("idFileNew"), idFileOld = catalog("idFile"), bidFile = catalog("idFile"), idPath = catalog("idPath")
 
-        SLiteTrans = SQLconnectBackup.BeginTransaction()
-        SLitecommand.Transaction = SLiteTrans
-        SLitecommand.CommandText = "UPDATE movie SET idFileNew = @idFileNew WHERE idFile = @idFile"
-        SLitecommand.Connection = SQLconnectBackup
+        SQLiteBackupTransaction = SQLconnectBackup.BeginTransaction()
+        SQLiteBackupCommand.Transaction = SQLiteBackupTransaction
+        SQLiteBackupCommand.CommandText = "UPDATE movie SET idFileNew = @idFileNew WHERE idFile = @idFile"
+        SQLiteBackupCommand.Connection = SQLconnectBackup
         For Each row2 In JoinFiles
-            SLitecommand.Parameters.AddWithValue("@idFileNew", row2.bidFileNew)
-            SLitecommand.Parameters.AddWithValue("@idFile", row2.bidFile)
-            SLitecommand.ExecuteNonQuery()
-            SLitecommand.Parameters.Clear()
+            SQLiteBackupCommand.Parameters.AddWithValue("@idFileNew", row2.bidFileNew)
+            SQLiteBackupCommand.Parameters.AddWithValue("@idFile", row2.bidFile)
+            SQLiteBackupCommand.ExecuteNonQuery()
+            SQLiteBackupCommand.Parameters.Clear()
         Next
-        SLiteTrans.Commit()
-        SLiteTrans.Dispose()
+        SQLiteBackupTransaction.Commit()
+        SQLiteBackupTransaction.Dispose()
 
         ProgressBar1.Value += 1
 
-        SLiteTrans = SQLconnectBackup.BeginTransaction()
-        SLitecommand.Transaction = SLiteTrans
-        SLitecommand.CommandText = "UPDATE bookmark SET idFileNew = @idFileNew WHERE idFile = @idFile"
-        SLitecommand.Connection = SQLconnectBackup
+        SQLiteBackupTransaction = SQLconnectBackup.BeginTransaction()
+        SQLiteBackupCommand.Transaction = SQLiteBackupTransaction
+        SQLiteBackupCommand.CommandText = "UPDATE bookmark SET idFileNew = @idFileNew WHERE idFile = @idFile"
+        SQLiteBackupCommand.Connection = SQLconnectBackup
         For Each row2 In JoinFiles
-            SLitecommand.Parameters.AddWithValue("@idFileNew", row2.bidFileNew)
-            SLitecommand.Parameters.AddWithValue("@idFile", row2.bidFile)
-            SLitecommand.ExecuteNonQuery()
-            SLitecommand.Parameters.Clear()
+            SQLiteBackupCommand.Parameters.AddWithValue("@idFileNew", row2.bidFileNew)
+            SQLiteBackupCommand.Parameters.AddWithValue("@idFile", row2.bidFile)
+            SQLiteBackupCommand.ExecuteNonQuery()
+            SQLiteBackupCommand.Parameters.Clear()
         Next
-        SLiteTrans.Commit()
-        SLiteTrans.Dispose()
+        SQLiteBackupTransaction.Commit()
+        SQLiteBackupTransaction.Dispose()
 
         ProgressBar1.Value += 1
 
-        SLiteTrans = SQLconnectBackup.BeginTransaction()
-        SLitecommand.Transaction = SLiteTrans
-        SLitecommand.CommandText = "UPDATE episode SET idFileNew = @idFileNew WHERE idFile = @idFile"
-        SLitecommand.Connection = SQLconnectBackup
+        SQLiteBackupTransaction = SQLconnectBackup.BeginTransaction()
+        SQLiteBackupCommand.Transaction = SQLiteBackupTransaction
+        SQLiteBackupCommand.CommandText = "UPDATE episode SET idFileNew = @idFileNew WHERE idFile = @idFile"
+        SQLiteBackupCommand.Connection = SQLconnectBackup
         For Each row2 In JoinFiles
-            SLitecommand.Parameters.AddWithValue("@idFileNew", row2.bidFileNew)
-            SLitecommand.Parameters.AddWithValue("@idFile", row2.bidFile)
-            SLitecommand.ExecuteNonQuery()
-            SLitecommand.Parameters.Clear()
+            SQLiteBackupCommand.Parameters.AddWithValue("@idFileNew", row2.bidFileNew)
+            SQLiteBackupCommand.Parameters.AddWithValue("@idFile", row2.bidFile)
+            SQLiteBackupCommand.ExecuteNonQuery()
+            SQLiteBackupCommand.Parameters.Clear()
         Next
-        SLiteTrans.Commit()
-        SLiteTrans.Dispose()
+        SQLiteBackupTransaction.Commit()
+        SQLiteBackupTransaction.Dispose()
 
         ProgressBar1.Value += 1
 
 
-        SLiteTrans = SQLconnectBackup.BeginTransaction()
-        SLitecommand.Transaction = SLiteTrans
+        SQLiteBackupTransaction = SQLconnectBackup.BeginTransaction()
+        SQLiteBackupCommand.Transaction = SQLiteBackupTransaction
         ' Depends on movie.idFileNew from the previous batch. Rows where it is Null never match,
         ' since a comparison with Null is never true in SQL.
-        SLitecommand.CommandText = "UPDATE movie SET idMovieNew = @idMovieNew WHERE idFileNew = @idFileNew"
-        SLitecommand.Connection = SQLconnectBackup
+        SQLiteBackupCommand.CommandText = "UPDATE movie SET idMovieNew = @idMovieNew WHERE idFileNew = @idFileNew"
+        SQLiteBackupCommand.Connection = SQLconnectBackup
         For Each row2 In JoinMysqlMovieNew
-            SLitecommand.Parameters.AddWithValue("@idMovieNew", row2.idMovie)
-            SLitecommand.Parameters.AddWithValue("@idFileNew", row2.idFile)
-            SLitecommand.ExecuteNonQuery()
-            SLitecommand.Parameters.Clear()
+            SQLiteBackupCommand.Parameters.AddWithValue("@idMovieNew", row2.idMovie)
+            SQLiteBackupCommand.Parameters.AddWithValue("@idFileNew", row2.idFile)
+            SQLiteBackupCommand.ExecuteNonQuery()
+            SQLiteBackupCommand.Parameters.Clear()
         Next
-        SLiteTrans.Commit()
-        SLiteTrans.Dispose()
+        SQLiteBackupTransaction.Commit()
+        SQLiteBackupTransaction.Dispose()
 
         ProgressBar1.Value += 1
 
@@ -227,18 +227,18 @@ Partial Public Class MenuStrip
         Dim JoinMovie = From catalog As DataRow In DtMovies.Rows _
                                    Select idMovieNew = catalog("idMovieNew"), idMovie = catalog("idMovie")
 
-        SLiteTrans = SQLconnectBackup.BeginTransaction()
-        SLitecommand.Transaction = SLiteTrans
-        SLitecommand.CommandText = "UPDATE genrelinkmovie SET idMovieNew = @idMovieNew WHERE idMovie = @idMovie"
-        SLitecommand.Connection = SQLconnectBackup
+        SQLiteBackupTransaction = SQLconnectBackup.BeginTransaction()
+        SQLiteBackupCommand.Transaction = SQLiteBackupTransaction
+        SQLiteBackupCommand.CommandText = "UPDATE genrelinkmovie SET idMovieNew = @idMovieNew WHERE idMovie = @idMovie"
+        SQLiteBackupCommand.Connection = SQLconnectBackup
         For Each row2 In JoinMovie
-            SLitecommand.Parameters.AddWithValue("@idMovieNew", row2.idMovieNew)
-            SLitecommand.Parameters.AddWithValue("@idMovie", row2.idMovie)
-            SLitecommand.ExecuteNonQuery()
-            SLitecommand.Parameters.Clear()
+            SQLiteBackupCommand.Parameters.AddWithValue("@idMovieNew", row2.idMovieNew)
+            SQLiteBackupCommand.Parameters.AddWithValue("@idMovie", row2.idMovie)
+            SQLiteBackupCommand.ExecuteNonQuery()
+            SQLiteBackupCommand.Parameters.Clear()
         Next
-        SLiteTrans.Commit()
-        SLiteTrans.Dispose()
+        SQLiteBackupTransaction.Commit()
+        SQLiteBackupTransaction.Dispose()
 
         ProgressBar1.Value += 1
 
@@ -264,37 +264,37 @@ Partial Public Class MenuStrip
                 SQLconnect.Open()
                 myAdapter1 = New SQLiteDataAdapter("SELECT * FROM movie", SQLconnect)
                 myAdapter2 = New SQLiteDataAdapter("SELECT * FROM sets", SQLconnect)
-                myAdapter4 = New SQLiteDataAdapter("SELECT * FROM files", SQLconnect)
-                myAdapter5 = New SQLiteDataAdapter("SELECT * FROM path", SQLconnect)
-                myAdapter6 = New SQLiteDataAdapter("SELECT * FROM bookmark", SQLconnect)
-                myAdapter7 = New SQLiteDataAdapter("SELECT * FROM episode", SQLconnect)
-                myAdapter8 = New SQLiteDataAdapter("SELECT * FROM actors", SQLconnect)
-                myAdapter9 = New SQLiteDataAdapter("SELECT * FROM actorlinkmovie", SQLconnect)
+                SQLiteAdapterFiles = New SQLiteDataAdapter("SELECT * FROM files", SQLconnect)
+                SQLiteAdapterPath = New SQLiteDataAdapter("SELECT * FROM path", SQLconnect)
+                SQLiteAdapterBookmark = New SQLiteDataAdapter("SELECT * FROM bookmark", SQLconnect)
+                SQLiteAdapterEpisode = New SQLiteDataAdapter("SELECT * FROM episode", SQLconnect)
+                SQLiteAdapterActors = New SQLiteDataAdapter("SELECT * FROM actors", SQLconnect)
+                SQLiteAdapterActorLinkMovie = New SQLiteDataAdapter("SELECT * FROM actorlinkmovie", SQLconnect)
                 myAdapter10 = New SQLiteDataAdapter("SELECT * FROM genre", SQLconnect)
                 myAdapter11 = New SQLiteDataAdapter("SELECT * FROM genrelinkmovie", SQLconnect)
 
                 myAdapter12 = New SQLiteDataAdapter("SELECT * FROM tvshow", SQLconnect)
-                myAdapter13 = New SQLiteDataAdapter("SELECT * FROM tvshowlinkpath", SQLconnect)
-                myAdapter14 = New SQLiteDataAdapter("SELECT * FROM seasons", SQLconnect)
+                SQLiteAdapterTVShowLinkPath = New SQLiteDataAdapter("SELECT * FROM tvshowlinkpath", SQLconnect)
+                SQLiteAdapterSeasons = New SQLiteDataAdapter("SELECT * FROM seasons", SQLconnect)
                 myAdapter15 = New SQLiteDataAdapter("SELECT * FROM genrelinktvshow", SQLconnect)
-                myAdapter16 = New SQLiteDataAdapter("SELECT * FROM actorlinktvshow", SQLconnect)
+                SQLiteAdapterActorLinkTVShow = New SQLiteDataAdapter("SELECT * FROM actorlinktvshow", SQLconnect)
 
                 myAdapter1.Fill(MysqlDtMovies)
                 myAdapter2.Fill(MysqlDtSets)
-                myAdapter4.Fill(MysqlDtFiles)
-                myAdapter5.Fill(MysqlDtPath)
-                myAdapter6.Fill(MysqlDtBookmark)
-                myAdapter7.Fill(MysqlDtEpisode)
-                myAdapter8.Fill(MysqlDtActors)
-                myAdapter9.Fill(MysqlDtActorLinkMovie)
+                SQLiteAdapterFiles.Fill(MysqlDtFiles)
+                SQLiteAdapterPath.Fill(MysqlDtPath)
+                SQLiteAdapterBookmark.Fill(MysqlDtBookmark)
+                SQLiteAdapterEpisode.Fill(MysqlDtEpisode)
+                SQLiteAdapterActors.Fill(MysqlDtActors)
+                SQLiteAdapterActorLinkMovie.Fill(MysqlDtActorLinkMovie)
                 myAdapter10.Fill(MysqlDtGenres)
                 myAdapter11.Fill(MysqlDtGenreslinkmovie)
 
                 myAdapter12.Fill(MysqlDtTVShow)
-                myAdapter13.Fill(MysqlDtTVShowlinkpath)
-                myAdapter14.Fill(MysqlDtTVSeasons)
+                SQLiteAdapterTVShowLinkPath.Fill(MysqlDtTVShowlinkpath)
+                SQLiteAdapterSeasons.Fill(MysqlDtTVSeasons)
                 myAdapter15.Fill(MysqlDtGenreslinktvshow)
-                myAdapter16.Fill(MysqlDtActorLinkTVShow)
+                SQLiteAdapterActorLinkTVShow.Fill(MysqlDtActorLinkTVShow)
 
 
                 Label1.Text = "Status: Connected"
@@ -326,34 +326,34 @@ Partial Public Class MenuStrip
 
     Private Sub connectToSQLite()
 
-        Dim ContextArtwork As String = My.Settings.LocalDatabase
+        Dim localDatabasePath As String = My.Settings.LocalDatabase
 
         If (SQLconnect.State = ConnectionState.Closed) Then
             Try
 
-                SQLconnect.ConnectionString = "Data Source=" & ContextArtwork & ";"
+                SQLconnect.ConnectionString = "Data Source=" & localDatabasePath & ";"
                 SQLconnect.Open()
                 myAdapter1 = New SQLiteDataAdapter("SELECT * FROM movie", SQLconnect)
                 myAdapter2 = New SQLiteDataAdapter("SELECT * FROM sets", SQLconnect)
                 myAdapter3 = New SQLiteDataAdapter("SELECT * FROM setlinkmovie", SQLconnect)
-                myAdapter4 = New SQLiteDataAdapter("SELECT * FROM files", SQLconnect)
-                myAdapter5 = New SQLiteDataAdapter("SELECT * FROM path", SQLconnect)
-                myAdapter6 = New SQLiteDataAdapter("SELECT * FROM bookmark", SQLconnect)
-                myAdapter7 = New SQLiteDataAdapter("SELECT * FROM episode", SQLconnect)
-                myAdapter8 = New SQLiteDataAdapter("SELECT * FROM actors", SQLconnect)
-                myAdapter9 = New SQLiteDataAdapter("SELECT * FROM actorlinkmovie", SQLconnect)
+                SQLiteAdapterFiles = New SQLiteDataAdapter("SELECT * FROM files", SQLconnect)
+                SQLiteAdapterPath = New SQLiteDataAdapter("SELECT * FROM path", SQLconnect)
+                SQLiteAdapterBookmark = New SQLiteDataAdapter("SELECT * FROM bookmark", SQLconnect)
+                SQLiteAdapterEpisode = New SQLiteDataAdapter("SELECT * FROM episode", SQLconnect)
+                SQLiteAdapterActors = New SQLiteDataAdapter("SELECT * FROM actors", SQLconnect)
+                SQLiteAdapterActorLinkMovie = New SQLiteDataAdapter("SELECT * FROM actorlinkmovie", SQLconnect)
                 myAdapter10 = New SQLiteDataAdapter("SELECT * FROM genre", SQLconnect)
                 myAdapter11 = New SQLiteDataAdapter("SELECT * FROM genrelinkmovie", SQLconnect)
 
                 myAdapter1.Fill(MysqlDtMovies)
                 myAdapter2.Fill(MysqlDtSets)
                 myAdapter3.Fill(MysqlDtSetlinkmovie)
-                myAdapter4.Fill(MysqlDtFiles)
-                myAdapter5.Fill(MysqlDtPath)
-                myAdapter6.Fill(MysqlDtBookmark)
-                myAdapter7.Fill(MysqlDtEpisode)
-                myAdapter8.Fill(MysqlDtActors)
-                myAdapter9.Fill(MysqlDtActorLinkMovie)
+                SQLiteAdapterFiles.Fill(MysqlDtFiles)
+                SQLiteAdapterPath.Fill(MysqlDtPath)
+                SQLiteAdapterBookmark.Fill(MysqlDtBookmark)
+                SQLiteAdapterEpisode.Fill(MysqlDtEpisode)
+                SQLiteAdapterActors.Fill(MysqlDtActors)
+                SQLiteAdapterActorLinkMovie.Fill(MysqlDtActorLinkMovie)
                 myAdapter10.Fill(MysqlDtGenres)
                 myAdapter11.Fill(MysqlDtGenreslinkmovie)
 
@@ -386,16 +386,16 @@ Partial Public Class MenuStrip
     Private Sub Button9_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button9.Click
 
         Try
-            Dim TEMP As String = "C:\Users\BELREZO\AppData\Roaming\XBMC\userdata\Database\MyVideos60.db"
-            SQLconnect.ConnectionString = "Data Source=" & TEMP & ";"
+            Dim fixedDatabasePath As String = "C:\Users\BELREZO\AppData\Roaming\XBMC\userdata\Database\MyVideos60.db"
+            SQLconnect.ConnectionString = "Data Source=" & fixedDatabasePath & ";"
             SQLconnect.Open()
             myAdapter1 = New SQLiteDataAdapter("SELECT * FROM movie", SQLconnect)
             myAdapter2 = New SQLiteDataAdapter("SELECT * FROM sets", SQLconnect)
             myAdapter3 = New SQLiteDataAdapter("SELECT * FROM setlinkmovie", SQLconnect)
-            myAdapter4 = New SQLiteDataAdapter("SELECT * FROM files", SQLconnect)
-            myAdapter5 = New SQLiteDataAdapter("SELECT * FROM path", SQLconnect)
-            myAdapter6 = New SQLiteDataAdapter("SELECT * FROM bookmark", SQLconnect)
-            myAdapter7 = New SQLiteDataAdapter("SELECT * FROM episode", SQLconnect)
+            SQLiteAdapterFiles = New SQLiteDataAdapter("SELECT * FROM files", SQLconnect)
+            SQLiteAdapterPath = New SQLiteDataAdapter("SELECT * FROM path", SQLconnect)
+            SQLiteAdapterBookmark = New SQLiteDataAdapter("SELECT * FROM bookmark", SQLconnect)
+            SQLiteAdapterEpisode = New SQLiteDataAdapter("SELECT * FROM episode", SQLconnect)
 
             ' Fill appends, so the tables are emptied first and a second click does not list every
             ' movie twice.
@@ -409,10 +409,10 @@ Partial Public Class MenuStrip
             myAdapter1.Fill(MysqlDtMovies)
             myAdapter2.Fill(MysqlDtSets)
             myAdapter3.Fill(MysqlDtSetlinkmovie)
-            myAdapter4.Fill(MysqlDtFiles)
-            myAdapter5.Fill(MysqlDtPath)
-            myAdapter6.Fill(MysqlDtBookmark)
-            myAdapter7.Fill(MysqlDtEpisode)
+            SQLiteAdapterFiles.Fill(MysqlDtFiles)
+            SQLiteAdapterPath.Fill(MysqlDtPath)
+            SQLiteAdapterBookmark.Fill(MysqlDtBookmark)
+            SQLiteAdapterEpisode.Fill(MysqlDtEpisode)
 
             Label1.Text = "Status: Connected"
             Label1.BackColor = Color.LightGreen
