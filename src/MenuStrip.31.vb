@@ -36,7 +36,7 @@ Partial Public Class MenuStrip
         MysqlDtPath = New DataTable : MysqlDtBookmark = New DataTable : MysqlDtEpisode = New DataTable
         MysqlDtActors = New DataTable : MysqlDtActorLinkMovie = New DataTable : MysqlDtActorLinkTVShow = New DataTable
         MysqlDtTVShowlinkpath = New DataTable : MysqlDtTVSeasons = New DataTable
-        imgDtTextures = New DataTable : imgDtPath = New DataTable
+        imgDtTextures = New DataTable : imgDtArt = New DataTable
 
         DtMovies = New DataTable : DtBookmark = New DataTable : DtEpisode = New DataTable : DtFiles = New DataTable
         DtGenres = New DataTable : DtGenreLinkMovie = New DataTable : DtPath = New DataTable : DtSets = New DataTable

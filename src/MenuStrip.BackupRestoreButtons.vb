@@ -4,11 +4,11 @@ Imports System.IO
 Partial Public Class MenuStrip
     Inherits System.Windows.Forms.Form
 
-    Private imgDtPath As DataTable
+    Private imgDtArt As DataTable
 
     Private Sub Button4_Click_2(sender As System.Object, e As System.EventArgs)
 
-        For Each row In (From imgrow As DataRow In imgDtPath.Rows
+        For Each row In (From imgrow As DataRow In imgDtArt.Rows
                          Select New With {
                              .media_type = imgrow("media_type"),
                              .media_id = imgrow("media_id"),
@@ -39,14 +39,14 @@ Partial Public Class MenuStrip
         ' still report success afterwards.
         If My.Settings.BackupDestination.Length > 0 Then
 
-            Dim CmdBackup As SQLiteCommand
-            Dim CmdBackup2 As SQLiteCommand
-            Dim CmdBackup3 As SQLiteCommand
-            Dim CmdBackup4 As SQLiteCommand
-            Dim CmdBackup5 As SQLiteCommand
-            Dim CmdBackup6 As SQLiteCommand
-            Dim CmdBackup7 As SQLiteCommand
-            Dim CmdBackup8 As SQLiteCommand
+            Dim CmdCreateMovie As SQLiteCommand
+            Dim CmdCreateSets As SQLiteCommand
+            Dim CmdCreateGenre As SQLiteCommand
+            Dim CmdCreateGenreLinkMovie As SQLiteCommand
+            Dim CmdCreateFiles As SQLiteCommand
+            Dim CmdCreatePath As SQLiteCommand
+            Dim CmdCreateBookmark As SQLiteCommand
+            Dim CmdCreateEpisode As SQLiteCommand
 
             ' A destination folder that no longer exists also returns silently. No file is
             ' created.
@@ -58,35 +58,35 @@ Partial Public Class MenuStrip
                 ' then throw because the tables already exist.
                 SQLconnectBackup.ConnectionString = "Data Source=" & My.Settings.BackupDestination & "\xbmc2set_backup_" & DBTime.ToString(dateformattime) & ";"
                 SQLconnectBackup.Open()
-                CmdBackup = SQLconnectBackup.CreateCommand
-                CmdBackup2 = SQLconnectBackup.CreateCommand
-                CmdBackup3 = SQLconnectBackup.CreateCommand
-                CmdBackup4 = SQLconnectBackup.CreateCommand
-                CmdBackup5 = SQLconnectBackup.CreateCommand
-                CmdBackup6 = SQLconnectBackup.CreateCommand
-                CmdBackup7 = SQLconnectBackup.CreateCommand
-                CmdBackup8 = SQLconnectBackup.CreateCommand
+                CmdCreateMovie = SQLconnectBackup.CreateCommand
+                CmdCreateSets = SQLconnectBackup.CreateCommand
+                CmdCreateGenre = SQLconnectBackup.CreateCommand
+                CmdCreateGenreLinkMovie = SQLconnectBackup.CreateCommand
+                CmdCreateFiles = SQLconnectBackup.CreateCommand
+                CmdCreatePath = SQLconnectBackup.CreateCommand
+                CmdCreateBookmark = SQLconnectBackup.CreateCommand
+                CmdCreateEpisode = SQLconnectBackup.CreateCommand
 
                 ' Every copied column is TEXT whatever its source type. The local id is a separate
                 ' autoincrement key. The *New columns in this and the other tables are never
                 ' written during backup, so they stay NULL here.
-                CmdBackup.CommandText = "CREATE TABLE movie(id INTEGER PRIMARY KEY AUTOINCREMENT, idMovie TEXT, idFile TEXT, c00 TEXT, c07 TEXT, c14 TEXT, c18 TEXT, c21 TEXT, idSet TEXT, idMovieNew TEXT, idFileNew TEXT);"
-                CmdBackup2.CommandText = "CREATE TABLE sets(id INTEGER PRIMARY KEY AUTOINCREMENT, idSet TEXT, strSet TEXT);"
-                CmdBackup3.CommandText = "CREATE TABLE genre(id INTEGER PRIMARY KEY AUTOINCREMENT, idGenre TEXT, strGenre TEXT);"
-                CmdBackup4.CommandText = "CREATE TABLE genrelinkmovie(id INTEGER PRIMARY KEY AUTOINCREMENT, idGenre TEXT, idMovie TEXT, idMovieNew TEXT);"
-                CmdBackup5.CommandText = "CREATE TABLE files(id INTEGER PRIMARY KEY AUTOINCREMENT, idFile TEXT, idPath TEXT, strFilename TEXT, playCount TEXT, lastPlayed TEXT, idFileNew TEXT, idPathNew TEXT, fileCount TEXT);"
-                CmdBackup6.CommandText = "CREATE TABLE path(id INTEGER PRIMARY KEY AUTOINCREMENT, idPath TEXT, strPath TEXT, idPathNew TEXT);"
-                CmdBackup7.CommandText = "CREATE TABLE bookmark(id INTEGER PRIMARY KEY AUTOINCREMENT, idBookmark TEXT, idFile TEXT, timeInSeconds TEXT, totalTimeInSeconds TEXT, player TEXT, playerState TEXT, type TEXT, idFileNew TEXT);"
-                CmdBackup8.CommandText = "CREATE TABLE episode(id INTEGER PRIMARY KEY AUTOINCREMENT, idEpisode TEXT, idFile TEXT, c00 TEXT, c17 TEXT, idFileNew TEXT, idEpisodeNew TEXT);"
+                CmdCreateMovie.CommandText = "CREATE TABLE movie(id INTEGER PRIMARY KEY AUTOINCREMENT, idMovie TEXT, idFile TEXT, c00 TEXT, c07 TEXT, c14 TEXT, c18 TEXT, c21 TEXT, idSet TEXT, idMovieNew TEXT, idFileNew TEXT);"
+                CmdCreateSets.CommandText = "CREATE TABLE sets(id INTEGER PRIMARY KEY AUTOINCREMENT, idSet TEXT, strSet TEXT);"
+                CmdCreateGenre.CommandText = "CREATE TABLE genre(id INTEGER PRIMARY KEY AUTOINCREMENT, idGenre TEXT, strGenre TEXT);"
+                CmdCreateGenreLinkMovie.CommandText = "CREATE TABLE genrelinkmovie(id INTEGER PRIMARY KEY AUTOINCREMENT, idGenre TEXT, idMovie TEXT, idMovieNew TEXT);"
+                CmdCreateFiles.CommandText = "CREATE TABLE files(id INTEGER PRIMARY KEY AUTOINCREMENT, idFile TEXT, idPath TEXT, strFilename TEXT, playCount TEXT, lastPlayed TEXT, idFileNew TEXT, idPathNew TEXT, fileCount TEXT);"
+                CmdCreatePath.CommandText = "CREATE TABLE path(id INTEGER PRIMARY KEY AUTOINCREMENT, idPath TEXT, strPath TEXT, idPathNew TEXT);"
+                CmdCreateBookmark.CommandText = "CREATE TABLE bookmark(id INTEGER PRIMARY KEY AUTOINCREMENT, idBookmark TEXT, idFile TEXT, timeInSeconds TEXT, totalTimeInSeconds TEXT, player TEXT, playerState TEXT, type TEXT, idFileNew TEXT);"
+                CmdCreateEpisode.CommandText = "CREATE TABLE episode(id INTEGER PRIMARY KEY AUTOINCREMENT, idEpisode TEXT, idFile TEXT, c00 TEXT, c17 TEXT, idFileNew TEXT, idEpisodeNew TEXT);"
 
-                CmdBackup.ExecuteNonQuery()
-                CmdBackup2.ExecuteNonQuery()
-                CmdBackup3.ExecuteNonQuery()
-                CmdBackup4.ExecuteNonQuery()
-                CmdBackup5.ExecuteNonQuery()
-                CmdBackup6.ExecuteNonQuery()
-                CmdBackup7.ExecuteNonQuery()
-                CmdBackup8.ExecuteNonQuery()
+                CmdCreateMovie.ExecuteNonQuery()
+                CmdCreateSets.ExecuteNonQuery()
+                CmdCreateGenre.ExecuteNonQuery()
+                CmdCreateGenreLinkMovie.ExecuteNonQuery()
+                CmdCreateFiles.ExecuteNonQuery()
+                CmdCreatePath.ExecuteNonQuery()
+                CmdCreateBookmark.ExecuteNonQuery()
+                CmdCreateEpisode.ExecuteNonQuery()
 
                 Dim genresrowtobackup =
                     From genresbackuprow As DataRow In MysqlDtGenres.Rows
@@ -293,14 +293,14 @@ Partial Public Class MenuStrip
 
                 ' The connection is closed, not disposed: the next backup and the restore reuse it.
                 SQLconnectBackup.Close()
-                CmdBackup.Dispose()
-                CmdBackup2.Dispose()
-                CmdBackup3.Dispose()
-                CmdBackup4.Dispose()
-                CmdBackup5.Dispose()
-                CmdBackup6.Dispose()
-                CmdBackup7.Dispose()
-                CmdBackup8.Dispose()
+                CmdCreateMovie.Dispose()
+                CmdCreateSets.Dispose()
+                CmdCreateGenre.Dispose()
+                CmdCreateGenreLinkMovie.Dispose()
+                CmdCreateFiles.Dispose()
+                CmdCreatePath.Dispose()
+                CmdCreateBookmark.Dispose()
+                CmdCreateEpisode.Dispose()
 
             Else
                 Exit Sub
