@@ -19,38 +19,38 @@ Partial Public Class MenuStrip
         Dim QuerySQLepisodes = From row In MysqlDtEpisode.Rows Select idEpisode = row("idEpisode"), idfile = row("idFile")
 
         ' These queries are deferred. The DataTables are read only when the For Each below runs.
-        Dim QueryJoinpath = From maj1 In QuerySQLfiles
-                           Join maj2 In QuerySQLPath On maj1.idpath Equals maj2.idpath
-                           Select maj1.idfile, maj2.strPath, maj1.strFilename
+        Dim QueryJoinpath = From fileRow In QuerySQLfiles
+                           Join pathRow In QuerySQLPath On fileRow.idpath Equals pathRow.idpath
+                           Select fileRow.idfile, pathRow.strPath, fileRow.strFilename
 
-        Dim QueryJoinFiles = From maj3 In QuerySQLmovies
-                             Join maj4 In QueryJoinpath On maj4.idfile Equals maj3.idfiles
-                             Select maj4.strPath, maj4.strFilename
+        Dim QueryJoinFiles = From movieRow In QuerySQLmovies
+                             Join fileWithPath In QueryJoinpath On fileWithPath.idfile Equals movieRow.idfiles
+                             Select fileWithPath.strPath, fileWithPath.strFilename
 
-        Dim QueryJoinEpisodes = From maj5 In QuerySQLepisodes
-                                Join maj6 In QueryJoinpath On maj5.idfile Equals maj6.idfile
-                                Select maj6.strPath, maj6.strFilename
+        Dim QueryJoinEpisodes = From episodeRow In QuerySQLepisodes
+                                Join fileWithPath In QueryJoinpath On episodeRow.idfile Equals fileWithPath.idfile
+                                Select fileWithPath.strPath, fileWithPath.strFilename
 
-        Dim sPath As String
-        Dim n0PATH As String
-        Dim n1PATH As String
+        Dim fullPath As String
+        Dim backslashPath As String
+        Dim localPath As String
 
         ' Only movie files are checked here. Episode files are not walked.
         For Each drValue In QueryJoinFiles
 
-            sPath = drValue.strPath & drValue.strFilename
-            n0PATH = sPath.Replace("/", "\")
-            n1PATH = n0PATH.Replace("smb:", "")
+            fullPath = drValue.strPath & drValue.strFilename
+            backslashPath = fullPath.Replace("/", "\")
+            localPath = backslashPath.Replace("smb:", "")
 
-            Dim s As System.IO.FileInfo
+            Dim fileOnDisk As System.IO.FileInfo
 
             ' FileInfo.Length throws if the file is missing or the share is unreachable. That ends
             ' the whole loop, and the error goes to Button27_Click.
-            s = New IO.FileInfo(n1PATH)
+            fileOnDisk = New IO.FileInfo(localPath)
 
             ' Only files whose length is exactly 22528 bytes are reported. Any other size passes
             ' silently.
-            If s.Length = 22528 Then MsgBox(s.Name & " ===" & s.CreationTime.ToString & " ===" & s.Extension & " ===" & s.Length)
+            If fileOnDisk.Length = 22528 Then MsgBox(fileOnDisk.Name & " ===" & fileOnDisk.CreationTime.ToString & " ===" & fileOnDisk.Extension & " ===" & fileOnDisk.Length)
 
         Next
 
@@ -70,7 +70,7 @@ Partial Public Class MenuStrip
     End Sub
 
     Private Sub emptyGenres()
-        Dim something As New ArrayList
+        Dim listItems As New ArrayList
         Dim useCollator As Boolean = True
         ' Rows with an empty c00 are skipped. The Order By is superseded by the SortListArray sort
         ' below.
@@ -96,26 +96,26 @@ Partial Public Class MenuStrip
                 ' used.
                 itm.ForeColor = Color.Red
                 itm.Text = itm.Text & " *"
-                something.Add(itm)
+                listItems.Add(itm)
             Else
                 itm.Text = rowCollator.movieTitleSort & " (" & strTitleYear & ")"
                 itm.Tag = rowCollator.idMovie
                 itm.ForeColor = Color.Red
                 itm.Text = itm.Text & " *"
-                something.Add(itm)
+                listItems.Add(itm)
             End If
         Next
         Dim sortClass As New SortListArray(useCollator)
-        something.Sort(sortClass)
+        listItems.Sort(sortClass)
 
         ' The list is replaced, not appended to.
         ListView1.Items.Clear()
-        ListView1.Items.AddRange(something.ToArray(GetType(ListViewItem)))
+        ListView1.Items.AddRange(listItems.ToArray(GetType(ListViewItem)))
 
     End Sub
 
     Private Sub emptyGenresTV()
-        Dim something As New ArrayList
+        Dim listItems As New ArrayList
         Dim useCollator As Boolean = True
         ' Same rules as emptyGenres, but without a year. Tag holds idShow instead of idMovie.
         Dim collatorSort = From row In MysqlDtTVShow.Rows Where row("c00").ToString.Length > 0 Order By row("c04") Select movieTitle = row("c00"), movieTitleSort = row("c04"), idShow = row("idShow")
@@ -134,20 +134,20 @@ Partial Public Class MenuStrip
                 itm.Tag = rowCollator.idShow
                 itm.ForeColor = Color.Red
                 itm.Text = itm.Text & " *"
-                something.Add(itm)
+                listItems.Add(itm)
             Else
                 itm.Text = rowCollator.movieTitleSort
                 itm.Tag = rowCollator.idShow
                 itm.ForeColor = Color.Red
                 itm.Text = itm.Text & " *"
-                something.Add(itm)
+                listItems.Add(itm)
             End If
         Next
         Dim sortClass As New SortListArray(useCollator)
-        something.Sort(sortClass)
+        listItems.Sort(sortClass)
 
         ListView1.Items.Clear()
-        ListView1.Items.AddRange(something.ToArray(GetType(ListViewItem)))
+        ListView1.Items.AddRange(listItems.ToArray(GetType(ListViewItem)))
 
     End Sub
 
