@@ -10,7 +10,7 @@ Partial Public Class MenuStrip
     Private Sub ExportDB_0()
         Dim xDec As XDeclaration
         Dim xDoc As XDocument
-        Dim idFile, idPathBookmark, timeInSecondBookmark, totalTimeInSecondBookmark, playerBookmark, typeBookmark, idPathPathTarget As String
+        Dim idFile, idPathBookmark, timeInSecondBookmark, totalTimeInSecondBookmark, playerBookmark, typeBookmark, idPathWatched As String
         Dim bookmarkItems As New ArrayList
 
         ' Everything here runs on the UI thread, so Update() is needed to repaint the label right
@@ -111,20 +111,20 @@ Partial Public Class MenuStrip
 
         For q As Integer = 0 To watchedItems.Count - 1
             Dim strPathName, idPathName As String
-            idPathPathTarget = watchedItems(q).SubItems(1).Text
+            idPathWatched = watchedItems(q).SubItems(1).Text
 
             If Not MysqlDtPath.Rows.Count = 0 Then
                 For w As Integer = 0 To MysqlDtPath.Rows.Count - 1
                     idPathName = MysqlDtPath.Rows(w).Item("idPath").ToString()
                     strPathName = MysqlDtPath.Rows(w).Item("strPath").ToString()
-                    If idPathPathTarget = idPathName Then
+                    If idPathWatched = idPathName Then
                         watchedItems(q).SubItems(5).Text = strPathName
                     End If
                 Next
             End If
             idPathName = Nothing
             strPathName = Nothing
-            idPathPathTarget = Nothing
+            idPathWatched = Nothing
         Next
 
         Label1.Text = "Please wait...Creating XML file"
