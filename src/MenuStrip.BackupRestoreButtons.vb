@@ -4,11 +4,11 @@ Imports System.IO
 Partial Public Class MenuStrip
     Inherits System.Windows.Forms.Form
 
-    Private imgDtPath As DataTable
+    Private imgDtArt As DataTable
 
     Private Sub Button4_Click_2(sender As System.Object, e As System.EventArgs)
 
-        For Each row In (From imgrow As DataRow In imgDtPath.Rows
+        For Each row In (From imgrow As DataRow In imgDtArt.Rows
                          Select New With {
                              .media_type = imgrow("media_type"),
                              .media_id = imgrow("media_id"),
@@ -39,14 +39,14 @@ Partial Public Class MenuStrip
         ' still report success afterwards.
         If My.Settings.BackupDestination.Length > 0 Then
 
-            Dim CmdBackup As SQLiteCommand
-            Dim CmdBackup2 As SQLiteCommand
-            Dim CmdBackup3 As SQLiteCommand
-            Dim CmdBackup4 As SQLiteCommand
-            Dim CmdBackup5 As SQLiteCommand
-            Dim CmdBackup6 As SQLiteCommand
-            Dim CmdBackup7 As SQLiteCommand
-            Dim CmdBackup8 As SQLiteCommand
+            Dim CmdCreateMovie As SQLiteCommand
+            Dim CmdCreateSets As SQLiteCommand
+            Dim CmdCreateGenre As SQLiteCommand
+            Dim CmdCreateGenreLinkMovie As SQLiteCommand
+            Dim CmdCreateFiles As SQLiteCommand
+            Dim CmdCreatePath As SQLiteCommand
+            Dim CmdCreateBookmark As SQLiteCommand
+            Dim CmdCreateEpisode As SQLiteCommand
 
             ' A destination folder that no longer exists also returns silently. No file is
             ' created.
@@ -58,35 +58,35 @@ Partial Public Class MenuStrip
                 ' then throw because the tables already exist.
                 SQLconnectBackup.ConnectionString = "Data Source=" & My.Settings.BackupDestination & "\xbmc2set_backup_" & DBTime.ToString(dateformattime) & ";"
                 SQLconnectBackup.Open()
-                CmdBackup = SQLconnectBackup.CreateCommand
-                CmdBackup2 = SQLconnectBackup.CreateCommand
-                CmdBackup3 = SQLconnectBackup.CreateCommand
-                CmdBackup4 = SQLconnectBackup.CreateCommand
-                CmdBackup5 = SQLconnectBackup.CreateCommand
-                CmdBackup6 = SQLconnectBackup.CreateCommand
-                CmdBackup7 = SQLconnectBackup.CreateCommand
-                CmdBackup8 = SQLconnectBackup.CreateCommand
+                CmdCreateMovie = SQLconnectBackup.CreateCommand
+                CmdCreateSets = SQLconnectBackup.CreateCommand
+                CmdCreateGenre = SQLconnectBackup.CreateCommand
+                CmdCreateGenreLinkMovie = SQLconnectBackup.CreateCommand
+                CmdCreateFiles = SQLconnectBackup.CreateCommand
+                CmdCreatePath = SQLconnectBackup.CreateCommand
+                CmdCreateBookmark = SQLconnectBackup.CreateCommand
+                CmdCreateEpisode = SQLconnectBackup.CreateCommand
 
                 ' Every copied column is TEXT whatever its source type. The local id is a separate
                 ' autoincrement key. The *New columns in this and the other tables are never
                 ' written during backup, so they stay NULL here.
-                CmdBackup.CommandText = "CREATE TABLE movie(id INTEGER PRIMARY KEY AUTOINCREMENT, idMovie TEXT, idFile TEXT, c00 TEXT, c07 TEXT, c14 TEXT, c18 TEXT, c21 TEXT, idSet TEXT, idMovieNew TEXT, idFileNew TEXT);"
-                CmdBackup2.CommandText = "CREATE TABLE sets(id INTEGER PRIMARY KEY AUTOINCREMENT, idSet TEXT, strSet TEXT);"
-                CmdBackup3.CommandText = "CREATE TABLE genre(id INTEGER PRIMARY KEY AUTOINCREMENT, idGenre TEXT, strGenre TEXT);"
-                CmdBackup4.CommandText = "CREATE TABLE genrelinkmovie(id INTEGER PRIMARY KEY AUTOINCREMENT, idGenre TEXT, idMovie TEXT, idMovieNew TEXT);"
-                CmdBackup5.CommandText = "CREATE TABLE files(id INTEGER PRIMARY KEY AUTOINCREMENT, idFile TEXT, idPath TEXT, strFilename TEXT, playCount TEXT, lastPlayed TEXT, idFileNew TEXT, idPathNew TEXT, fileCount TEXT);"
-                CmdBackup6.CommandText = "CREATE TABLE path(id INTEGER PRIMARY KEY AUTOINCREMENT, idPath TEXT, strPath TEXT, idPathNew TEXT);"
-                CmdBackup7.CommandText = "CREATE TABLE bookmark(id INTEGER PRIMARY KEY AUTOINCREMENT, idBookmark TEXT, idFile TEXT, timeInSeconds TEXT, totalTimeInSeconds TEXT, player TEXT, playerState TEXT, type TEXT, idFileNew TEXT);"
-                CmdBackup8.CommandText = "CREATE TABLE episode(id INTEGER PRIMARY KEY AUTOINCREMENT, idEpisode TEXT, idFile TEXT, c00 TEXT, c17 TEXT, idFileNew TEXT, idEpisodeNew TEXT);"
+                CmdCreateMovie.CommandText = "CREATE TABLE movie(id INTEGER PRIMARY KEY AUTOINCREMENT, idMovie TEXT, idFile TEXT, c00 TEXT, c07 TEXT, c14 TEXT, c18 TEXT, c21 TEXT, idSet TEXT, idMovieNew TEXT, idFileNew TEXT);"
+                CmdCreateSets.CommandText = "CREATE TABLE sets(id INTEGER PRIMARY KEY AUTOINCREMENT, idSet TEXT, strSet TEXT);"
+                CmdCreateGenre.CommandText = "CREATE TABLE genre(id INTEGER PRIMARY KEY AUTOINCREMENT, idGenre TEXT, strGenre TEXT);"
+                CmdCreateGenreLinkMovie.CommandText = "CREATE TABLE genrelinkmovie(id INTEGER PRIMARY KEY AUTOINCREMENT, idGenre TEXT, idMovie TEXT, idMovieNew TEXT);"
+                CmdCreateFiles.CommandText = "CREATE TABLE files(id INTEGER PRIMARY KEY AUTOINCREMENT, idFile TEXT, idPath TEXT, strFilename TEXT, playCount TEXT, lastPlayed TEXT, idFileNew TEXT, idPathNew TEXT, fileCount TEXT);"
+                CmdCreatePath.CommandText = "CREATE TABLE path(id INTEGER PRIMARY KEY AUTOINCREMENT, idPath TEXT, strPath TEXT, idPathNew TEXT);"
+                CmdCreateBookmark.CommandText = "CREATE TABLE bookmark(id INTEGER PRIMARY KEY AUTOINCREMENT, idBookmark TEXT, idFile TEXT, timeInSeconds TEXT, totalTimeInSeconds TEXT, player TEXT, playerState TEXT, type TEXT, idFileNew TEXT);"
+                CmdCreateEpisode.CommandText = "CREATE TABLE episode(id INTEGER PRIMARY KEY AUTOINCREMENT, idEpisode TEXT, idFile TEXT, c00 TEXT, c17 TEXT, idFileNew TEXT, idEpisodeNew TEXT);"
 
-                CmdBackup.ExecuteNonQuery()
-                CmdBackup2.ExecuteNonQuery()
-                CmdBackup3.ExecuteNonQuery()
-                CmdBackup4.ExecuteNonQuery()
-                CmdBackup5.ExecuteNonQuery()
-                CmdBackup6.ExecuteNonQuery()
-                CmdBackup7.ExecuteNonQuery()
-                CmdBackup8.ExecuteNonQuery()
+                CmdCreateMovie.ExecuteNonQuery()
+                CmdCreateSets.ExecuteNonQuery()
+                CmdCreateGenre.ExecuteNonQuery()
+                CmdCreateGenreLinkMovie.ExecuteNonQuery()
+                CmdCreateFiles.ExecuteNonQuery()
+                CmdCreatePath.ExecuteNonQuery()
+                CmdCreateBookmark.ExecuteNonQuery()
+                CmdCreateEpisode.ExecuteNonQuery()
 
                 Dim genresrowtobackup =
                     From genresbackuprow As DataRow In MysqlDtGenres.Rows
@@ -158,149 +158,149 @@ Partial Public Class MenuStrip
 
                 ' Each table is inserted in its own transaction. If a later table throws, the
                 ' tables already committed remain in the backup file.
-                SLiteTrans = SQLconnectBackup.BeginTransaction
-                ' SLitecommand and SQLconnectBackup are class fields that this method only
+                SQLiteBackupTransaction = SQLconnectBackup.BeginTransaction
+                ' SQLiteBackupCommand and SQLconnectBackup are class fields that this method only
                 ' configures. Both must already be constructed before it runs.
-                SLitecommand.Transaction = SLiteTrans
-                SLitecommand.CommandText = "INSERT INTO genre (idGenre,strGenre) VALUES (@idGenre,@strGenre)"
-                SLitecommand.Connection = SQLconnectBackup
+                SQLiteBackupCommand.Transaction = SQLiteBackupTransaction
+                SQLiteBackupCommand.CommandText = "INSERT INTO genre (idGenre,strGenre) VALUES (@idGenre,@strGenre)"
+                SQLiteBackupCommand.Connection = SQLconnectBackup
                 ' These LINQ queries are deferred. The source DataTables are read here, during
                 ' enumeration, not where the queries were declared.
                 For Each rowtobackup In genresrowtobackup
-                    SLitecommand.Parameters.AddWithValue("@idGenre", rowtobackup.idgenre)
-                    SLitecommand.Parameters.AddWithValue("@strGenre", rowtobackup.strGenre)
-                    SLitecommand.ExecuteNonQuery()
+                    SQLiteBackupCommand.Parameters.AddWithValue("@idGenre", rowtobackup.idgenre)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@strGenre", rowtobackup.strGenre)
+                    SQLiteBackupCommand.ExecuteNonQuery()
                     ' AddWithValue appends to the collection. Without the clear, the next row
                     ' would add a second set of parameters with the same names.
-                    SLitecommand.Parameters.Clear()
+                    SQLiteBackupCommand.Parameters.Clear()
                 Next
-                SLiteTrans.Commit()
-                SLiteTrans.Dispose()
+                SQLiteBackupTransaction.Commit()
+                SQLiteBackupTransaction.Dispose()
 
-                SLiteTrans = SQLconnectBackup.BeginTransaction
-                SLitecommand.Transaction = SLiteTrans
-                SLitecommand.CommandText = "INSERT INTO genrelinkmovie (idGenre,idMovie) VALUES (@idGenre,@idMovie)"
-                SLitecommand.Connection = SQLconnectBackup
+                SQLiteBackupTransaction = SQLconnectBackup.BeginTransaction
+                SQLiteBackupCommand.Transaction = SQLiteBackupTransaction
+                SQLiteBackupCommand.CommandText = "INSERT INTO genrelinkmovie (idGenre,idMovie) VALUES (@idGenre,@idMovie)"
+                SQLiteBackupCommand.Connection = SQLconnectBackup
                 For Each rowtobackup In genrelinkmovierowtobackup
-                    SLitecommand.Parameters.AddWithValue("@idGenre", rowtobackup.idgenre)
-                    SLitecommand.Parameters.AddWithValue("@idMovie", rowtobackup.idMovie)
-                    SLitecommand.ExecuteNonQuery()
-                    SLitecommand.Parameters.Clear()
+                    SQLiteBackupCommand.Parameters.AddWithValue("@idGenre", rowtobackup.idgenre)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@idMovie", rowtobackup.idMovie)
+                    SQLiteBackupCommand.ExecuteNonQuery()
+                    SQLiteBackupCommand.Parameters.Clear()
                 Next
-                SLiteTrans.Commit()
-                SLiteTrans.Dispose()
+                SQLiteBackupTransaction.Commit()
+                SQLiteBackupTransaction.Dispose()
 
-                SLiteTrans = SQLconnectBackup.BeginTransaction
-                SLitecommand.Transaction = SLiteTrans
-                SLitecommand.CommandText = "INSERT INTO bookmark (idBookmark,idFile,timeInSeconds,totalTimeInSeconds,player,playerState,type) VALUES (@idBookmark,@idFile,@timeInSeconds,@totalTimeInSeconds,@player,@playerState,@type)"
-                SLitecommand.Connection = SQLconnectBackup
+                SQLiteBackupTransaction = SQLconnectBackup.BeginTransaction
+                SQLiteBackupCommand.Transaction = SQLiteBackupTransaction
+                SQLiteBackupCommand.CommandText = "INSERT INTO bookmark (idBookmark,idFile,timeInSeconds,totalTimeInSeconds,player,playerState,type) VALUES (@idBookmark,@idFile,@timeInSeconds,@totalTimeInSeconds,@player,@playerState,@type)"
+                SQLiteBackupCommand.Connection = SQLconnectBackup
                 For Each rowtobackup In bookmarkrowtobackup
-                    SLitecommand.Parameters.AddWithValue("@idBookmark", rowtobackup.idBookmark)
-                    SLitecommand.Parameters.AddWithValue("@idFile", rowtobackup.idFile)
-                    SLitecommand.Parameters.AddWithValue("@timeInSeconds", rowtobackup.timeInSeconds)
-                    SLitecommand.Parameters.AddWithValue("@totalTimeInSeconds", rowtobackup.totalTimeInSeconds)
-                    SLitecommand.Parameters.AddWithValue("@player", rowtobackup.player)
-                    SLitecommand.Parameters.AddWithValue("@playerState", rowtobackup.playerState)
-                    SLitecommand.Parameters.AddWithValue("@type", rowtobackup.type)
-                    SLitecommand.ExecuteNonQuery()
-                    SLitecommand.Parameters.Clear()
+                    SQLiteBackupCommand.Parameters.AddWithValue("@idBookmark", rowtobackup.idBookmark)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@idFile", rowtobackup.idFile)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@timeInSeconds", rowtobackup.timeInSeconds)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@totalTimeInSeconds", rowtobackup.totalTimeInSeconds)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@player", rowtobackup.player)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@playerState", rowtobackup.playerState)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@type", rowtobackup.type)
+                    SQLiteBackupCommand.ExecuteNonQuery()
+                    SQLiteBackupCommand.Parameters.Clear()
                 Next
-                SLiteTrans.Commit()
-                SLiteTrans.Dispose()
+                SQLiteBackupTransaction.Commit()
+                SQLiteBackupTransaction.Dispose()
 
 
-                SLiteTrans = SQLconnectBackup.BeginTransaction
-                SLitecommand.Transaction = SLiteTrans
-                SLitecommand.CommandText = "INSERT INTO sets (idSet,strSet) VALUES (@idSet,@strSet)"
-                SLitecommand.Connection = SQLconnectBackup
+                SQLiteBackupTransaction = SQLconnectBackup.BeginTransaction
+                SQLiteBackupCommand.Transaction = SQLiteBackupTransaction
+                SQLiteBackupCommand.CommandText = "INSERT INTO sets (idSet,strSet) VALUES (@idSet,@strSet)"
+                SQLiteBackupCommand.Connection = SQLconnectBackup
                 For Each rowtobackup In setsrowtobackup
-                    SLitecommand.Parameters.AddWithValue("@idSet", rowtobackup.idset)
-                    SLitecommand.Parameters.AddWithValue("@strSet", rowtobackup.strSet)
-                    SLitecommand.ExecuteNonQuery()
-                    SLitecommand.Parameters.Clear()
+                    SQLiteBackupCommand.Parameters.AddWithValue("@idSet", rowtobackup.idset)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@strSet", rowtobackup.strSet)
+                    SQLiteBackupCommand.ExecuteNonQuery()
+                    SQLiteBackupCommand.Parameters.Clear()
                 Next
-                SLiteTrans.Commit()
-                SLiteTrans.Dispose()
+                SQLiteBackupTransaction.Commit()
+                SQLiteBackupTransaction.Dispose()
 
 
-                SLiteTrans = SQLconnectBackup.BeginTransaction
-                SLitecommand.Transaction = SLiteTrans
-                SLitecommand.CommandText = "INSERT INTO movie (idMovie,idFile,c00,c07,c14,c18,c21,idSet) VALUES (@idMovie,@idFile,@c00,@c07,@c14,@c18,@c21,@idSet)"
-                SLitecommand.Connection = SQLconnectBackup
+                SQLiteBackupTransaction = SQLconnectBackup.BeginTransaction
+                SQLiteBackupCommand.Transaction = SQLiteBackupTransaction
+                SQLiteBackupCommand.CommandText = "INSERT INTO movie (idMovie,idFile,c00,c07,c14,c18,c21,idSet) VALUES (@idMovie,@idFile,@c00,@c07,@c14,@c18,@c21,@idSet)"
+                SQLiteBackupCommand.Connection = SQLconnectBackup
                 For Each rowtobackup In moviesrowtobackup
-                    SLitecommand.Parameters.AddWithValue("@idMovie", rowtobackup.idMovie)
-                    SLitecommand.Parameters.AddWithValue("@idFile", rowtobackup.idFile)
-                    SLitecommand.Parameters.AddWithValue("@c00", rowtobackup.c00)
-                    SLitecommand.Parameters.AddWithValue("@c07", rowtobackup.c07)
-                    SLitecommand.Parameters.AddWithValue("@c14", rowtobackup.c14)
-                    SLitecommand.Parameters.AddWithValue("@c18", rowtobackup.c18)
-                    SLitecommand.Parameters.AddWithValue("@c21", rowtobackup.c21)
-                    SLitecommand.Parameters.AddWithValue("@idSet", rowtobackup.idSet)
-                    SLitecommand.ExecuteNonQuery()
-                    SLitecommand.Parameters.Clear()
+                    SQLiteBackupCommand.Parameters.AddWithValue("@idMovie", rowtobackup.idMovie)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@idFile", rowtobackup.idFile)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@c00", rowtobackup.c00)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@c07", rowtobackup.c07)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@c14", rowtobackup.c14)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@c18", rowtobackup.c18)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@c21", rowtobackup.c21)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@idSet", rowtobackup.idSet)
+                    SQLiteBackupCommand.ExecuteNonQuery()
+                    SQLiteBackupCommand.Parameters.Clear()
                 Next
-                SLiteTrans.Commit()
-                SLiteTrans.Dispose()
+                SQLiteBackupTransaction.Commit()
+                SQLiteBackupTransaction.Dispose()
 
 
-                SLiteTrans = SQLconnectBackup.BeginTransaction
-                SLitecommand.Transaction = SLiteTrans
-                SLitecommand.CommandText = "INSERT INTO path (idPath,strPath) VALUES (@idPath,@strPath)"
-                SLitecommand.Connection = SQLconnectBackup
+                SQLiteBackupTransaction = SQLconnectBackup.BeginTransaction
+                SQLiteBackupCommand.Transaction = SQLiteBackupTransaction
+                SQLiteBackupCommand.CommandText = "INSERT INTO path (idPath,strPath) VALUES (@idPath,@strPath)"
+                SQLiteBackupCommand.Connection = SQLconnectBackup
                 For Each rowtobackup In pathrowtobackup
-                    SLitecommand.Parameters.AddWithValue("@idPath", rowtobackup.idPath)
-                    SLitecommand.Parameters.AddWithValue("@strPath", rowtobackup.strPath)
-                    SLitecommand.ExecuteNonQuery()
-                    SLitecommand.Parameters.Clear()
+                    SQLiteBackupCommand.Parameters.AddWithValue("@idPath", rowtobackup.idPath)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@strPath", rowtobackup.strPath)
+                    SQLiteBackupCommand.ExecuteNonQuery()
+                    SQLiteBackupCommand.Parameters.Clear()
                 Next
-                SLiteTrans.Commit()
-                SLiteTrans.Dispose()
+                SQLiteBackupTransaction.Commit()
+                SQLiteBackupTransaction.Dispose()
 
 
-                SLiteTrans = SQLconnectBackup.BeginTransaction
-                SLitecommand.Transaction = SLiteTrans
-                SLitecommand.CommandText = "INSERT INTO files (idFile,idPath,strFilename,playCount,lastPlayed,fileCount) VALUES (@idFile,@idPath,@strFilename,@playCount,@lastPlayed,@fileCount)"
-                SLitecommand.Connection = SQLconnectBackup
+                SQLiteBackupTransaction = SQLconnectBackup.BeginTransaction
+                SQLiteBackupCommand.Transaction = SQLiteBackupTransaction
+                SQLiteBackupCommand.CommandText = "INSERT INTO files (idFile,idPath,strFilename,playCount,lastPlayed,fileCount) VALUES (@idFile,@idPath,@strFilename,@playCount,@lastPlayed,@fileCount)"
+                SQLiteBackupCommand.Connection = SQLconnectBackup
                 For Each rowtobackup In filesrowtobackup
-                    SLitecommand.Parameters.AddWithValue("@idFile", rowtobackup.idFile)
-                    SLitecommand.Parameters.AddWithValue("@idPath", rowtobackup.idPath)
-                    SLitecommand.Parameters.AddWithValue("@strFilename", rowtobackup.strFilename)
-                    SLitecommand.Parameters.AddWithValue("@playCount", rowtobackup.playCount)
-                    SLitecommand.Parameters.AddWithValue("@lastPlayed", rowtobackup.lastPlayed)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@idFile", rowtobackup.idFile)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@idPath", rowtobackup.idPath)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@strFilename", rowtobackup.strFilename)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@playCount", rowtobackup.playCount)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@lastPlayed", rowtobackup.lastPlayed)
                     ' Every backed-up file row gets the literal "#" in fileCount.
-                    SLitecommand.Parameters.AddWithValue("@fileCount", "#")
-                    SLitecommand.ExecuteNonQuery()
-                    SLitecommand.Parameters.Clear()
+                    SQLiteBackupCommand.Parameters.AddWithValue("@fileCount", "#")
+                    SQLiteBackupCommand.ExecuteNonQuery()
+                    SQLiteBackupCommand.Parameters.Clear()
                 Next
-                SLiteTrans.Commit()
-                SLiteTrans.Dispose()
+                SQLiteBackupTransaction.Commit()
+                SQLiteBackupTransaction.Dispose()
 
-                SLiteTrans = SQLconnectBackup.BeginTransaction
-                SLitecommand.Transaction = SLiteTrans
-                SLitecommand.CommandText = "INSERT INTO episode (idEpisode,idFile,c00,c17) VALUES (@idEpisode,@idFile,@c00,@c17)"
-                SLitecommand.Connection = SQLconnectBackup
+                SQLiteBackupTransaction = SQLconnectBackup.BeginTransaction
+                SQLiteBackupCommand.Transaction = SQLiteBackupTransaction
+                SQLiteBackupCommand.CommandText = "INSERT INTO episode (idEpisode,idFile,c00,c17) VALUES (@idEpisode,@idFile,@c00,@c17)"
+                SQLiteBackupCommand.Connection = SQLconnectBackup
                 For Each rowtobackup In episoderowtobackup
-                    SLitecommand.Parameters.AddWithValue("@idEpisode", rowtobackup.idEpisode)
-                    SLitecommand.Parameters.AddWithValue("@idFile", rowtobackup.idFile)
-                    SLitecommand.Parameters.AddWithValue("@c00", rowtobackup.c00)
-                    SLitecommand.Parameters.AddWithValue("@c17", rowtobackup.c17)
-                    SLitecommand.ExecuteNonQuery()
-                    SLitecommand.Parameters.Clear()
+                    SQLiteBackupCommand.Parameters.AddWithValue("@idEpisode", rowtobackup.idEpisode)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@idFile", rowtobackup.idFile)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@c00", rowtobackup.c00)
+                    SQLiteBackupCommand.Parameters.AddWithValue("@c17", rowtobackup.c17)
+                    SQLiteBackupCommand.ExecuteNonQuery()
+                    SQLiteBackupCommand.Parameters.Clear()
                 Next
-                SLiteTrans.Commit()
-                SLiteTrans.Dispose()
+                SQLiteBackupTransaction.Commit()
+                SQLiteBackupTransaction.Dispose()
 
 
                 ' The connection is closed, not disposed: the next backup and the restore reuse it.
                 SQLconnectBackup.Close()
-                CmdBackup.Dispose()
-                CmdBackup2.Dispose()
-                CmdBackup3.Dispose()
-                CmdBackup4.Dispose()
-                CmdBackup5.Dispose()
-                CmdBackup6.Dispose()
-                CmdBackup7.Dispose()
-                CmdBackup8.Dispose()
+                CmdCreateMovie.Dispose()
+                CmdCreateSets.Dispose()
+                CmdCreateGenre.Dispose()
+                CmdCreateGenreLinkMovie.Dispose()
+                CmdCreateFiles.Dispose()
+                CmdCreatePath.Dispose()
+                CmdCreateBookmark.Dispose()
+                CmdCreateEpisode.Dispose()
 
             Else
                 Exit Sub
