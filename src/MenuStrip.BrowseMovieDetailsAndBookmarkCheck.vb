@@ -17,13 +17,13 @@ Partial Public Class MenuStrip
     ''' id, and reports each result in a message box. The MySQL tables must already be loaded.
     ''' </summary>
     Private Sub importBookmarks1()
-        Dim posix As String
+        Dim storedName As String
 
-        Dim toCheck As String
-        Dim infoID1 As String
-        Dim posixID As String
-        Dim ID As String
-        Dim bookMarklist As New ArrayList
+        Dim bookmarkFile As String
+        Dim bookmarkId As String
+        Dim matchId As String
+        Dim foundId As String
+        Dim bookmarks As New ArrayList
         Dim i As Integer
         Dim j As Integer
         Dim k As Integer
@@ -32,44 +32,44 @@ Partial Public Class MenuStrip
 
 
         ''load xml file and put items into a list
-        Dim htmlDoc As New XmlDocument
-        htmlDoc.Load("C:\bookmarks.xml")
+        Dim xmlDoc As New XmlDocument
+        xmlDoc.Load("C:\bookmarks.xml")
         ' Each item must have all six child elements. A missing one makes SelectSingleNode return
         ' Nothing, and reading InnerText then throws.
-        Dim linkNodes As XmlNodeList = htmlDoc.SelectNodes("bookmarks/item")
-        For Each linkNode As XmlNode In linkNodes
-            Dim PosixFile As String = linkNode.SelectSingleNode("name").InnerText
-            Dim videoPath As String = linkNode.SelectSingleNode("path").InnerText
-            Dim videoStartTime As String = linkNode.SelectSingleNode("timeinseconds").InnerText
-            Dim SQLvideoStopTime As String = linkNode.SelectSingleNode("totaltimeinseconds").InnerText
-            Dim PlayerName As String = linkNode.SelectSingleNode("player").InnerText
-            Dim videoType As String = linkNode.SelectSingleNode("type").InnerText
+        Dim itemNodes As XmlNodeList = xmlDoc.SelectNodes("bookmarks/item")
+        For Each itemNode As XmlNode In itemNodes
+            Dim fileName As String = itemNode.SelectSingleNode("name").InnerText
+            Dim videoPath As String = itemNode.SelectSingleNode("path").InnerText
+            Dim videoStartTime As String = itemNode.SelectSingleNode("timeinseconds").InnerText
+            Dim videoTotalTime As String = itemNode.SelectSingleNode("totaltimeinseconds").InnerText
+            Dim PlayerName As String = itemNode.SelectSingleNode("player").InnerText
+            Dim videoType As String = itemNode.SelectSingleNode("type").InnerText
             ' Column layout: 0 name, 1 path, 2 start seconds, 3 total seconds, 4 player, 5 type, 6
             ' idFile, 7 idPath, 8 idMovie or idEpisode. The last three are filled by the passes
             ' below.
-            bookMarklist.Add(New ListViewItem(New String() {PosixFile, videoPath, videoStartTime, SQLvideoStopTime, PlayerName, videoType, Nothing, Nothing, Nothing}))
+            bookmarks.Add(New ListViewItem(New String() {fileName, videoPath, videoStartTime, videoTotalTime, PlayerName, videoType, Nothing, Nothing, Nothing}))
 
 
         Next
 
 
-        For i = 0 To bookMarklist.Count - 1
+        For i = 0 To bookmarks.Count - 1
 
 
-            toCheck = bookMarklist(i).SubItems(0).Text
+            bookmarkFile = bookmarks(i).SubItems(0).Text
             ' DVD bookmarks are skipped here because their file is found through the folder in the
             ' next two passes.
-            If Not toCheck.Contains("VIDEO_TS.IFO") Then
+            If Not bookmarkFile.Contains("VIDEO_TS.IFO") Then
 
                 If Not MysqlDtFiles.Rows.Count = 0 Then
                     For j = 0 To MysqlDtFiles.Rows.Count - 1
 
-                        posix = MysqlDtFiles.Rows(j)("strFilename").ToString
-                        ID = MysqlDtFiles.Rows(j)("idFile").ToString
+                        storedName = MysqlDtFiles.Rows(j)("strFilename").ToString
+                        foundId = MysqlDtFiles.Rows(j)("idFile").ToString
                         ' The loop does not stop at a hit, so if names repeat, the last matching
                         ' row wins.
-                        If toCheck = posix Then
-                            bookMarklist(i).SubItems(6).Text = ID
+                        If bookmarkFile = storedName Then
+                            bookmarks(i).SubItems(6).Text = foundId
 
                         End If
 
@@ -82,30 +82,30 @@ Partial Public Class MenuStrip
         Next
 
 
-        For k = 0 To bookMarklist.Count - 1
+        For k = 0 To bookmarks.Count - 1
 
-            toCheck = bookMarklist(k).SubItems(0).Text
-            Dim videoPath1 As String = bookMarklist(k).SubItems(1).Text
+            bookmarkFile = bookmarks(k).SubItems(0).Text
+            Dim bookmarkPath As String = bookmarks(k).SubItems(1).Text
 
-            ' The path must contain "/VIDEO_TS", otherwise vtsl is -1 and Substring throws.
-            ' Example: "/dvd/Movie/VIDEO_TS/VIDEO_TS.IFO" gives ppm 4 and trimmedtoshow
+            ' The path must contain "/VIDEO_TS", otherwise videoTsIndex is -1 and Substring throws.
+            ' Example: "/dvd/Movie/VIDEO_TS/VIDEO_TS.IFO" gives lastSlash 4 and dvdFolderTail
             ' "Movie/VIDEO_TS/", the end of the DVD's folder path without the file name.
-            If toCheck.LastIndexOf("VIDEO_TS.IFO") <> -1 Then
-                Dim ll As Integer = videoPath1.Length
-                Dim vtsl As Integer = videoPath1.IndexOf("/VIDEO_TS")
-                Dim trimmedpath As String = videoPath1.Substring(0, vtsl)
-                Dim ppm As Integer = trimmedpath.LastIndexOf("/")
-                Dim trimmedtoshow As String = trimmedpath.Substring(ppm + 1) & "/VIDEO_TS/"
+            If bookmarkFile.LastIndexOf("VIDEO_TS.IFO") <> -1 Then
+                Dim bookmarkPathLength As Integer = bookmarkPath.Length
+                Dim videoTsIndex As Integer = bookmarkPath.IndexOf("/VIDEO_TS")
+                Dim dvdFolderPath As String = bookmarkPath.Substring(0, videoTsIndex)
+                Dim lastSlash As Integer = dvdFolderPath.LastIndexOf("/")
+                Dim dvdFolderTail As String = dvdFolderPath.Substring(lastSlash + 1) & "/VIDEO_TS/"
 
                 If Not MysqlDtPath.Rows.Count = 0 Then
                     For m = 0 To MysqlDtPath.Rows.Count - 1
-                        posix = MysqlDtPath.Rows(m)("strPath").ToString
-                        posixID = MysqlDtPath.Rows(m)("idPath").ToString
+                        storedName = MysqlDtPath.Rows(m)("strPath").ToString
+                        matchId = MysqlDtPath.Rows(m)("idPath").ToString
 
                         ' This is a substring match, not equality, and a later matching path
                         ' overwrites an earlier one.
-                        If posix.Contains(trimmedtoshow) Then
-                            bookMarklist(k).SubItems(7).Text = posixID
+                        If storedName.Contains(dvdFolderTail) Then
+                            bookmarks(k).SubItems(7).Text = matchId
 
                         End If
 
@@ -119,20 +119,20 @@ Partial Public Class MenuStrip
 
         Next
 
-        For n = 0 To bookMarklist.Count - 1
+        For n = 0 To bookmarks.Count - 1
 
-            toCheck = bookMarklist(n).SubItems(0).Text
-            infoID1 = bookMarklist(n).SubItems(7).Text
+            bookmarkFile = bookmarks(n).SubItems(0).Text
+            bookmarkId = bookmarks(n).SubItems(7).Text
 
             ' In a VB string comparison an empty string equals Nothing, so only bookmarks that
             ' received an idPath pass.
-            If infoID1 <> Nothing Then
+            If bookmarkId <> Nothing Then
                 If Not MysqlDtFiles.Rows.Count = 0 Then
                     For q = 0 To MysqlDtFiles.Rows.Count - 1
-                        posixID = MysqlDtFiles.Rows(q)("idPath").ToString
-                        ID = MysqlDtFiles.Rows(q)("idFile").ToString
-                        If infoID1 = posixID Then
-                            bookMarklist(n).SubItems(6).Text = ID
+                        matchId = MysqlDtFiles.Rows(q)("idPath").ToString
+                        foundId = MysqlDtFiles.Rows(q)("idFile").ToString
+                        If bookmarkId = matchId Then
+                            bookmarks(n).SubItems(6).Text = foundId
 
                         End If
 
@@ -145,19 +145,19 @@ Partial Public Class MenuStrip
 
         Next
 
-        For n = 0 To bookMarklist.Count - 1
+        For n = 0 To bookmarks.Count - 1
 
 
-            infoID1 = bookMarklist(n).SubItems(6).Text
+            bookmarkId = bookmarks(n).SubItems(6).Text
 
 
             If Not MysqlDtMovies.Rows.Count = 0 Then
                 For q = 0 To MysqlDtMovies.Rows.Count - 1
 
-                    posixID = MysqlDtMovies.Rows(q)("idFile").ToString
-                    ID = MysqlDtMovies.Rows(q)("idMovie").ToString
-                    If infoID1 = posixID Then
-                        bookMarklist(n).SubItems(8).Text = ID
+                    matchId = MysqlDtMovies.Rows(q)("idFile").ToString
+                    foundId = MysqlDtMovies.Rows(q)("idMovie").ToString
+                    If bookmarkId = matchId Then
+                        bookmarks(n).SubItems(8).Text = foundId
 
                     End If
 
@@ -168,19 +168,19 @@ Partial Public Class MenuStrip
 
         ' This pass runs after the movie pass, so an episode match overwrites a movie id in column
         ' 8.
-        For n = 0 To bookMarklist.Count - 1
+        For n = 0 To bookmarks.Count - 1
 
 
-            infoID1 = bookMarklist(n).SubItems(6).Text
+            bookmarkId = bookmarks(n).SubItems(6).Text
 
 
             If Not MysqlDtEpisode.Rows.Count = 0 Then
                 For q = 0 To MysqlDtEpisode.Rows.Count - 1
 
-                    posixID = MysqlDtEpisode.Rows(q)("idFile").ToString
-                    ID = MysqlDtEpisode.Rows(q)("idEpisode").ToString
-                    If infoID1 = posixID Then
-                        bookMarklist(n).SubItems(8).Text = ID
+                    matchId = MysqlDtEpisode.Rows(q)("idFile").ToString
+                    foundId = MysqlDtEpisode.Rows(q)("idEpisode").ToString
+                    If bookmarkId = matchId Then
+                        bookmarks(n).SubItems(8).Text = foundId
 
                     End If
 
@@ -189,10 +189,10 @@ Partial Public Class MenuStrip
 
         Next
 
-        For n = 0 To bookMarklist.Count - 1
+        For n = 0 To bookmarks.Count - 1
 
 
-            MsgBox(bookMarklist(n).SubItems(6).Text & "===" & bookMarklist(n).SubItems(8).Text & "===" & bookMarklist(n).SubItems(0).Text)
+            MsgBox(bookmarks(n).SubItems(6).Text & "===" & bookmarks(n).SubItems(8).Text & "===" & bookmarks(n).SubItems(0).Text)
         Next
         MsgBox("done")
 
@@ -208,7 +208,7 @@ Partial Public Class MenuStrip
     Private Sub getMovieInfo()
         ' The c00, c11 and c22 columns are read as title, runtime in seconds and file path;
         ' play count and last played come from the movie's files row.
-        Dim ms = From dtMovies As DataRow In MysqlDtMovies.Rows
+        Dim moviesWithFiles = From dtMovies As DataRow In MysqlDtMovies.Rows
                  Join dtFiles As DataRow In MysqlDtFiles.Rows On dtMovies("idFile").ToString Equals dtFiles("idFile").ToString
                  Select idMovie = dtMovies("idMovie"), _
                  playcount = dtFiles("playCount").ToString, _
@@ -226,16 +226,16 @@ Partial Public Class MenuStrip
                        Select url = dtTexture("url"), cachedurl = dtTexture("cachedurl")
         Dim sets = From dtSets As DataRow In MysqlDtSets.Rows
                    Select idSet = dtSets("idSet"), strSet = dtSets("strSet")
-        ' This is an inner join, so movies whose idSet has no set row are dropped, and rs14 is
+        ' This is an inner join, so movies whose idSet has no set row are dropped, and setName is
         ' then Nothing.
-        Dim movieSets = From dtMovies In ms
+        Dim movieSets = From dtMovies In moviesWithFiles
                         Join dtSets In sets On dtMovies.idSet Equals dtSets.idSet
                         Select dtMovies.idMovie, dtSets.strSet
 
         Dim SelItems = Me.ListView1.SelectedItems
 
         For Each itm In SelItems
-            Dim j As String = itm.tag 'get the MAIN from the listview so we can use it to find it's covers and art
+            Dim movieId As String = itm.tag 'get the MAIN from the listview so we can use it to find it's covers and art
             ' Every field is cleared first so values from a previously selected movie don't stay
             ' visible when data is missing.
             PictureBox1.Image = Nothing
@@ -255,140 +255,140 @@ Partial Public Class MenuStrip
             Label8.Text = "Genres"
             Label15.Text = "Set"
 
-            Dim rs4 = From dtActorLink In actorLinks _
-                  Where dtActorLink.idMovie = j _
+            Dim actorIds = From dtActorLink In actorLinks _
+                  Where dtActorLink.idMovie = movieId _
                   Select New With {.idActor = dtActorLink.idActor}
 
-            Dim rs5 = From itmActorLink In rs4 _
+            Dim actorNames = From itmActorLink In actorIds _
                       Join dtActor In actors On itmActorLink.idActor _
                       Equals dtActor.idActor _
                       Select dtActor.strActor
             ' With no actors this gives an empty string.
-            Dim rs8 = String.Join(" / ", rs5)
+            Dim castText = String.Join(" / ", actorNames)
 
-            If rs8 Is Nothing Then
+            If castText Is Nothing Then
                 Me.Label9.Text = Nothing
             Else
-                Me.Label9.Text = rs8
+                Me.Label9.Text = castText
             End If
 
             ' SingleOrDefault throws if two movie rows share the same idMovie.
-            Dim rs1 = (From ms1 In ms
-                       Where ms1.idMovie = j
-                       Select ms1.idMovie).SingleOrDefault
+            Dim idMovieValue = (From movie In moviesWithFiles
+                       Where movie.idMovie = movieId
+                       Select movie.idMovie).SingleOrDefault
 
-            If rs1 Is Nothing Then
+            If idMovieValue Is Nothing Then
                 Me.Label14.Text = Nothing
             Else
-                Me.Label14.Text = rs1
+                Me.Label14.Text = idMovieValue
             End If
 
-            Dim rs2 = (From ms1 In ms
-                       Where ms1.idMovie = j
-                       Select ms1.lastPlayed).SingleOrDefault
-            If rs2 Is Nothing Then
+            Dim lastPlayedValue = (From movie In moviesWithFiles
+                       Where movie.idMovie = movieId
+                       Select movie.lastPlayed).SingleOrDefault
+            If lastPlayedValue Is Nothing Then
                 Me.Label13.Text = Nothing
             Else
-                Me.Label13.Text = rs2
+                Me.Label13.Text = lastPlayedValue
             End If
 
-            Dim rs3 = (From ms1 In ms
-                       Where ms1.idMovie = j
-                       Select ms1.playcount).SingleOrDefault
+            Dim playCountValue = (From movie In moviesWithFiles
+                       Where movie.idMovie = movieId
+                       Select movie.playcount).SingleOrDefault
 
-            If rs3 Is Nothing Then
+            If playCountValue Is Nothing Then
                 Me.Label12.Text = Nothing
             Else
-                Me.Label12.Text = rs3
+                Me.Label12.Text = playCountValue
             End If
 
-            Dim tt = (From ms1 In ms
-                      Where ms1.idMovie = j
-                      Select ms1.runtime).SingleOrDefault
+            Dim runtimeSeconds = (From movie In moviesWithFiles
+                      Where movie.idMovie = movieId
+                      Select movie.runtime).SingleOrDefault
 
-            Dim hours As Integer = 60 ^ 2
-            Dim minutes As Integer = 60
+            Dim secondsPerHour As Integer = 60 ^ 2
+            Dim secondsPerMinute As Integer = 60
             ' Runtime is in seconds and is rounded, not truncated. 5400 shows "90 minutes", and
             ' 5490 (91.5) rounds to even and shows "92 minutes".
-            Dim Minutesleft As Integer = CInt(Val(tt) / minutes)
-            Dim hoursLeft As Integer = Minutesleft / 60
-            Dim minutesShow As Integer = hoursLeft * 60
-            Dim SecondsShow As Integer = Minutesleft - minutesShow
+            Dim runtimeMinutes As Integer = CInt(Val(runtimeSeconds) / secondsPerMinute)
+            Dim runtimeHours As Integer = runtimeMinutes / 60
+            Dim runtimeHoursInMinutes As Integer = runtimeHours * 60
+            Dim minutesPastHours As Integer = runtimeMinutes - runtimeHoursInMinutes
 
 
-            If tt = Nothing Then
+            If runtimeSeconds = Nothing Then
                 Label3.Text = Nothing
             Else
-                Me.Label3.Text = Minutesleft & " minutes"
+                Me.Label3.Text = runtimeMinutes & " minutes"
             End If
 
-            Dim rs10 = (From ms2 In ms
-                        Where ms2.idMovie = j
-                        Select ms2.playcount).SingleOrDefault
+            Dim playCountAgain = (From movie In moviesWithFiles
+                        Where movie.idMovie = movieId
+                        Select movie.playcount).SingleOrDefault
 
 
-            If rs10 Is Nothing Then
+            If playCountAgain Is Nothing Then
                 Me.Label4.Text = Nothing
             Else
-                Me.Label4.Text = rs10.ToString
+                Me.Label4.Text = playCountAgain.ToString
             End If
 
-            Dim rs11 = (From ms2 In ms
-                        Where ms2.idMovie = j
-                        Select ms2.idSet).SingleOrDefault
+            Dim idSetValue = (From movie In moviesWithFiles
+                        Where movie.idMovie = movieId
+                        Select movie.idSet).SingleOrDefault
 
 
-            If rs11 Is Nothing Then
+            If idSetValue Is Nothing Then
                 Me.Label2.Text = Nothing
             Else
-                Me.Label2.Text = rs11.ToString
+                Me.Label2.Text = idSetValue.ToString
             End If
 
-            Dim rs12 = (From ms2 In ms
-                        Where ms2.idMovie = j
-                        Select ms2.idFile).SingleOrDefault
+            Dim idFileValue = (From movie In moviesWithFiles
+                        Where movie.idMovie = movieId
+                        Select movie.idFile).SingleOrDefault
 
 
-            If rs12 Is Nothing Then
+            If idFileValue Is Nothing Then
                 Me.Label5.Text = Nothing
             Else
-                Me.Label5.Text = rs12.ToString
+                Me.Label5.Text = idFileValue.ToString
             End If
 
-            Dim folder As String = (From ms2 In ms
-                                    Where ms2.idMovie = j
-                                    Select ms2.strPath).SingleOrDefault
-            Label1.Text = folder
+            Dim moviePath As String = (From movie In moviesWithFiles
+                                    Where movie.idMovie = movieId
+                                    Select movie.strPath).SingleOrDefault
+            Label1.Text = moviePath
             ' Update repaints the path label before the thumbnail lookup below.
             Label1.Update()
 
             ' The path needs at least two "/" or "\" characters, otherwise a Substring call gets -1
             ' and throws. Example: "/movies/Alien (1979)/Alien.mkv" gives folderPath "/movies/Alien
-            ' (1979)" and FullFolderName "/movies/Alien (1979)/Alien (1979).tbn".
-            Dim lastSlashPosition = folder.LastIndexOfAny("/\".ToCharArray)
-            Dim folderPath As String = folder.Substring(0, lastSlashPosition)
+            ' (1979)" and thumbnailPath "/movies/Alien (1979)/Alien (1979).tbn".
+            Dim lastSlashPosition = moviePath.LastIndexOfAny("/\".ToCharArray)
+            Dim folderPath As String = moviePath.Substring(0, lastSlashPosition)
             Dim folderlength As Integer = folderPath.Length
             Dim SecondlastSlashPosition = folderPath.LastIndexOfAny("/\".ToCharArray)
 
-            Dim Movinggfolder As String = folderPath.Substring(SecondlastSlashPosition, folderlength - SecondlastSlashPosition).Trim()
-            Dim FullFolderName As String = folderPath + Movinggfolder + ".tbn"
+            Dim movieFolderName As String = folderPath.Substring(SecondlastSlashPosition, folderlength - SecondlastSlashPosition).Trim()
+            Dim thumbnailPath As String = folderPath + movieFolderName + ".tbn"
 
             For Each texture In textures
-                If texture.url.ToString().Contains(FullFolderName) Then
-                    ' Single throws unless exactly one texture url contains FullFolderName.
-                    Dim imgSTR As String = (From tx In textures
-                                            Where tx.url.ToString().Contains(FullFolderName)
+                If texture.url.ToString().Contains(thumbnailPath) Then
+                    ' Single throws unless exactly one texture url contains thumbnailPath.
+                    Dim cachedFile As String = (From tx In textures
+                                            Where tx.url.ToString().Contains(thumbnailPath)
                                             Select tx.cachedurl).Single
 
-                    If imgSTR.Length > 0 Then
+                    If cachedFile.Length > 0 Then
                         Dim ApplicationDataFolder As String = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData)
                         ' The cached url uses "/" and is turned into a path under the Thumbnails
                         ' folder of the media center's userdata.
-                        Dim MainFolder As String = Path.Combine(xbmcUserdataFolder(), "Thumbnails", imgSTR.ToString().Replace("/", Path.DirectorySeparatorChar))
+                        Dim thumbnailFile As String = Path.Combine(xbmcUserdataFolder(), "Thumbnails", cachedFile.ToString().Replace("/", Path.DirectorySeparatorChar))
 
                         ' If the cached file is missing, the picture stays cleared.
-                        If File.Exists(MainFolder) Then
-                            AutosizeImage(MainFolder, Me.PictureBox1, PictureBoxSizeMode.CenterImage)
+                        If File.Exists(thumbnailFile) Then
+                            AutosizeImage(thumbnailFile, Me.PictureBox1, PictureBoxSizeMode.CenterImage)
                         End If
 
                     Else
@@ -397,14 +397,14 @@ Partial Public Class MenuStrip
                 End If
             Next
 
-            Dim rs14 = (From ms1 In movieSets
-                        Where ms1.idMovie = j
-                        Select ms1.strSet).SingleOrDefault
+            Dim setName = (From movieSet In movieSets
+                        Where movieSet.idMovie = movieId
+                        Select movieSet.strSet).SingleOrDefault
 
-            If rs14 Is Nothing Then
+            If setName Is Nothing Then
                 Me.Label16.Text = Nothing
             Else
-                Me.Label16.Text = rs14.ToString
+                Me.Label16.Text = setName.ToString
             End If
 
         Next
