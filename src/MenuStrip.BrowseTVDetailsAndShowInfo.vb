@@ -29,10 +29,10 @@ Partial Public Class MenuStrip
 
     'Gets the TV Show infomation
     Private Sub getTVInfo()
-        Dim actorimage = From row As DataRow In MysqlDtTVShow.Rows Select New With {.tag = row.Item("idShow"), .path = row.Item("c17").ToString, .desc = row.Item("c01").ToString, .title = row.Item("c00"), .year = row.Item("c12").ToString, .mpaa = row.Item("c13").ToString, .genre = row.Item("c08").ToString, .runtime = row.Item("c16").ToString, .studio = row.Item("c18").ToString, .status = row.Item("c19").ToString}
-        Dim actorname = From row As DataRow In MysqlDtActors.Rows Select New With {.idActor = row.Item("idActor"), .Actorname = row.Item("strActor").ToString}
-        Dim actorIdLink = From row As DataRow In MysqlDtActorLinkTVShow.Rows Select New With {.idActor = row.Item("idActor"), .idTVShow = row.Item("idShow")}
-        Dim imgArray = From row As DataRow In imgDtTextures.Rows Select New With {.url = row.Item("url"), .cachedurl = row.Item("cachedurl")}
+        Dim tvShows = From row As DataRow In MysqlDtTVShow.Rows Select New With {.tag = row.Item("idShow"), .path = row.Item("c17").ToString, .desc = row.Item("c01").ToString, .title = row.Item("c00"), .year = row.Item("c12").ToString, .mpaa = row.Item("c13").ToString, .genre = row.Item("c08").ToString, .runtime = row.Item("c16").ToString, .studio = row.Item("c18").ToString, .status = row.Item("c19").ToString}
+        Dim actorNames = From row As DataRow In MysqlDtActors.Rows Select New With {.idActor = row.Item("idActor"), .Actorname = row.Item("strActor").ToString}
+        Dim actorLinks = From row As DataRow In MysqlDtActorLinkTVShow.Rows Select New With {.idActor = row.Item("idActor"), .idTVShow = row.Item("idShow")}
+        Dim textures = From row As DataRow In imgDtTextures.Rows Select New With {.url = row.Item("url"), .cachedurl = row.Item("cachedurl")}
 
         Dim TvIdCollection As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
         ' Each selected item clears and refills the same labels, so with several selected the last
@@ -40,7 +40,7 @@ Partial Public Class MenuStrip
         For Each TvIdItem In TvIdCollection
             Dim TvId As String = TvIdItem.tag
 
-            Dim ShowTitle As String
+            Dim tvShowPath As String
 
             PictureBox1.Image = Nothing
 
@@ -66,29 +66,29 @@ Partial Public Class MenuStrip
 
             ' This is the cast of the show, joined on idActor from the link table to the actor
             ' names and shown as "A / B".
-            Dim ActorJoins As IEnumerable(Of Object) = From ActorIdEntry In actorIdLink
+            Dim castNames As IEnumerable(Of Object) = From ActorIdEntry In actorLinks
                                                        Where ActorIdEntry.idTVShow = TvId
-                                                       Join actor In actorname On ActorIdEntry.idActor Equals actor.idActor
+                                                       Join actor In actorNames On ActorIdEntry.idActor Equals actor.idActor
             Select strActor = actor.Actorname
-            Dim ActorResult As String = String.Join(" / ", ActorJoins)
-            If ActorResult Is Nothing Then
+            Dim castText As String = String.Join(" / ", castNames)
+            If castText Is Nothing Then
                 Label9.Text = Nothing
             Else
-                Label9.Text = ActorResult
+                Label9.Text = castText
             End If
 
             ' SingleOrDefault returns Nothing when no show has this tag and throws when two share
             ' it. Each lookup here depends on idShow being unique. The studio value (c18) is shown
             ' in Label14.
-            Dim Director As Object = (From c In actorimage Where c.tag = TvId Select c.studio).DefaultIfEmpty.SingleOrDefault
+            Dim showStudio As Object = (From c In tvShows Where c.tag = TvId Select c.studio).DefaultIfEmpty.SingleOrDefault
 
-            If Director Is Nothing Then
+            If showStudio Is Nothing Then
                 Label14.Text = Nothing
             Else
-                Label14.Text = Director
+                Label14.Text = showStudio
             End If
 
-            Dim Year As Object = (From c In actorimage Where c.tag = TvId Select yearValue = c.year).DefaultIfEmpty.SingleOrDefault
+            Dim Year As Object = (From c In tvShows Where c.tag = TvId Select yearValue = c.year).DefaultIfEmpty.SingleOrDefault
 
             If Year Is Nothing Then
                 Label2.Text = Nothing
@@ -96,7 +96,7 @@ Partial Public Class MenuStrip
                 Label2.Text = Year
             End If
 
-            Dim mpaa As Object = (From c In actorimage Where c.tag = TvId Select mpaaValue = c.mpaa).DefaultIfEmpty.SingleOrDefault
+            Dim mpaa As Object = (From c In tvShows Where c.tag = TvId Select mpaaValue = c.mpaa).DefaultIfEmpty.SingleOrDefault
 
             If mpaa Is Nothing Then
                 Label13.Text = Nothing
@@ -104,7 +104,7 @@ Partial Public Class MenuStrip
                 Label13.Text = mpaa
             End If
 
-            Dim Status As Object = (From c In actorimage Where c.tag = TvId Select statusValue = c.status).DefaultIfEmpty.SingleOrDefault
+            Dim Status As Object = (From c In tvShows Where c.tag = TvId Select statusValue = c.status).DefaultIfEmpty.SingleOrDefault
 
             If Status Is Nothing Then
                 Label4.Text = Nothing
@@ -112,42 +112,42 @@ Partial Public Class MenuStrip
                 Label4.Text = Status.ToString
             End If
 
-            Dim rt As Object = (From c In actorimage Where c.tag = TvId Select c.runtime).DefaultIfEmpty.SingleOrDefault
+            Dim showRuntime As Object = (From c In tvShows Where c.tag = TvId Select c.runtime).DefaultIfEmpty.SingleOrDefault
 
-            If rt Is Nothing Then
+            If showRuntime Is Nothing Then
                 Label5.Text = Nothing
             Else
-                Label5.Text = rt.ToString
+                Label5.Text = showRuntime.ToString
             End If
 
 
-            ShowTitle = CStr((From c In actorimage Where c.tag = TvId Select showPath = c.path).SingleOrDefault)
-            Label1.Text = ShowTitle
+            tvShowPath = CStr((From c In tvShows Where c.tag = TvId Select showPath = c.path).SingleOrDefault)
+            Label1.Text = tvShowPath
             Label1.Update()
 
-            ' Expects the value to contain at least one "/" or "\". For "a/b/c/x", Path is "a/b/c",
+            ' Expects the value to contain at least one "/" or "\". For "a/b/c/x", showFolder is "a/b/c",
             ' LastDir is "/c" because the substring keeps the slash, and thumb is "a/b/c/c.tbn".
-            Dim last = ShowTitle.LastIndexOfAny("/\".ToCharArray)
-            Dim Path = ShowTitle.Substring(0, last)
-            Dim pathLenght = Path.Length
-            Dim LastPath = Path.LastIndexOfAny("/\".ToCharArray)
-            Dim LastDir = Path.Substring(LastPath, (pathLenght - LastPath)).Trim
-            Dim thumb As String = Path + LastDir + ".tbn"
+            Dim lastSlash = tvShowPath.LastIndexOfAny("/\".ToCharArray)
+            Dim showFolder = tvShowPath.Substring(0, lastSlash)
+            Dim showFolderLength = showFolder.Length
+            Dim lastFolderSlash = showFolder.LastIndexOfAny("/\".ToCharArray)
+            Dim LastDir = showFolder.Substring(lastFolderSlash, (showFolderLength - lastFolderSlash)).Trim
+            Dim thumb As String = showFolder + LastDir + ".tbn"
 
 
             ' Every texture url containing the thumbnail path is tried. The picture only changes
             ' when the resolved file exists on disk.
-            For Each Item In imgArray
-                If Item.url.ToString.Contains(thumb) Then
+            For Each texture In textures
+                If texture.url.ToString.Contains(thumb) Then
                     ' Single throws if the same url appears more than once in the textures table.
-                    Dim img As String = (From c In imgArray Where c.URL = Item.URL Select c.cachedurl).Single
-                    If img.Length > 0 Then
+                    Dim cachedFile As String = (From c In textures Where c.URL = texture.URL Select c.cachedurl).Single
+                    If cachedFile.Length > 0 Then
                         ' The cached url is relative with forward slashes. It is turned into a
                         ' path under the Thumbnails folder of the media center's userdata.
-                        Dim thumbImg = img.ToString.Replace("/", IO.Path.DirectorySeparatorChar)
-                        Dim realImage As String = IO.Path.Combine(xbmcUserdataFolder(), "Thumbnails", thumbImg)
-                        If (File.Exists(realImage)) Then
-                            AutosizeImage(realImage, PictureBox1, PictureBoxSizeMode.CenterImage)
+                        Dim cachedRelativePath = cachedFile.ToString.Replace("/", IO.Path.DirectorySeparatorChar)
+                        Dim thumbnailFile As String = IO.Path.Combine(xbmcUserdataFolder(), "Thumbnails", cachedRelativePath)
+                        If (File.Exists(thumbnailFile)) Then
+                            AutosizeImage(thumbnailFile, PictureBox1, PictureBoxSizeMode.CenterImage)
                         End If
 
                     Else
@@ -159,7 +159,7 @@ Partial Public Class MenuStrip
             Next
 
             ' Plot comes from c01 and is cleared when the show has no row.
-            Dim Plot As Object = (From c In actorimage Where c.tag = TvId Select c.desc).DefaultIfEmpty.SingleOrDefault
+            Dim Plot As Object = (From c In tvShows Where c.tag = TvId Select c.desc).DefaultIfEmpty.SingleOrDefault
 
             If Plot Is Nothing Then
                 Label16.Text = Nothing
@@ -176,8 +176,8 @@ Partial Public Class MenuStrip
         Try
             Dim objImage As System.Drawing.Bitmap
             Dim objGraphics As Graphics
-            Dim sngPictureAR As Double, sngBoxAR As Double
-            Dim sngRatio As Double
+            Dim widthRatio As Double, heightRatio As Double
+            Dim ratio As Double
             Dim objBitmapRedux As System.Drawing.Bitmap
             'assign the new size mode to the picturebox.
             picBox.Image = Nothing
@@ -189,21 +189,21 @@ Partial Public Class MenuStrip
 
                 objImage = Bitmap.FromFile(ImagePath)
                 'find ARs of image and picture box
-                sngPictureAR = objImage.Width / picBox.Width
-                sngBoxAR = objImage.Height / picBox.Height
+                widthRatio = objImage.Width / picBox.Width
+                heightRatio = objImage.Height / picBox.Height
                 'decide which is greater
-                If sngPictureAR > 1 Or sngBoxAR > 1 Then
+                If widthRatio > 1 Or heightRatio > 1 Then
                     ' The larger of the two ratios is used so both sides fit the box with the
                     ' aspect ratio kept. For example, an 800x600 image in a 200x200 box gives 4
                     ' and 3, so it is divided by 4 to 200x150.
-                    If sngPictureAR > sngBoxAR Then
-                        sngRatio = sngPictureAR
+                    If widthRatio > heightRatio Then
+                        ratio = widthRatio
                     Else
-                        sngRatio = sngBoxAR
+                        ratio = heightRatio
                     End If
                     'resize the image
                     'refactored code to not include a using statement. this prevents the bitmap from being disposed which was causing the unable to access outofmemory exception.
-                    objBitmapRedux = New Bitmap(CInt(objImage.Width / sngRatio), CInt(objImage.Height / sngRatio))
+                    objBitmapRedux = New Bitmap(CInt(objImage.Width / ratio), CInt(objImage.Height / ratio))
                     ' The bitmap is redrawn into a new one so the source can be disposed below and
                     ' its file released; Bitmap.FromFile keeps the file locked until the image is
                     ' disposed.
@@ -211,7 +211,7 @@ Partial Public Class MenuStrip
                     objGraphics = Graphics.FromImage(objBitmapRedux)
 
                     objGraphics.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
-                    objGraphics.DrawImage(objImage, New Rectangle(0, 0, CInt(objImage.Width / sngRatio), CInt(objImage.Height / sngRatio)), 0, 0, objImage.Width, objImage.Height, GraphicsUnit.Pixel)
+                    objGraphics.DrawImage(objImage, New Rectangle(0, 0, CInt(objImage.Width / ratio), CInt(objImage.Height / ratio)), 0, 0, objImage.Width, objImage.Height, GraphicsUnit.Pixel)
                     objGraphics.Dispose()
                 Else
                     'leave the size alone
@@ -237,7 +237,7 @@ Partial Public Class MenuStrip
     End Sub
 
     'Gets the movie infomation
-    Private Sub getMovieDtails()
+    Private Sub getMovieDetails()
         Dim selectedMovieCollections As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
         Dim Actor As System.Collections.ArrayList = New System.Collections.ArrayList
         Dim myDataRow As DataRow
@@ -252,28 +252,28 @@ Partial Public Class MenuStrip
                 For k = 0 To (MysqlDtMovies.Rows.Count - 1)
                     Dim idMovie As String = MysqlDtMovies.Rows(k).Item("idMovie").ToString
                     Dim idFile As String = MysqlDtMovies.Rows(k).Item("idFile").ToString
-                    Dim c01 As String = MysqlDtMovies.Rows(k).Item("c01").ToString
-                    Dim c00 As String = MysqlDtMovies.Rows(k).Item("c00").ToString
-                    Dim c07 As String = MysqlDtMovies.Rows(k).Item("c07").ToString
+                    Dim plot As String = MysqlDtMovies.Rows(k).Item("c01").ToString
+                    Dim title As String = MysqlDtMovies.Rows(k).Item("c00").ToString
+                    Dim year As String = MysqlDtMovies.Rows(k).Item("c07").ToString
                     Dim genre As String = MysqlDtMovies.Rows(k).Item("c14").ToString
-                    Dim c12 As String = MysqlDtMovies.Rows(k).Item("c12").ToString
-                    Dim c22 As String = MysqlDtMovies.Rows(k).Item("c22").ToString
-                    Dim c15 As String = MysqlDtMovies.Rows(k).Item("c15").ToString
-                    Dim c11 As String = MysqlDtMovies.Rows(k).Item("c11").ToString
+                    Dim mpaa As String = MysqlDtMovies.Rows(k).Item("c12").ToString
+                    Dim filePath As String = MysqlDtMovies.Rows(k).Item("c22").ToString
+                    Dim director As String = MysqlDtMovies.Rows(k).Item("c15").ToString
+                    Dim runtime As String = MysqlDtMovies.Rows(k).Item("c11").ToString
 
                     If selItem.tag = idMovie Then
 
                         ' These settings are all written before Form3 is created and shown below.
-                        My.Settings.Description = c01
-                        My.Settings.Title = c00
-                        My.Settings.Year = c07
+                        My.Settings.Description = plot
+                        My.Settings.Title = title
+                        My.Settings.Year = year
                         My.Settings.Genres = genre
-                        My.Settings.MPAA = c12
-                        My.Settings.FilePath = c22
+                        My.Settings.MPAA = mpaa
+                        My.Settings.FilePath = filePath
                         My.Settings.IDFile = idFile
                         My.Settings.IDMovie = idMovie
-                        My.Settings.Director = c15
-                        My.Settings.Runtime = c11
+                        My.Settings.Director = director
+                        My.Settings.Runtime = runtime
 
                     End If
 
@@ -293,53 +293,53 @@ Partial Public Class MenuStrip
             Next
 
 
-            Dim actorId As ArrayList = New ArrayList
-            Dim ActorName As ArrayList = New ArrayList
+            Dim actorIds As ArrayList = New ArrayList
+            Dim actorNames As ArrayList = New ArrayList
 
             For j = 0 To (MysqlDtActorLinkMovie.Rows.Count - 1)
                 Dim idActor = MysqlDtActorLinkMovie.Rows(j).Item("idActor").ToString
                 Dim idMovie = MysqlDtActorLinkMovie.Rows(j).Item("idMovie").ToString
                 If idMovie = My.Settings.IDMovie Then
-                    actorId.Add(idActor)
+                    actorIds.Add(idActor)
                 End If
             Next
 
             ' Actor names are added in the order of the link table, not the actor table.
-            For Each act In actorId
+            For Each linkedActorId In actorIds
                 For f = 0 To (MysqlDtActors.Rows.Count - 1)
                     Dim idActor = MysqlDtActors.Rows(f).Item("idActor").ToString
                     Dim strActor = MysqlDtActors.Rows(f).Item("strActor").ToString
-                    If act = idActor Then
-                        ActorName.Add(strActor)
+                    If linkedActorId = idActor Then
+                        actorNames.Add(strActor)
                     End If
 
                 Next
             Next
 
 
-            Dim x As Integer = 0
-            Dim y As Integer = 0
-            Dim Length As Integer
-            x = ActorName.Count
+            Dim actorCount As Integer = 0
+            Dim actorIndex As Integer = 0
+            Dim castLength As Integer
+            actorCount = actorNames.Count
 
 
-            ' VB array bounds are inclusive, so this holds x+1 slots. The last slot stays Nothing,
+            ' VB array bounds are inclusive, so this holds actorCount+1 slots. The last slot stays Nothing,
             ' and String.Join adds it as an empty string.
-            Dim MyArr(x) As String
+            Dim castParts(actorCount) As String
 
-            Do While y <= (x - 1)
-                MyArr(y) = ActorName(y) & " / "
-                y = y + 1
+            Do While actorIndex <= (actorCount - 1)
+                castParts(actorIndex) = actorNames(actorIndex) & " / "
+                actorIndex = actorIndex + 1
             Loop
 
             ' Every name ends in " / ". Cutting the last two characters and trimming turns "A / B
             ' / " into "A / B". With no actors the string is empty and is only trimmed.
-            Dim actortogether As String = String.Join("", MyArr)
-            Length = actortogether.Length
-            If Length >= 2 Then
-                My.Settings.Cast = actortogether.Substring(0, Length - 2).Trim
+            Dim castText As String = String.Join("", castParts)
+            castLength = castText.Length
+            If castLength >= 2 Then
+                My.Settings.Cast = castText.Substring(0, castLength - 2).Trim
             Else
-                My.Settings.Cast = actortogether.Trim
+                My.Settings.Cast = castText.Trim
             End If
             Dim myForm3 As Form3 = New Form3()
 
@@ -355,14 +355,14 @@ Partial Public Class MenuStrip
         Try
             If My.Settings.Connection = "MySQL" Then
                 If MysqlConn.State() <> ConnectionState.Closed And ListView1.Items.Count > 0 Then
-                    getMovieDtails()
+                    getMovieDetails()
 
                 End If
 
             End If
             If My.Settings.Connection = "SQLite" Then
                 If SQLconnect.State() <> ConnectionState.Closed And ListView1.Items.Count > 0 Then
-                    getMovieDtails()
+                    getMovieDetails()
                 End If
 
 
@@ -371,7 +371,7 @@ Partial Public Class MenuStrip
                 ' afterwards.
                 If SQLconnect.State() = ConnectionState.Closed And ListView1.Items.Count > 0 Then
                     SQLconnect.Open()
-                    getMovieDtails()
+                    getMovieDetails()
                     SQLconnect.Close()
                 End If
 
@@ -422,8 +422,8 @@ Partial Public Class MenuStrip
         DtSets.Rows.Clear()
         ' Backslashes in the backup file path are doubled before being put into the connection
         ' string.
-        Dim ConBakupReplace As String = My.Settings.BackupRestore.Replace("\", "\\")
-        SQLconnectBackup.ConnectionString = "Data Source=" & ConBakupReplace & ";"
+        Dim backupPathEscaped As String = My.Settings.BackupRestore.Replace("\", "\\")
+        SQLconnectBackup.ConnectionString = "Data Source=" & backupPathEscaped & ";"
         ' One open connection serves all eight Fill calls and is closed once they are done.
         SQLconnectBackup.Open()
 
