@@ -14,9 +14,9 @@ Partial Public Class MenuStrip
     ''' </summary>
     Private Sub deleteProfile()
 
-        Dim myarry1, myarry2 As ArrayList
-        myarry2 = New ArrayList
-        myarry1 = New ArrayList
+        Dim profileStrings, keptProfiles As ArrayList
+        keptProfiles = New ArrayList
+        profileStrings = New ArrayList
         Dim h As Integer = 0
         ' The chosen profile is the current one; its name is read before the loop below clears it.
         Dim chosen As String = My.Settings.ProfileName
@@ -54,7 +54,7 @@ Partial Public Class MenuStrip
                 Dim lvitem3 As ListViewItem = New ListViewItem
         
                 If Not myprofilename.ToUpper = UCase(chosen) Then
-                    myarry2.Add(New ListViewItem(New String() {myprofilename, myhostname, myportname, mydatabasename, myusername, mypasswordname}))
+                    keptProfiles.Add(New ListViewItem(New String() {myprofilename, myhostname, myportname, mydatabasename, myusername, mypasswordname}))
                 End If
 
             Next
@@ -64,14 +64,14 @@ Partial Public Class MenuStrip
         ' names, in the same order as the profiles.
         myArrayProfiles.Clear()
         myArry.Clear()
-        myArrayProfiles.AddRange(myarry2.ToArray(GetType(ListViewItem)))
+        myArrayProfiles.AddRange(keptProfiles.ToArray(GetType(ListViewItem)))
 
 
         For t As Integer = 0 To myArrayProfiles.Count - 1
 
-            Dim mytext001 As String
-            mytext001 = myArrayProfiles(t).SubItems(0).Text
-            myArry.Add(mytext001)
+            Dim profileName As String
+            profileName = myArrayProfiles(t).SubItems(0).Text
+            myArry.Add(profileName)
 
         Next
 
@@ -88,32 +88,32 @@ Partial Public Class MenuStrip
             ' Each profile is written as name@host#port$database%user^password, so a field that
             ' contains one of those marks or a "|" would run into the next field when the string
             ' is split again.
-            myarry1.Add(myprofilename + "@" + myhostname + "#" + myportname + "$" + mydatabasename + "%" + myusername + "^" + mypasswordname)
+            profileStrings.Add(myprofilename + "@" + myhostname + "#" + myportname + "$" + mydatabasename + "%" + myusername + "^" + mypasswordname)
 
         Next
 
-        Dim listCount As Integer = 0
-        Dim listCount1 As Integer = 0
+        Dim profileCount As Integer = 0
+        Dim profileIndex As Integer = 0
 
 
-        listCount = myarry1.Count
+        profileCount = profileStrings.Count
 
-        ' In VB, Dim newArr(listCount) makes listCount + 1 slots. The last slot stays Nothing, and
+        ' In VB, Dim profileParts(profileCount) makes profileCount + 1 slots. The last slot stays Nothing, and
         ' String.Join adds no text for it.
-        Dim newArr(listCount) As String
-        While listCount1 <= listCount - 1
-            newArr(listCount1) = myarry1(listCount1) & "|"
+        Dim profileParts(profileCount) As String
+        While profileIndex <= profileCount - 1
+            profileParts(profileIndex) = profileStrings(profileIndex) & "|"
 
-            listCount1 += 1
+            profileIndex += 1
         End While
 
-        Dim str As String
+        Dim profilesText As String
 
-        str = String.Join("", newArr)
+        profilesText = String.Join("", profileParts)
 
         ' Every entry ends with "|" and the whole string gets a leading "|". Two profiles A and B
         ' give "|A@h#3306$d%u^p|B@h2#3307$d2%u2^p2|".
-        My.Settings.Profiles = "|" + str
+        My.Settings.Profiles = "|" + profilesText
 
 
     End Sub
@@ -136,39 +136,39 @@ Partial Public Class MenuStrip
 
     Private Sub findItemNo()
 
-        Dim myArry4 As ArrayList
-        myArry4 = New ArrayList
+        Dim listItems As ArrayList
+        listItems = New ArrayList
 
-        Dim y As Boolean = True
+        Dim sortAscending As Boolean = True
 
         ' StartsWith with an empty cboLetter.Text is true for every row, so a blank letter lists
         ' the whole table. The match is case- and culture-sensitive. The title must also contain
         ' the text in txtFind, in any case.
-        Dim sets = From row As DataRow In MysqlDtMovies.Rows _
-        Where DirectCast(row, DataRow).Item("c10").ToString().StartsWith(cboLetter.Text) _
-        AndAlso DirectCast(row, DataRow).Item("c00").ToString().ToUpper.Contains(txtFind.Text.ToUpper) _
-       Select movieTitle = DirectCast(row, DataRow).Item("c00").ToString(),
-              movieTitleSort = DirectCast(row, DataRow).Item("c10").ToString(),
-              year = DirectCast(row, DataRow).Item("c07").ToString(),
-              idSet = DirectCast(row, DataRow).Item("idSet").ToString(),
-              genres = DirectCast(row, DataRow).Item("c14").ToString(),
-              idMovie = DirectCast(row, DataRow).Item("idMovie")
+        Dim matches = From row As DataRow In MysqlDtMovies.Rows _
+        Where row.Item("c10").ToString().StartsWith(cboLetter.Text) _
+        AndAlso row.Item("c00").ToString().ToUpper.Contains(txtFind.Text.ToUpper) _
+       Select movieTitle = row.Item("c00").ToString(),
+              movieTitleSort = row.Item("c10").ToString(),
+              year = row.Item("c07").ToString(),
+              idSet = row.Item("idSet").ToString(),
+              genres = row.Item("c14").ToString(),
+              idMovie = row.Item("idMovie")
 
         Dim movietitle1, movietitlesort1, year1 As String
         Dim idset1, genres1 As String
 
 
         '' Write results
-        For Each result1 In sets
+        For Each result In matches
 
-            movietitle1 = result1.movieTitle.ToString
-            movietitlesort1 = result1.movieTitleSort.ToString
-            year1 = result1.year.ToString
-            idset1 = result1.idSet.ToString
-            genres1 = result1.genres.ToString
+            movietitle1 = result.movieTitle.ToString
+            movietitlesort1 = result.movieTitleSort.ToString
+            year1 = result.year.ToString
+            idset1 = result.idSet.ToString
+            genres1 = result.genres.ToString
 
 
-            Dim lvitem3 As ListViewItem = New ListViewItem
+            Dim listItem As ListViewItem = New ListViewItem
 
             ' A null idSet turns into "" through ToString, so it counts as not being in a set. In
             ' SETS mode, a title that is in a set is shown in dark green with a trailing "*".
@@ -176,13 +176,13 @@ Partial Public Class MenuStrip
 
                 If idset1.ToString.Length > 0 Then
 
-                    lvitem3.ForeColor = Color.DarkGreen
-                    lvitem3.Text = movietitlesort1.ToString & " " & "(" & year1 & ")" & " " & "*"
+                    listItem.ForeColor = Color.DarkGreen
+                    listItem.Text = movietitlesort1.ToString & " " & "(" & year1 & ")" & " " & "*"
 
                 Else
 
-                    lvitem3.ForeColor = System.Drawing.Color.Black
-                    lvitem3.Text = movietitlesort1.ToString & " " & "(" & year1 & ")"
+                    listItem.ForeColor = System.Drawing.Color.Black
+                    listItem.Text = movietitlesort1.ToString & " " & "(" & year1 & ")"
 
                 End If
 
@@ -194,13 +194,13 @@ Partial Public Class MenuStrip
 
                 If genres1.ToString.Length = 0 Then
 
-                    lvitem3.ForeColor = System.Drawing.Color.Red
-                    lvitem3.Text = movietitlesort1.ToString & " " & "*"
+                    listItem.ForeColor = System.Drawing.Color.Red
+                    listItem.Text = movietitlesort1.ToString & " " & "*"
 
                 Else
 
-                    lvitem3.ForeColor = System.Drawing.Color.Black
-                    lvitem3.Text = movietitlesort1.ToString
+                    listItem.ForeColor = System.Drawing.Color.Black
+                    listItem.Text = movietitlesort1.ToString
 
                 End If
 
@@ -208,131 +208,131 @@ Partial Public Class MenuStrip
 
             ' The Tag keeps the raw idMovie value as it came from the row, not a string. findItem1
             ' stores a string instead.
-            lvitem3.Tag = (result1.idMovie)
+            listItem.Tag = (result.idMovie)
 
-            myArry4.Add(lvitem3)
+            listItems.Add(listItem)
 
         Next
 
         ' The list is sorted before the ListView is refilled, so the order shown is the comparer's
         ' order and not the row order.
-        Dim byUpdateComparer1 As New SortListArray(y)
-        myArry4.Sort(byUpdateComparer1)
+        Dim comparer As New SortListArray(sortAscending)
+        listItems.Sort(comparer)
 
         ListView1.Items.Clear()
         ' ToArray(GetType(ListViewItem)) gives a typed array, which AddRange needs. A plain object
         ' array would not convert.
-        ListView1.Items.AddRange(myArry4.ToArray(GetType(ListViewItem)))
+        ListView1.Items.AddRange(listItems.ToArray(GetType(ListViewItem)))
 
 
     End Sub
 
     Private Sub findItemNoTV()
 
-        Dim myArry4 As ArrayList
-        myArry4 = New ArrayList
+        Dim listItems As ArrayList
+        listItems = New ArrayList
 
-        Dim y As Boolean = True
+        Dim sortAscending As Boolean = True
 
         ' This works like findItemNo, but on the TV show table, with idShow as the Tag.
-        Dim sets = From row As DataRow In MysqlDtTVShow.Rows _
-        Where DirectCast(row, DataRow).Item("movieTitleSort").ToString().StartsWith(cboLetter.Text) _
-       Select movieTitle = DirectCast(row, DataRow).Item("movieTitle").ToString(),
-              movieTitleSort = DirectCast(row, DataRow).Item("movieTitleSort").ToString(),
-              genres = DirectCast(row, DataRow).Item("genres").ToString(),
-              idShow = DirectCast(row, DataRow).Item("idShow")
+        Dim matches = From row As DataRow In MysqlDtTVShow.Rows _
+        Where row.Item("movieTitleSort").ToString().StartsWith(cboLetter.Text) _
+       Select movieTitle = row.Item("movieTitle").ToString(),
+              movieTitleSort = row.Item("movieTitleSort").ToString(),
+              genres = row.Item("genres").ToString(),
+              idShow = row.Item("idShow")
 
         Dim movietitle1, movietitlesort1 As String
         Dim genres1 As String
 
         '' Write results
-        For Each result1 In sets
+        For Each result In matches
 
 
-            movietitle1 = result1.movieTitle.ToString
-            movietitlesort1 = result1.movieTitleSort.ToString
-            genres1 = result1.genres.ToString
+            movietitle1 = result.movieTitle.ToString
+            movietitlesort1 = result.movieTitleSort.ToString
+            genres1 = result.genres.ToString
 
 
-            Dim lvitem3 As ListViewItem = New ListViewItem
+            Dim listItem As ListViewItem = New ListViewItem
 
             ' TV shows have no SETS branch, so in SETS mode every show is listed with empty text.
             If My.Settings.TreeType = "GENRES" Then
 
                 If genres1.ToString.Length = 0 Then
 
-                    lvitem3.ForeColor = System.Drawing.Color.Red
-                    lvitem3.Text = movietitlesort1.ToString & " " & "*"
+                    listItem.ForeColor = System.Drawing.Color.Red
+                    listItem.Text = movietitlesort1.ToString & " " & "*"
 
                 Else
 
-                    lvitem3.ForeColor = System.Drawing.Color.Black
-                    lvitem3.Text = movietitlesort1.ToString
+                    listItem.ForeColor = System.Drawing.Color.Black
+                    listItem.Text = movietitlesort1.ToString
 
                 End If
 
             End If
 
-            lvitem3.Tag = (result1.idShow)
-            myArry4.Add(lvitem3)
+            listItem.Tag = (result.idShow)
+            listItems.Add(listItem)
 
         Next
 
 
-        Dim byUpdateComparer1 As New SortListArray(y)
-        myArry4.Sort(byUpdateComparer1)
+        Dim comparer As New SortListArray(sortAscending)
+        listItems.Sort(comparer)
 
         ListView1.Items.Clear()
-        ListView1.Items.AddRange(myArry4.ToArray(GetType(ListViewItem)))
+        ListView1.Items.AddRange(listItems.ToArray(GetType(ListViewItem)))
 
 
     End Sub
 
     Private Sub findItem()
 
-        Dim myArry4 As ArrayList
-        myArry4 = New ArrayList
+        Dim listItems As ArrayList
+        listItems = New ArrayList
 
-        Dim y As Boolean = True
+        Dim sortAscending As Boolean = True
 
         ' This has the same letter filter and colouring as findItemNo.
-        Dim sets = From row As DataRow In MysqlDtMovies.Rows _
-        Where DirectCast(row, DataRow).Item("c10").ToString().StartsWith(cboLetter.Text) _
-        AndAlso DirectCast(row, DataRow).Item("c00").ToString().ToUpper.Contains(txtFind.Text.ToUpper) _
-        Select movieTitle = DirectCast(row, DataRow).Item("c00").ToString(),
-           movieTitleSort = DirectCast(row, DataRow).Item("c10").ToString(),
-           year = DirectCast(row, DataRow).Item("c07").ToString(),
-           idSet = DirectCast(row, DataRow).Item("idSet").ToString(),
-           genres = DirectCast(row, DataRow).Item("c14").ToString(),
-           idMovie = DirectCast(row, DataRow).Item("idMovie")
+        Dim matches = From row As DataRow In MysqlDtMovies.Rows _
+        Where row.Item("c10").ToString().StartsWith(cboLetter.Text) _
+        AndAlso row.Item("c00").ToString().ToUpper.Contains(txtFind.Text.ToUpper) _
+        Select movieTitle = row.Item("c00").ToString(),
+           movieTitleSort = row.Item("c10").ToString(),
+           year = row.Item("c07").ToString(),
+           idSet = row.Item("idSet").ToString(),
+           genres = row.Item("c14").ToString(),
+           idMovie = row.Item("idMovie")
 
         Dim year1 As String
         Dim idset1, genres1, movietitle1, movietitlesort1 As String
 
 
         '' Write results
-        For Each result1 In sets
+        For Each result In matches
 
-            movietitle1 = result1.movieTitle.ToString
-            movietitlesort1 = result1.movieTitleSort.ToString
-            year1 = result1.year.ToString
-            idset1 = result1.idSet.ToString
-            genres1 = result1.genres.ToString
+            movietitle1 = result.movieTitle.ToString
+            movietitlesort1 = result.movieTitleSort.ToString
+            year1 = result.year.ToString
+            idset1 = result.idSet.ToString
+            genres1 = result.genres.ToString
 
 
-            Dim lvitem3 As ListViewItem = New ListViewItem
+            Dim listItem As ListViewItem = New ListViewItem
 
             If My.Settings.TreeType = "SETS" Then
 
                 If idset1.ToString.Length > 0 Then
 
-                    lvitem3.ForeColor = System.Drawing.Color.DarkGreen
-                    lvitem3.Text = movietitlesort1 & " " & "(" & year1 & ")" & " " & "*"
+                    listItem.ForeColor = System.Drawing.Color.DarkGreen
+                    listItem.Text = movietitlesort1 & " " & "(" & year1 & ")" & " " & "*"
 
                 Else
 
-                    lvitem3.ForeColor = System.Drawing.Color.Black
-                    lvitem3.Text = movietitlesort1 & " " & "(" & year1 & ")"
+                    listItem.ForeColor = System.Drawing.Color.Black
+                    listItem.Text = movietitlesort1 & " " & "(" & year1 & ")"
 
                 End If
 
@@ -342,45 +342,45 @@ Partial Public Class MenuStrip
 
                 If genres1.ToString.Length = 0 Then
 
-                    lvitem3.ForeColor = System.Drawing.Color.Red
-                    lvitem3.Text = movietitlesort1 & " " & "*"
+                    listItem.ForeColor = System.Drawing.Color.Red
+                    listItem.Text = movietitlesort1 & " " & "*"
 
                 Else
 
-                    lvitem3.ForeColor = System.Drawing.Color.Black
-                    lvitem3.Text = movietitlesort1
+                    listItem.ForeColor = System.Drawing.Color.Black
+                    listItem.Text = movietitlesort1
 
                 End If
 
             End If
 
-            lvitem3.Tag = (result1.idMovie)
+            listItem.Tag = (result.idMovie)
 
-            myArry4.Add(lvitem3)
+            listItems.Add(listItem)
 
         Next
 
-        Dim byUpdateComparer1 As New SortListArray(y)
-        myArry4.Sort(byUpdateComparer1)
+        Dim comparer As New SortListArray(sortAscending)
+        listItems.Sort(comparer)
 
         ListView1.Items.Clear()
-        ListView1.Items.AddRange(myArry4.ToArray(GetType(ListViewItem)))
+        ListView1.Items.AddRange(listItems.ToArray(GetType(ListViewItem)))
 
     End Sub
 
     Private Sub findItemTV()
 
-        Dim myArry4 As ArrayList
-        myArry4 = New ArrayList
+        Dim listItems As ArrayList
+        listItems = New ArrayList
 
-        Dim y As Boolean = True
+        Dim sortAscending As Boolean = True
 
-        Dim sets = From row As DataRow In MysqlDtTVShow.Rows _
-        Where DirectCast(row, DataRow).Item("movieTitleSort").ToString().StartsWith(cboLetter.Text) _
-        Select movieTitle = DirectCast(row, DataRow).Item("movieTitle").ToString(),
-           movieTitleSort = DirectCast(row, DataRow).Item("movieTitleSort").ToString(),
-           genres = DirectCast(row, DataRow).Item("genres").ToString(),
-           idShow = DirectCast(row, DataRow).Item("idShow")
+        Dim matches = From row As DataRow In MysqlDtTVShow.Rows _
+        Where row.Item("movieTitleSort").ToString().StartsWith(cboLetter.Text) _
+        Select movieTitle = row.Item("movieTitle").ToString(),
+           movieTitleSort = row.Item("movieTitleSort").ToString(),
+           genres = row.Item("genres").ToString(),
+           idShow = row.Item("idShow")
 
 
         Dim genres1 As String
@@ -388,54 +388,54 @@ Partial Public Class MenuStrip
 
 
         '' Write results
-        For Each result1 In sets
+        For Each result In matches
 
-            movietitle1 = result1.movieTitle.ToString
-            movietitlesort1 = result1.movieTitleSort.ToString
-            genres1 = result1.genres.ToString
+            movietitle1 = result.movieTitle.ToString
+            movietitlesort1 = result.movieTitleSort.ToString
+            genres1 = result.genres.ToString
 
 
-            Dim lvitem3 As ListViewItem = New ListViewItem
+            Dim listItem As ListViewItem = New ListViewItem
 
             If My.Settings.TreeType = "GENRES" Then
 
                 If genres1.ToString.Length = 0 Then
 
-                    lvitem3.ForeColor = System.Drawing.Color.Red
-                    lvitem3.Text = movietitlesort1 & " " & "*"
+                    listItem.ForeColor = System.Drawing.Color.Red
+                    listItem.Text = movietitlesort1 & " " & "*"
 
                 Else
 
-                    lvitem3.ForeColor = System.Drawing.Color.Black
-                    lvitem3.Text = movietitlesort1
+                    listItem.ForeColor = System.Drawing.Color.Black
+                    listItem.Text = movietitlesort1
 
                 End If
 
             End If
 
-            lvitem3.Tag = (result1.idShow)
+            listItem.Tag = (result.idShow)
 
-            myArry4.Add(lvitem3)
+            listItems.Add(listItem)
 
         Next
 
-        Dim byUpdateComparer1 As New SortListArray(y)
-        myArry4.Sort(byUpdateComparer1)
+        Dim comparer As New SortListArray(sortAscending)
+        listItems.Sort(comparer)
 
 
         ListView1.Items.Clear()
-        ListView1.Items.AddRange(myArry4.ToArray(GetType(ListViewItem)))
+        ListView1.Items.AddRange(listItems.ToArray(GetType(ListViewItem)))
 
     End Sub
 
     Private Sub findItem1()
 
-        Dim myArry4 As ArrayList
+        Dim listItems As ArrayList
 
-        myArry4 = New ArrayList
-        Dim y As Boolean = True
+        listItems = New ArrayList
+        Dim sortAscending As Boolean = True
 
-        Dim idfilemovie1, genres1, movieTitleSort1, movieTitle1, movieYear1, idset1 As String
+        Dim movieId, genres1, movieTitleSort1, movieTitle1, movieYear1, idset1 As String
 
         If MysqlDtMovies.Rows.Count() <> 0 Then
 
@@ -447,13 +447,13 @@ Partial Public Class MenuStrip
                 idset1 = MysqlDtMovies.Rows(i)("idSet").ToString()
                 movieTitleSort1 = MysqlDtMovies.Rows(i)("c10").ToString & " " & "(" & movieYear1 & ")"
                 movieTitle1 = MysqlDtMovies.Rows(i)("c00").ToString & " " & "(" & movieYear1 & ")"
-                idfilemovie1 = MysqlDtMovies.Rows(i)("idMovie").ToString()
+                movieId = MysqlDtMovies.Rows(i)("idMovie").ToString()
 
                 ' The match ignores case because both sides are upper-cased. An empty txtFind
                 ' matches every row.
                 If movieTitle1.ToUpper.Contains(txtFind.Text.ToUpper) Then
 
-                    Dim lvitem3 As ListViewItem = New ListViewItem
+                    Dim listItem As ListViewItem = New ListViewItem
 
                     If MysqlDtMovies.Rows(i)("c10").ToString = Nothing Then
 
@@ -461,26 +461,26 @@ Partial Public Class MenuStrip
 
                             If idset1.ToString.Length > 0 Then
 
-                                lvitem3.ForeColor = Color.DarkGreen
-                                lvitem3.Text = lvitem3.Text & " " & "*"
+                                listItem.ForeColor = Color.DarkGreen
+                                listItem.Text = listItem.Text & " " & "*"
 
                             Else
 
-                                lvitem3.ForeColor = System.Drawing.Color.Black
+                                listItem.ForeColor = System.Drawing.Color.Black
 
                             End If
 
-                            lvitem3.Text = movieTitle1
+                            listItem.Text = movieTitle1
 
                         Else
 
-                            lvitem3.Text = movieTitle1
+                            listItem.Text = movieTitle1
 
                         End If
 
 
-                        lvitem3.Tag = idfilemovie1
-                        myArry4.Add(lvitem3)
+                        listItem.Tag = movieId
+                        listItems.Add(listItem)
 
                     End If
 
@@ -491,11 +491,11 @@ Partial Public Class MenuStrip
         End If
 
 
-        Dim byUpdateComparer1 As New SortListArray(y)
-        myArry4.Sort(byUpdateComparer1)
+        Dim comparer As New SortListArray(sortAscending)
+        listItems.Sort(comparer)
 
         ListView1.Items.Clear()
-        ListView1.Items.AddRange(myArry4.ToArray(GetType(ListViewItem)))
+        ListView1.Items.AddRange(listItems.ToArray(GetType(ListViewItem)))
 
     End Sub
 
