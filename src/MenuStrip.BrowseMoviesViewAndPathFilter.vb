@@ -18,7 +18,7 @@ Partial Public Class MenuStrip
 
         'get the season
         '------------------------------------------------------------------------------------------------------------------------------------------
-        Dim joinSeasonNew = From daTVShow In MysqlDtTVShow.Rows.Cast(Of DataRow)()
+        Dim tvShowRows = From daTVShow In MysqlDtTVShow.Rows.Cast(Of DataRow)()
                          Where Not IsDBNull(daTVShow("idShow"))
                          Select c00 = daTVShow("c00"),
                             c01 = daTVShow("c01"),
@@ -34,27 +34,27 @@ Partial Public Class MenuStrip
                             c12 = daTVShow("c12"),
                             c13 = daTVShow("c13")
 
-        Dim joinPath = From daPath In MysqlDtPath.Rows.Cast(Of DataRow)()
+        Dim pathRows = From daPath In MysqlDtPath.Rows.Cast(Of DataRow)()
                            Select idPath = daPath("idPath"),
                            strPath = daPath("strPath")
 
         ' Keys are compared as strings, so c13 and idPath match even if their column types differ.
         ' A null c13 becomes "" and matches only a path whose idPath is also null.
-        Dim joinTVSeasonNew = From A In joinSeasonNew
-                          Join B In joinPath On A.c13.ToString Equals B.idPath.ToString
+        Dim showPaths = From A In tvShowRows
+                          Join B In pathRows On A.c13.ToString Equals B.idPath.ToString
                           Select A.idShow, B.strPath
 
         ' Distinct drops repeated idShow and strPath pairs, but one path still appears twice if
         ' two shows share it.
-        Dim getTVSeasonNew = (From tv In joinTVSeasonNew
+        Dim distinctShowPaths = (From tv In showPaths
                             Select tv.idShow, tv.strPath).Distinct
 
-        For Each item In getTVSeasonNew
+        For Each item In distinctShowPaths
         Next
 
         ' The deferred query runs again here. AddRange appends to whatever cboMain already holds,
         ' and CStr throws on a null strPath.
-        cboMain.Items.AddRange((From a In getTVSeasonNew Order By a.strPath Select CStr(a.strPath)).ToArray())
+        cboMain.Items.AddRange((From a In distinctShowPaths Order By a.strPath Select CStr(a.strPath)).ToArray())
         cboMain.Items.Add("Reset")
 
     End Sub
@@ -146,8 +146,8 @@ Partial Public Class MenuStrip
 
             My.Settings.Search = "NO"
 
-            Dim myList As New ArrayList
-            Dim alsoTest As Boolean = True
+            Dim listItems As New ArrayList
+            Dim sortAscending As Boolean = True
 
             Dim mymovieTitle As String
             Dim mymovieSortTitle As String
@@ -157,7 +157,7 @@ Partial Public Class MenuStrip
 
             ' A null title reads as "" through ToString. Rows with empty titles and files outside
             ' the chosen path are left out.
-            Dim getMovieBySet = From DaMovies In MysqlDtMovies.Rows.Cast(Of DataRow)() _
+            Dim moviesUnderPath = From DaMovies In MysqlDtMovies.Rows.Cast(Of DataRow)() _
             Where DaMovies("c00").ToString.Length > 0 AndAlso DaMovies("c22").ToString.StartsWith(cboMain.Text) _
             Select _
             movieTitle = DaMovies("c00"), _
@@ -167,7 +167,7 @@ Partial Public Class MenuStrip
             genres = DaMovies("c14"), _
             Writer = DaMovies("c06"), _
             idMovie = DaMovies("idMovie")
-            For Each Mov In getMovieBySet
+            For Each Mov In moviesUnderPath
 
                 mymovieTitle = Mov.movieTitle
                 mymovieSortTitle = Mov.movieTitleSort
@@ -194,7 +194,7 @@ Partial Public Class MenuStrip
                             item.Text = Mov.movieTitle & " " & "(" & myyear & ")"
                         End If
 
-                        myList.Add(item)
+                        listItems.Add(item)
                     Else
 
                         If Mov.idSet.ToString.Length > 0 Then
@@ -207,7 +207,7 @@ Partial Public Class MenuStrip
                             item.Text = Mov.movieTitleSort & " " & "(" & myyear & ")"
                         End If
 
-                        myList.Add(item)
+                        listItems.Add(item)
                     End If
 
                 End If
@@ -228,7 +228,7 @@ Partial Public Class MenuStrip
                             item.Text = Mov.movieTitle & " " & "(" & myyear & ")"
                         End If
 
-                        myList.Add(item)
+                        listItems.Add(item)
                     Else
 
                         If Mov.genres.ToString.Length = 0 Then
@@ -241,7 +241,7 @@ Partial Public Class MenuStrip
                             item.Text = Mov.movieTitleSort & " " & "(" & myyear & ")"
                         End If
 
-                        myList.Add(item)
+                        listItems.Add(item)
                     End If
 
                 End If
@@ -249,14 +249,14 @@ Partial Public Class MenuStrip
             Next
 
             'sort the listviewitem array used above here
-            Dim myDescending As New SortListArray(alsoTest)
-            myList.Sort(myDescending)
+            Dim comparer As New SortListArray(sortAscending)
+            listItems.Sort(comparer)
 
             ListView1.Items.Clear()
 
             ' ToArray(GetType(ListViewItem)) returns a ListViewItem() array, so the DirectCast
             ' holds only while every element added is a ListViewItem.
-            ListView1.Items.AddRange(DirectCast(myList.ToArray((GetType(ListViewItem))), ListViewItem()))
+            ListView1.Items.AddRange(DirectCast(listItems.ToArray((GetType(ListViewItem))), ListViewItem()))
 
         End If
 
@@ -277,22 +277,22 @@ Partial Public Class MenuStrip
 
             My.Settings.Search = "NO"
 
-            Dim myList As New ArrayList
-            Dim alsoTest As Boolean = True
+            Dim listItems As New ArrayList
+            Dim sortAscending As Boolean = True
 
             Dim mymovieTitle As String
             Dim mymovieSortTitle As String
 
             Dim item As ListViewItem
 
-            Dim getMovieBySet = From DaMovies In MysqlDtTVShow.Rows.Cast(Of DataRow)() _
+            Dim showsUnderPath = From DaMovies In MysqlDtTVShow.Rows.Cast(Of DataRow)() _
             Where DaMovies.Field(Of String)("c00").Length > 0 AndAlso DaMovies("c17").ToString.StartsWith(cboMain.Text) _
             Select _
             movieTitle = DaMovies("c00"), _
             movieTitleSort = DaMovies("c15").ToString, _
             genres = DaMovies("c08"), _
             idShow = DaMovies("idShow")
-            For Each Mov In getMovieBySet
+            For Each Mov In showsUnderPath
 
                 mymovieTitle = Mov.movieTitle
                 mymovieSortTitle = Mov.movieTitleSort
@@ -315,7 +315,7 @@ Partial Public Class MenuStrip
                             item.Text = Mov.movieTitle
                         End If
 
-                        myList.Add(item)
+                        listItems.Add(item)
                     Else
 
                         If Mov.genres.ToString.Length = 0 Then
@@ -328,7 +328,7 @@ Partial Public Class MenuStrip
                             item.Text = Mov.movieTitleSort
                         End If
 
-                        myList.Add(item)
+                        listItems.Add(item)
                     End If
 
                 End If
@@ -336,12 +336,12 @@ Partial Public Class MenuStrip
             Next
 
             'sort the listviewitem array used above here
-            Dim myDescending As New SortListArray(alsoTest)
-            myList.Sort(myDescending)
+            Dim comparer As New SortListArray(sortAscending)
+            listItems.Sort(comparer)
 
             ListView1.Items.Clear()
 
-            ListView1.Items.AddRange(DirectCast(myList.ToArray((GetType(ListViewItem))), ListViewItem()))
+            ListView1.Items.AddRange(DirectCast(listItems.ToArray((GetType(ListViewItem))), ListViewItem()))
 
         End If
 
@@ -374,56 +374,56 @@ Partial Public Class MenuStrip
 
         SQLconnect.Open()
 
-        Dim Cmd As System.Data.SQLite.SQLiteCommand
+        Dim clearCommand As System.Data.SQLite.SQLiteCommand
         ' This runs outside any transaction and blanks c10 on every movie first, so a title
         ' matching none of the three prefixes keeps a null c10 until the last pass.
-        Cmd = New SQLite.SQLiteCommand("UPDATE movie SET c10 = Null", SQLconnect)
-        Cmd.ExecuteNonQuery()
+        clearCommand = New SQLite.SQLiteCommand("UPDATE movie SET c10 = Null", SQLconnect)
+        clearCommand.ExecuteNonQuery()
 
         ' Reload so the passes below read the rows as they stand after the blanking update.
         MysqlDtMovies.Rows.Clear()
         myAdapter1.Fill(MysqlDtMovies)
 
-        Dim cmd10 As New SQLiteCommand
+        Dim updateCommand As New SQLiteCommand
         Dim cmd11 As New SQLiteCommand
 
-        Dim FixTitle1 = (From CC In MysqlDtMovies.Rows.Cast(Of DataRow)()
-                         Where Not IsDBNull(CC("idMovie"))
-                         Select movieTitle = CC("c00"), _
-                         idMovie = CC("idMovie"))
+        Dim movieTitles = (From movieRow In MysqlDtMovies.Rows.Cast(Of DataRow)()
+                         Where Not IsDBNull(movieRow("idMovie"))
+                         Select movieTitle = movieRow("c00"), _
+                         idMovie = movieRow("idMovie"))
 
         Dim trans1 As SQLiteTransaction
         trans1 = SQLconnect.BeginTransaction
-        cmd10.Transaction = trans1
-        cmd10.CommandText = "UPDATE movie SET c10 = @c10 WHERE idMovie = @idMovie"
-        cmd10.Connection = SQLconnect
-        ' FixTitle1 is a deferred query, so each of the three passes reads MysqlDtMovies again.
+        updateCommand.Transaction = trans1
+        updateCommand.CommandText = "UPDATE movie SET c10 = @c10 WHERE idMovie = @idMovie"
+        updateCommand.Connection = SQLconnect
+        ' movieTitles is a deferred query, so each of the three passes reads MysqlDtMovies again.
         ' The table is not refilled between passes, so all three see the same titles. No title can
         ' start with two of "THE ", "A " and "AN ", so each row is updated by at most one pass and
         ' the order of the passes does not matter.
-        For Each SD In FixTitle1
+        For Each movie In movieTitles
             ' A null title reads as "" through ToString, and the length check skips it.
-            Dim myTitle As String = SD.movieTitle.ToString
-            Dim gotIt As String
+            Dim title As String = movie.movieTitle.ToString
+            Dim prefix As String
             Dim theIndex As Integer
-            Dim mystringlength As Integer = myTitle.Length
+            Dim titleLength As Integer = title.Length
             ' Titles shorter than the prefix are skipped, because Substring would throw
             ' ArgumentOutOfRangeException on them.
-            If mystringlength >= Len("THE ") Then
-                gotIt = myTitle.Substring(0, Len("THE "))
+            If titleLength >= Len("THE ") Then
+                prefix = title.Substring(0, Len("THE "))
                 ' theIndex is never assigned, so it stays 0. This test passes only when the first
                 ' four characters, upper-cased, are exactly "THE ", because IndexOf on a
                 ' four-character slice can only return 0 or -1.
-                If theIndex = gotIt.ToUpper.IndexOf("THE ") Then
+                If theIndex = prefix.ToUpper.IndexOf("THE ") Then
                     ' For example, "The Matrix" becomes "Matrix, The". The rest is trimmed, so
                     ' extra spaces after the article are dropped.
-                    Dim myNewTitle As String = myTitle.Substring(Len("THE "), mystringlength - Len("THE ")).Trim & ", " & ("The")
-                    cmd10.Parameters.AddWithValue("@c10", myNewTitle)
-                    cmd10.Parameters.AddWithValue("@idMovie", SD.idMovie)
-                    cmd10.ExecuteNonQuery()
+                    Dim sortTitle As String = title.Substring(Len("THE "), titleLength - Len("THE ")).Trim & ", " & ("The")
+                    updateCommand.Parameters.AddWithValue("@c10", sortTitle)
+                    updateCommand.Parameters.AddWithValue("@idMovie", movie.idMovie)
+                    updateCommand.ExecuteNonQuery()
                     ' Clearing after each execute keeps AddWithValue from adding a second @c10 and
                     ' @idMovie to the reused command.
-                    cmd10.Parameters.Clear()
+                    updateCommand.Parameters.Clear()
                 End If
             End If
         Next
@@ -432,23 +432,23 @@ Partial Public Class MenuStrip
 
         Dim trans2 As SQLiteTransaction
         trans2 = SQLconnect.BeginTransaction
-        cmd10.Transaction = trans2
-        cmd10.CommandText = "UPDATE movie SET c10 = @c10 WHERE idMovie = @idMovie"
-        cmd10.Connection = SQLconnect
-        For Each SD In FixTitle1
-            Dim myTitle As String = SD.movieTitle.ToString
-            Dim gotIt As String
+        updateCommand.Transaction = trans2
+        updateCommand.CommandText = "UPDATE movie SET c10 = @c10 WHERE idMovie = @idMovie"
+        updateCommand.Connection = SQLconnect
+        For Each movie In movieTitles
+            Dim title As String = movie.movieTitle.ToString
+            Dim prefix As String
             Dim aIndex As Integer
-            Dim mystringlength As Integer = myTitle.Length
-            If mystringlength >= Len("A ") Then
-                gotIt = myTitle.Substring(0, Len("A "))
-                If aIndex = gotIt.ToUpper.IndexOf("A ") Then
+            Dim titleLength As Integer = title.Length
+            If titleLength >= Len("A ") Then
+                prefix = title.Substring(0, Len("A "))
+                If aIndex = prefix.ToUpper.IndexOf("A ") Then
                     ' For example, "A Beautiful Mind" becomes "Beautiful Mind, A".
-                    Dim myNewTitle As String = myTitle.Substring(Len("A "), mystringlength - Len("A ")).Trim & ", " & ("A")
-                    cmd10.Parameters.AddWithValue("@c10", myNewTitle)
-                    cmd10.Parameters.AddWithValue("@idMovie", SD.idMovie)
-                    cmd10.ExecuteNonQuery()
-                    cmd10.Parameters.Clear()
+                    Dim sortTitle As String = title.Substring(Len("A "), titleLength - Len("A ")).Trim & ", " & ("A")
+                    updateCommand.Parameters.AddWithValue("@c10", sortTitle)
+                    updateCommand.Parameters.AddWithValue("@idMovie", movie.idMovie)
+                    updateCommand.ExecuteNonQuery()
+                    updateCommand.Parameters.Clear()
                 End If
             End If
         Next
@@ -457,23 +457,23 @@ Partial Public Class MenuStrip
 
         Dim trans3 As SQLiteTransaction
         trans3 = SQLconnect.BeginTransaction
-        cmd10.Transaction = trans3
-        cmd10.CommandText = "UPDATE movie SET c10 = @c10 WHERE idMovie = @idMovie"
-        cmd10.Connection = SQLconnect
-        For Each SD In FixTitle1
-            Dim myTitle As String = SD.movieTitle.ToString
-            Dim gotIt As String
+        updateCommand.Transaction = trans3
+        updateCommand.CommandText = "UPDATE movie SET c10 = @c10 WHERE idMovie = @idMovie"
+        updateCommand.Connection = SQLconnect
+        For Each movie In movieTitles
+            Dim title As String = movie.movieTitle.ToString
+            Dim prefix As String
             Dim anIndex As Integer
-            Dim mystringlength As Integer = myTitle.Length
-            If mystringlength >= Len("AN ") Then
-                gotIt = myTitle.Substring(0, Len("AN "))
-                If anIndex = gotIt.ToUpper.IndexOf("AN ") Then
+            Dim titleLength As Integer = title.Length
+            If titleLength >= Len("AN ") Then
+                prefix = title.Substring(0, Len("AN "))
+                If anIndex = prefix.ToUpper.IndexOf("AN ") Then
                     ' For example, "An Education" becomes "Education, An".
-                    Dim myNewTitle As String = myTitle.Substring(Len("AN "), mystringlength - Len("AN ")).Trim & ", " & ("An")
-                    cmd10.Parameters.AddWithValue("@c10", myNewTitle)
-                    cmd10.Parameters.AddWithValue("@idMovie", SD.idMovie)
-                    cmd10.ExecuteNonQuery()
-                    cmd10.Parameters.Clear()
+                    Dim sortTitle As String = title.Substring(Len("AN "), titleLength - Len("AN ")).Trim & ", " & ("An")
+                    updateCommand.Parameters.AddWithValue("@c10", sortTitle)
+                    updateCommand.Parameters.AddWithValue("@idMovie", movie.idMovie)
+                    updateCommand.ExecuteNonQuery()
+                    updateCommand.Parameters.Clear()
                 End If
             End If
         Next
@@ -484,22 +484,22 @@ Partial Public Class MenuStrip
         MysqlDtMovies.Rows.Clear()
         myAdapter1.Fill(MysqlDtMovies)
 
-        Dim FixTitle4 = (From CC In MysqlDtMovies.Rows.Cast(Of DataRow)()
-                         Where IsDBNull(CC("c10"))
-                         Select movieTitle = CC("c00"), _
-                         idMovie = CC("idMovie"))
+        Dim moviesWithoutSortTitle = (From movieRow In MysqlDtMovies.Rows.Cast(Of DataRow)()
+                         Where IsDBNull(movieRow("c10"))
+                         Select movieTitle = movieRow("c00"), _
+                         idMovie = movieRow("idMovie"))
 
         Dim trans4 As SQLiteTransaction
         trans4 = SQLconnect.BeginTransaction
-        cmd10.Transaction = trans4
-        cmd10.CommandText = "UPDATE movie SET c10 = @c10 WHERE idMovie = @idMovie"
-        cmd10.Connection = SQLconnect
+        updateCommand.Transaction = trans4
+        updateCommand.CommandText = "UPDATE movie SET c10 = @c10 WHERE idMovie = @idMovie"
+        updateCommand.Connection = SQLconnect
         ' Movies that no article pass rewrote get their plain title as sort title.
-        For Each SD In FixTitle4
-            cmd10.Parameters.AddWithValue("@c10", SD.movieTitle)
-            cmd10.Parameters.AddWithValue("@idMovie", SD.idMovie)
-            cmd10.ExecuteNonQuery()
-            cmd10.Parameters.Clear()
+        For Each movie In moviesWithoutSortTitle
+            updateCommand.Parameters.AddWithValue("@c10", movie.movieTitle)
+            updateCommand.Parameters.AddWithValue("@idMovie", movie.idMovie)
+            updateCommand.ExecuteNonQuery()
+            updateCommand.Parameters.Clear()
         Next
         trans4.Commit()
         trans4.Dispose()
