@@ -15,20 +15,20 @@ Partial Public Class MenuStrip
 
         ' Clearing every sort title first means no stale value survives, and every row is rebuilt
         ' only from its current title.
-        Dim command1 As New SQLite.SQLiteCommand("UPDATE tvshow SET c15 = Null", SQLconnect)
-        command1.ExecuteNonQuery()
+        Dim clearCommand As New SQLite.SQLiteCommand("UPDATE tvshow SET c15 = Null", SQLconnect)
+        clearCommand.ExecuteNonQuery()
 
         MysqlDtTVShow.Rows.Clear()
         ' The table is reloaded so the query below runs against the rows as they are after the
         ' reset.
         myAdapter12.Fill(MysqlDtTVShow)
 
-        Dim command As New SQLite.SQLiteCommand
+        Dim updateCommand As New SQLite.SQLiteCommand
         Dim command2 As New SQLite.SQLiteCommand
 
         ' This query is deferred, so each For Each below runs it again over the in-memory table.
         ' That table is not reloaded between the three article passes.
-        Dim resultTV = (From myRows2 As DataRow In MysqlDtTVShow.Rows Where IsDBNull(myRows2("c15")) Select idShow = myRows2!idShow, movieTitle = myRows2!c00)
+        Dim showsWithoutSortTitle = (From showRow As DataRow In MysqlDtTVShow.Rows Where IsDBNull(showRow("c15")) Select idShow = showRow!idShow, movieTitle = showRow!c00)
 
 #Region "Fix the Sort Title for The"
         Dim trans3 As SQLite.SQLiteTransaction
@@ -36,29 +36,29 @@ Partial Public Class MenuStrip
         ' Each pass runs in its own transaction, so the updates of one pass are committed
         ' together.
         trans3 = SQLconnect.BeginTransaction()
-        command.Transaction = trans3
-        command.CommandText = "UPDATE tvshow SET c15 = @c15 WHERE idShow = @idShow"
-        command.Connection = SQLconnect
+        updateCommand.Transaction = trans3
+        updateCommand.CommandText = "UPDATE tvshow SET c15 = @c15 WHERE idShow = @idShow"
+        updateCommand.Connection = SQLconnect
 
-        For Each row In resultTV
-            Dim str As String = row.movieTitle
-            Dim theLength As Integer = str.Length
+        For Each row In showsWithoutSortTitle
+            Dim title As String = row.movieTitle
+            Dim titleLength As Integer = title.Length
 
             ' The guard keeps Substring(0, 4) from throwing on titles shorter than the prefix.
-            If theLength >= 4 Then
-                Dim firstFour As String = str.Substring(0, 4)
+            If titleLength >= 4 Then
+                Dim firstFour As String = title.Substring(0, 4)
                 ' The comparison is case-insensitive, and the trailing space means a word like
                 ' "Theory" does not match.
                 If 0 = firstFour.ToUpper.IndexOf("THE ") Then
                     ' For example, "The Wire" has length 8, so Substring(4, 4) gives "Wire" and
                     ' the result is "Wire, The". Trim removes extra spaces after the article.
-                    Dim newTitle As String = str.Substring(4, theLength - 4).Trim + ", The"
-                    command.Parameters.AddWithValue("@c15", newTitle)
-                    command.Parameters.AddWithValue("@idShow", row.idShow)
-                    command.ExecuteNonQuery()
+                    Dim sortTitle As String = title.Substring(4, titleLength - 4).Trim + ", The"
+                    updateCommand.Parameters.AddWithValue("@c15", sortTitle)
+                    updateCommand.Parameters.AddWithValue("@idShow", row.idShow)
+                    updateCommand.ExecuteNonQuery()
                     ' AddWithValue appends to the collection, so the parameters must be cleared
                     ' after each row or the names would repeat on the next row.
-                    command.Parameters.Clear()
+                    updateCommand.Parameters.Clear()
                 End If
             End If
         Next
@@ -71,25 +71,25 @@ Partial Public Class MenuStrip
         Dim trans2 As SQLite.SQLiteTransaction
 
         trans2 = SQLconnect.BeginTransaction()
-        command.Transaction = trans2
-        command.CommandText = "UPDATE tvshow SET c15 = @c15 WHERE idShow = @idShow"
-        command.Connection = SQLconnect
+        updateCommand.Transaction = trans2
+        updateCommand.CommandText = "UPDATE tvshow SET c15 = @c15 WHERE idShow = @idShow"
+        updateCommand.Connection = SQLconnect
 
-        For Each row In resultTV
-            Dim str As String = row.movieTitle
-            Dim theLength As Integer = str.Length
+        For Each row In showsWithoutSortTitle
+            Dim title As String = row.movieTitle
+            Dim titleLength As Integer = title.Length
 
-            If theLength >= 2 Then
-                Dim firstTwo As String = str.Substring(0, 2)
+            If titleLength >= 2 Then
+                Dim firstTwo As String = title.Substring(0, 2)
                 ' Only "A" followed by a space matches. "An ..." has "N" as its second character,
                 ' so it is left to the "An" pass and no title is rewritten twice.
                 If 0 = firstTwo.ToUpper.IndexOf("A ") Then
                     ' For example, "A Team" becomes "Team, A".
-                    Dim newTitle As String = str.Substring(2, theLength - 2).Trim + ", A"
-                    command.Parameters.AddWithValue("@c15", newTitle)
-                    command.Parameters.AddWithValue("@idShow", row.idShow)
-                    command.ExecuteNonQuery()
-                    command.Parameters.Clear()
+                    Dim sortTitle As String = title.Substring(2, titleLength - 2).Trim + ", A"
+                    updateCommand.Parameters.AddWithValue("@c15", sortTitle)
+                    updateCommand.Parameters.AddWithValue("@idShow", row.idShow)
+                    updateCommand.ExecuteNonQuery()
+                    updateCommand.Parameters.Clear()
                 End If
             End If
         Next
@@ -101,24 +101,24 @@ Partial Public Class MenuStrip
         Dim trans As SQLite.SQLiteTransaction
 
         trans = SQLconnect.BeginTransaction()
-        command.Transaction = trans
-        command.CommandText = "UPDATE tvshow SET c15 = @c15 WHERE idShow = @idShow"
-        command.Connection = SQLconnect
+        updateCommand.Transaction = trans
+        updateCommand.CommandText = "UPDATE tvshow SET c15 = @c15 WHERE idShow = @idShow"
+        updateCommand.Connection = SQLconnect
 
-        For Each row In resultTV
-            Dim str As String = row.movieTitle
-            Dim theLength As Integer = str.Length
+        For Each row In showsWithoutSortTitle
+            Dim title As String = row.movieTitle
+            Dim titleLength As Integer = title.Length
 
-            If theLength >= 3 Then
-                Dim firstThree As String = str.Substring(0, 3)
+            If titleLength >= 3 Then
+                Dim firstThree As String = title.Substring(0, 3)
                 If 0 = firstThree.ToUpper.IndexOf("AN ") Then
                     ' For example, "An Island" has length 9, so Substring(3, 6) gives "Island" and
                     ' the result is "Island, An".
-                    Dim newTitle As String = str.Substring(3, theLength - 3).Trim + ", An"
-                    command.Parameters.AddWithValue("@c15", newTitle)
-                    command.Parameters.AddWithValue("@idShow", row.idShow)
-                    command.ExecuteNonQuery()
-                    command.Parameters.Clear()
+                    Dim sortTitle As String = title.Substring(3, titleLength - 3).Trim + ", An"
+                    updateCommand.Parameters.AddWithValue("@c15", sortTitle)
+                    updateCommand.Parameters.AddWithValue("@idShow", row.idShow)
+                    updateCommand.ExecuteNonQuery()
+                    updateCommand.Parameters.Clear()
                 End If
             End If
         Next
@@ -133,18 +133,18 @@ Partial Public Class MenuStrip
 #Region "Copy Title to Sort Title"
         ' This pass is meant to fill each remaining show without an article sort title with its
         ' unchanged title.
-        Dim resultCopyTitle = (From myRows2 As DataRow In MysqlDtTVShow.Rows Where IsDBNull(myRows2("c15")) Select idShow = myRows2!idShow, movieTitle = myRows2!c00)
+        Dim showsLeftWithoutSortTitle = (From showRow As DataRow In MysqlDtTVShow.Rows Where IsDBNull(showRow("c15")) Select idShow = showRow!idShow, movieTitle = showRow!c00)
 
         trans = SQLconnect.BeginTransaction()
-        command.Transaction = trans
-        command.CommandText = "UPDATE tvshow SET c15 = @c15 WHERE idShow = @idShow"
-        command.Connection = SQLconnect
+        updateCommand.Transaction = trans
+        updateCommand.CommandText = "UPDATE tvshow SET c15 = @c15 WHERE idShow = @idShow"
+        updateCommand.Connection = SQLconnect
 
-        For Each row In resultCopyTitle
-            command.Parameters.AddWithValue("@c15", row.movieTitle)
-            command.Parameters.AddWithValue("@idShow", row.idShow)
-            command.ExecuteNonQuery()
-            command.Parameters.Clear()
+        For Each row In showsLeftWithoutSortTitle
+            updateCommand.Parameters.AddWithValue("@c15", row.movieTitle)
+            updateCommand.Parameters.AddWithValue("@idShow", row.idShow)
+            updateCommand.ExecuteNonQuery()
+            updateCommand.Parameters.Clear()
         Next
         trans.Commit()
         trans.Dispose()
@@ -169,38 +169,38 @@ Partial Public Class MenuStrip
         ' returns.
         If MysqlConn.State = ConnectionState.Closed Then MysqlConn.Open()
 
-        Dim command1 As New MySql.Data.MySqlClient.MySqlCommand("UPDATE movie SET c10 = Null", MysqlConn)
-        command1.ExecuteNonQuery()
+        Dim sortTitleCommand As New MySql.Data.MySqlClient.MySqlCommand("UPDATE movie SET c10 = Null", MysqlConn)
+        sortTitleCommand.ExecuteNonQuery()
 
         MysqlDtMovies.Rows.Clear()
         MySqlDataAdapter1.Fill(MysqlDtMovies)
 
-        Dim resultMovies = (From myRows2 As DataRow In MysqlDtMovies.Rows Where IsDBNull(myRows2("c10")) _
-                            Select idMovie = myRows2!idMovie, movieTitle = myRows2!c00)
+        Dim moviesWithoutSortTitle = (From movieRow As DataRow In MysqlDtMovies.Rows Where IsDBNull(movieRow("c10")) _
+                            Select idMovie = movieRow!idMovie, movieTitle = movieRow!c00)
 
 #Region "Fix the Sort Title for The"
         ' The class-level transaction fields are reused here and in the other MySQL methods, so
         ' only one of these methods may run at a time.
         trans = MysqlConn.BeginTransaction()
-        command1.Transaction = trans
+        sortTitleCommand.Transaction = trans
         ' The same command first ran the reset statement, and its text and parameters are replaced
         ' here for the per-row update.
-        command1.CommandText = "UPDATE movie SET c10 = ?c10 WHERE idMovie = ?idMovie"
-        command1.Connection = MysqlConn
-        For Each row In resultMovies
-            Dim str As String = row.movieTitle
-            Dim theLength As Integer = str.Length
+        sortTitleCommand.CommandText = "UPDATE movie SET c10 = ?c10 WHERE idMovie = ?idMovie"
+        sortTitleCommand.Connection = MysqlConn
+        For Each row In moviesWithoutSortTitle
+            Dim title As String = row.movieTitle
+            Dim titleLength As Integer = title.Length
 
             ' This uses the same prefix rule as the SQLite pass. A title shorter than four
             ' characters is skipped instead of throwing.
-            If theLength >= 4 Then
-                Dim firstFour As String = str.Substring(0, 4)
+            If titleLength >= 4 Then
+                Dim firstFour As String = title.Substring(0, 4)
                 If 0 = firstFour.ToUpper.IndexOf("THE ") Then
-                    Dim newTitle As String = str.Substring(4, theLength - 4).Trim + ", The"
-                    command1.Parameters.AddWithValue("?c10", newTitle)
-                    command1.Parameters.AddWithValue("?idMovie", row.idMovie)
-                    command1.ExecuteNonQuery()
-                    command1.Parameters.Clear()
+                    Dim sortTitle As String = title.Substring(4, titleLength - 4).Trim + ", The"
+                    sortTitleCommand.Parameters.AddWithValue("?c10", sortTitle)
+                    sortTitleCommand.Parameters.AddWithValue("?idMovie", row.idMovie)
+                    sortTitleCommand.ExecuteNonQuery()
+                    sortTitleCommand.Parameters.Clear()
                 End If
             End If
         Next
@@ -210,21 +210,21 @@ Partial Public Class MenuStrip
 
 #Region "Fix the Sort Title for A"
         trans1 = MysqlConn.BeginTransaction()
-        command1.Transaction = trans1
-        command1.CommandText = "UPDATE movie SET c10 = ?c10 WHERE idMovie = ?idMovie"
-        command1.Connection = MysqlConn
-        For Each row In resultMovies
-            Dim str As String = row.movieTitle
-            Dim theLength As Integer = str.Length
+        sortTitleCommand.Transaction = trans1
+        sortTitleCommand.CommandText = "UPDATE movie SET c10 = ?c10 WHERE idMovie = ?idMovie"
+        sortTitleCommand.Connection = MysqlConn
+        For Each row In moviesWithoutSortTitle
+            Dim title As String = row.movieTitle
+            Dim titleLength As Integer = title.Length
 
-            If theLength >= 2 Then
-                Dim firstTwo As String = str.Substring(0, 2)
+            If titleLength >= 2 Then
+                Dim firstTwo As String = title.Substring(0, 2)
                 If 0 = firstTwo.ToUpper.IndexOf("A ") Then
-                    Dim newTitle As String = str.Substring(2, theLength - 2).Trim + ", A"
-                    command1.Parameters.AddWithValue("?c10", newTitle)
-                    command1.Parameters.AddWithValue("?idMovie", row.idMovie)
-                    command1.ExecuteNonQuery()
-                    command1.Parameters.Clear()
+                    Dim sortTitle As String = title.Substring(2, titleLength - 2).Trim + ", A"
+                    sortTitleCommand.Parameters.AddWithValue("?c10", sortTitle)
+                    sortTitleCommand.Parameters.AddWithValue("?idMovie", row.idMovie)
+                    sortTitleCommand.ExecuteNonQuery()
+                    sortTitleCommand.Parameters.Clear()
                 End If
             End If
         Next
@@ -234,21 +234,21 @@ Partial Public Class MenuStrip
 
 #Region "Fix the Sort Title for An"
         trans = MysqlConn.BeginTransaction()
-        command1.Transaction = trans
-        command1.CommandText = "UPDATE movie SET c10 = ?c10 WHERE idMovie = ?idMovie"
-        command1.Connection = MysqlConn
-        For Each row In resultMovies
-            Dim str As String = row.movieTitle
-            Dim theLength As Integer = str.Length
+        sortTitleCommand.Transaction = trans
+        sortTitleCommand.CommandText = "UPDATE movie SET c10 = ?c10 WHERE idMovie = ?idMovie"
+        sortTitleCommand.Connection = MysqlConn
+        For Each row In moviesWithoutSortTitle
+            Dim title As String = row.movieTitle
+            Dim titleLength As Integer = title.Length
 
-            If theLength >= 3 Then
-                Dim firstThree As String = str.Substring(0, 3)
+            If titleLength >= 3 Then
+                Dim firstThree As String = title.Substring(0, 3)
                 If 0 = firstThree.ToUpper.IndexOf("AN ") Then
-                    Dim newTitle As String = str.Substring(3, theLength - 3).Trim + ", An"
-                    command1.Parameters.AddWithValue("?c10", newTitle)
-                    command1.Parameters.AddWithValue("?idMovie", row.idMovie)
-                    command1.ExecuteNonQuery()
-                    command1.Parameters.Clear()
+                    Dim sortTitle As String = title.Substring(3, titleLength - 3).Trim + ", An"
+                    sortTitleCommand.Parameters.AddWithValue("?c10", sortTitle)
+                    sortTitleCommand.Parameters.AddWithValue("?idMovie", row.idMovie)
+                    sortTitleCommand.ExecuteNonQuery()
+                    sortTitleCommand.Parameters.Clear()
                 End If
             End If
         Next
@@ -260,18 +260,18 @@ Partial Public Class MenuStrip
 #End Region
 
 #Region "Copy Title to Sort Title"
-        Dim resultCopyTitle = (From myRows2 As DataRow In MysqlDtMovies.Rows Where IsDBNull(myRows2("c10")) Select idMovie = myRows2!idMovie, movieTitle = myRows2!c00)
+        Dim moviesLeftWithoutSortTitle = (From movieRow As DataRow In MysqlDtMovies.Rows Where IsDBNull(movieRow("c10")) Select idMovie = movieRow!idMovie, movieTitle = movieRow!c00)
 
         trans = MysqlConn.BeginTransaction()
-        command1.Transaction = trans
-        command1.CommandText = "UPDATE movie SET c10 = ?c10 WHERE idMovie = ?idMovie"
-        command1.Connection = MysqlConn
+        sortTitleCommand.Transaction = trans
+        sortTitleCommand.CommandText = "UPDATE movie SET c10 = ?c10 WHERE idMovie = ?idMovie"
+        sortTitleCommand.Connection = MysqlConn
 
-        For Each row In resultCopyTitle
-            command1.Parameters.AddWithValue("?c10", row.movieTitle)
-            command1.Parameters.AddWithValue("?idMovie", row.idMovie)
-            command1.ExecuteNonQuery()
-            command1.Parameters.Clear()
+        For Each row In moviesLeftWithoutSortTitle
+            sortTitleCommand.Parameters.AddWithValue("?c10", row.movieTitle)
+            sortTitleCommand.Parameters.AddWithValue("?idMovie", row.idMovie)
+            sortTitleCommand.ExecuteNonQuery()
+            sortTitleCommand.Parameters.Clear()
         Next
         trans.Commit()
         trans.Dispose()
@@ -293,33 +293,33 @@ Partial Public Class MenuStrip
 
         If MysqlConn.State = ConnectionState.Closed Then MysqlConn.Open()
 
-        Dim command1 As New MySql.Data.MySqlClient.MySqlCommand("UPDATE tvshow SET c15 = Null", MysqlConn)
-        command1.ExecuteNonQuery()
+        Dim sortTitleCommand As New MySql.Data.MySqlClient.MySqlCommand("UPDATE tvshow SET c15 = Null", MysqlConn)
+        sortTitleCommand.ExecuteNonQuery()
 
         MysqlDtTVShow.Rows.Clear()
         ' This uses MySqlDataAdapter12, the MySQL adapter for the TV table. The SQLite method uses
         ' myAdapter12 instead.
         MySqlDataAdapter12.Fill(MysqlDtTVShow)
 
-        Dim resultTV = (From myRows2 As DataRow In MysqlDtTVShow.Rows Where IsDBNull(myRows2("c15")) Select idShow = myRows2!idShow, movieTitle = myRows2!c00)
+        Dim showsWithoutSortTitle = (From showRow As DataRow In MysqlDtTVShow.Rows Where IsDBNull(showRow("c15")) Select idShow = showRow!idShow, movieTitle = showRow!c00)
 
 #Region "Fix the Sort Title for The"
         trans = MysqlConn.BeginTransaction()
-        command1.Transaction = trans
-        command1.CommandText = "UPDATE tvshow SET c15 = ?c15 WHERE idShow = ?idShow"
-        command1.Connection = MysqlConn
-        For Each row In resultTV
-            Dim str As String = row.movieTitle
-            Dim theLength As Integer = str.Length
+        sortTitleCommand.Transaction = trans
+        sortTitleCommand.CommandText = "UPDATE tvshow SET c15 = ?c15 WHERE idShow = ?idShow"
+        sortTitleCommand.Connection = MysqlConn
+        For Each row In showsWithoutSortTitle
+            Dim title As String = row.movieTitle
+            Dim titleLength As Integer = title.Length
 
-            If theLength >= 4 Then
-                Dim firstFour As String = str.Substring(0, 4)
+            If titleLength >= 4 Then
+                Dim firstFour As String = title.Substring(0, 4)
                 If 0 = firstFour.ToUpper.IndexOf("THE ") Then
-                    Dim newTitle As String = str.Substring(4, theLength - 4).Trim + ", The"
-                    command1.Parameters.AddWithValue("?c15", newTitle)
-                    command1.Parameters.AddWithValue("?idShow", row.idShow)
-                    command1.ExecuteNonQuery()
-                    command1.Parameters.Clear()
+                    Dim sortTitle As String = title.Substring(4, titleLength - 4).Trim + ", The"
+                    sortTitleCommand.Parameters.AddWithValue("?c15", sortTitle)
+                    sortTitleCommand.Parameters.AddWithValue("?idShow", row.idShow)
+                    sortTitleCommand.ExecuteNonQuery()
+                    sortTitleCommand.Parameters.Clear()
                 End If
             End If
         Next
@@ -329,21 +329,21 @@ Partial Public Class MenuStrip
 
 #Region "Fix the Sort Title for A"
         trans1 = MysqlConn.BeginTransaction()
-        command1.Transaction = trans1
-        command1.CommandText = "UPDATE tvshow SET c15 = ?c15 WHERE idShow = ?idShow"
-        command1.Connection = MysqlConn
-        For Each row In resultTV
-            Dim str As String = row.movieTitle
-            Dim theLength As Integer = str.Length
+        sortTitleCommand.Transaction = trans1
+        sortTitleCommand.CommandText = "UPDATE tvshow SET c15 = ?c15 WHERE idShow = ?idShow"
+        sortTitleCommand.Connection = MysqlConn
+        For Each row In showsWithoutSortTitle
+            Dim title As String = row.movieTitle
+            Dim titleLength As Integer = title.Length
 
-            If theLength >= 2 Then
-                Dim firstTwo As String = str.Substring(0, 2)
+            If titleLength >= 2 Then
+                Dim firstTwo As String = title.Substring(0, 2)
                 If 0 = firstTwo.ToUpper.IndexOf("A ") Then
-                    Dim newTitle As String = str.Substring(2, theLength - 2).Trim + ", A"
-                    command1.Parameters.AddWithValue("?c15", newTitle)
-                    command1.Parameters.AddWithValue("?idShow", row.idShow)
-                    command1.ExecuteNonQuery()
-                    command1.Parameters.Clear()
+                    Dim sortTitle As String = title.Substring(2, titleLength - 2).Trim + ", A"
+                    sortTitleCommand.Parameters.AddWithValue("?c15", sortTitle)
+                    sortTitleCommand.Parameters.AddWithValue("?idShow", row.idShow)
+                    sortTitleCommand.ExecuteNonQuery()
+                    sortTitleCommand.Parameters.Clear()
                 End If
             End If
         Next
@@ -353,21 +353,21 @@ Partial Public Class MenuStrip
 
 #Region "Fix the Sort Title for An"
         trans = MysqlConn.BeginTransaction()
-        command1.Transaction = trans
-        command1.CommandText = "UPDATE tvshow SET c15 = ?c15 WHERE idShow = ?idShow"
-        command1.Connection = MysqlConn
-        For Each row In resultTV
-            Dim str As String = row.movieTitle
-            Dim theLength As Integer = str.Length
+        sortTitleCommand.Transaction = trans
+        sortTitleCommand.CommandText = "UPDATE tvshow SET c15 = ?c15 WHERE idShow = ?idShow"
+        sortTitleCommand.Connection = MysqlConn
+        For Each row In showsWithoutSortTitle
+            Dim title As String = row.movieTitle
+            Dim titleLength As Integer = title.Length
 
-            If theLength >= 3 Then
-                Dim firstThree As String = str.Substring(0, 3)
+            If titleLength >= 3 Then
+                Dim firstThree As String = title.Substring(0, 3)
                 If 0 = firstThree.ToUpper.IndexOf("AN ") Then
-                    Dim newTitle As String = str.Substring(3, theLength - 3).Trim + ", An"
-                    command1.Parameters.AddWithValue("?c15", newTitle)
-                    command1.Parameters.AddWithValue("?idShow", row.idShow)
-                    command1.ExecuteNonQuery()
-                    command1.Parameters.Clear()
+                    Dim sortTitle As String = title.Substring(3, titleLength - 3).Trim + ", An"
+                    sortTitleCommand.Parameters.AddWithValue("?c15", sortTitle)
+                    sortTitleCommand.Parameters.AddWithValue("?idShow", row.idShow)
+                    sortTitleCommand.ExecuteNonQuery()
+                    sortTitleCommand.Parameters.Clear()
                 End If
             End If
         Next
@@ -379,18 +379,18 @@ Partial Public Class MenuStrip
 #End Region
 
 #Region "Copy Title to Sort Title"
-        Dim resultCopyTitle = (From myRows2 As DataRow In MysqlDtTVShow.Rows Where IsDBNull(myRows2("c15")) Select idShow = myRows2!idShow, movieTitle = myRows2!c00)
+        Dim showsLeftWithoutSortTitle = (From showRow As DataRow In MysqlDtTVShow.Rows Where IsDBNull(showRow("c15")) Select idShow = showRow!idShow, movieTitle = showRow!c00)
 
         trans = MysqlConn.BeginTransaction()
-        command1.Transaction = trans
-        command1.CommandText = "UPDATE tvshow SET c15 = ?c15 WHERE idShow = ?idShow"
-        command1.Connection = MysqlConn
+        sortTitleCommand.Transaction = trans
+        sortTitleCommand.CommandText = "UPDATE tvshow SET c15 = ?c15 WHERE idShow = ?idShow"
+        sortTitleCommand.Connection = MysqlConn
 
-        For Each row In resultCopyTitle
-            command1.Parameters.AddWithValue("?c15", row.movieTitle)
-            command1.Parameters.AddWithValue("?idShow", row.idShow)
-            command1.ExecuteNonQuery()
-            command1.Parameters.Clear()
+        For Each row In showsLeftWithoutSortTitle
+            sortTitleCommand.Parameters.AddWithValue("?c15", row.movieTitle)
+            sortTitleCommand.Parameters.AddWithValue("?idShow", row.idShow)
+            sortTitleCommand.ExecuteNonQuery()
+            sortTitleCommand.Parameters.Clear()
         Next
         trans.Commit()
         trans.Dispose()
@@ -414,20 +414,20 @@ Partial Public Class MenuStrip
 
         ' The Group Join followed by From over the group works as an inner join, so a movie whose
         ' idSet matches no set produces no row.
-        Dim resultEmptySet = From myRows2 As DataRow In MysqlDtMovies.Rows _
-                             Group Join myRows3 As DataRow In MysqlDtSets.Rows On myRows2("idSet") Equals myRows3("idSet") Into SetRows = Group _
+        Dim moviesInSets = From movieRow As DataRow In MysqlDtMovies.Rows _
+                             Group Join joinedSetRow As DataRow In MysqlDtSets.Rows On movieRow("idSet") Equals joinedSetRow("idSet") Into SetRows = Group _
                              From setRow In SetRows _
-                             Select movieTitle = myRows2!c00, idMovie = myRows2!idMovie, Mos = setRow!strSet
+                             Select movieTitle = movieRow!c00, idMovie = movieRow!idMovie, strSet = setRow!strSet
 
         trans = MysqlConn.BeginTransaction()
         command.Transaction = trans
         command.CommandText = "UPDATE movie SET idSet = Null WHERE idMovie = ?idMovie"
         command.Connection = MysqlConn
-        For Each row In resultEmptySet
-            Dim str As String = row.Mos
+        For Each row In moviesInSets
+            Dim setName As String = row.strSet
             ' Contains after ToUpper matches "empty" anywhere in the set name, not only the whole
             ' name.
-            If str.ToUpper.Contains("EMPTY") Then
+            If setName.ToUpper.Contains("EMPTY") Then
                 command.Parameters.AddWithValue("?idMovie", row.idMovie)
                 command.ExecuteNonQuery()
                 command.Parameters.Clear()
@@ -448,25 +448,25 @@ Partial Public Class MenuStrip
     Private Sub fixOrphanedSets_SQLite()
         If SQLconnect.State <> ConnectionState.Closed Then SQLconnect.Close()
         SQLconnect.Open()
-        Dim command2 As New SQLite.SQLiteCommand
+        Dim updateCommand As New SQLite.SQLiteCommand
 
-        Dim resultEmptySet = From myRows2 As DataRow In MysqlDtMovies.Rows _
-                             Group Join myRows3 As DataRow In MysqlDtSets.Rows On myRows2("idSet") Equals myRows3("idSet") Into SetRows = Group _
+        Dim moviesInSets = From movieRow As DataRow In MysqlDtMovies.Rows _
+                             Group Join joinedSetRow As DataRow In MysqlDtSets.Rows On movieRow("idSet") Equals joinedSetRow("idSet") Into SetRows = Group _
                              From setRow In SetRows _
-                             Select idMovie = myRows2!idMovie, movieTitle = myRows2!c00, Mos = setRow!strSet
+                             Select idMovie = movieRow!idMovie, movieTitle = movieRow!c00, strSet = setRow!strSet
 
         Dim trans As SQLite.SQLiteTransaction
 
         trans = SQLconnect.BeginTransaction()
-        command2.Transaction = trans
-        command2.CommandText = "UPDATE movie SET idSet = Null WHERE idMovie = @idMovie"
-        command2.Connection = SQLconnect
-        For Each row In resultEmptySet
-            Dim str As String = row.Mos
-            If str.ToUpper.Contains("EMPTY") Then
-                command2.Parameters.AddWithValue("@idMovie", row.idMovie)
-                command2.ExecuteNonQuery()
-                command2.Parameters.Clear()
+        updateCommand.Transaction = trans
+        updateCommand.CommandText = "UPDATE movie SET idSet = Null WHERE idMovie = @idMovie"
+        updateCommand.Connection = SQLconnect
+        For Each row In moviesInSets
+            Dim setName As String = row.strSet
+            If setName.ToUpper.Contains("EMPTY") Then
+                updateCommand.Parameters.AddWithValue("@idMovie", row.idMovie)
+                updateCommand.ExecuteNonQuery()
+                updateCommand.Parameters.Clear()
             End If
         Next
         trans.Commit()
