@@ -16,27 +16,27 @@ Partial Public Class MenuStrip
     ''' </summary>
     Private Sub sortMoviesByLetter()
 
-        Dim al As New ArrayList
-        Dim blnCharAsc As Boolean = True
+        Dim listItems As New ArrayList
+        Dim sortAscending As Boolean = True
 
         ' Every column named here must exist in MysqlDtMovies, because the DataRow indexer throws
         ' for an unknown column name.
-        Dim movies = From s In MysqlDtMovies.Rows.Cast(Of System.Data.DataRow)() _
-            Where s("c00").ToString.StartsWith(cboLetter.Text, True, Nothing)
+        Dim movies = From movieRow In MysqlDtMovies.Rows.Cast(Of System.Data.DataRow)() _
+            Where movieRow("c00").ToString.StartsWith(cboLetter.Text, True, Nothing)
         Select _
-            movieTitle = s("c00").ToString, _
-            movieTitleSort = s("c10").ToString, _
-            year = s("c07"), _
-            idMovie = s("idMovie"), _
-            idSet = s("idSet"), _
-            sortTitle = s("c10"), _
-            genres = s("c14")
+            movieTitle = movieRow("c00").ToString, _
+            movieTitleSort = movieRow("c10").ToString, _
+            year = movieRow("c07"), _
+            idMovie = movieRow("idMovie"), _
+            idSet = movieRow("idSet"), _
+            sortTitle = movieRow("c10"), _
+            genres = movieRow("c14")
 
         Dim SortedListComparer As SortListArray
 
         For Each Row In movies
 
-            Dim Answer As String = Row.movieTitle
+            Dim title As String = Row.movieTitle
             Dim TitleSort As String = Row.movieTitleSort
             Dim Year As String = CStr(Row.year)
 
@@ -57,7 +57,7 @@ Partial Public Class MenuStrip
                         lvi.ForeColor = Color.Black
                         lvi.Text = Row.movieTitle & " (" & Year & ")"
                     End If
-                    al.Add(lvi)
+                    listItems.Add(lvi)
                 Else
                     If Row.idSet.ToString.Length > 0 Then
                         lvi.Tag = Row.idMovie
@@ -68,7 +68,7 @@ Partial Public Class MenuStrip
                         lvi.ForeColor = Color.Black
                         lvi.Text = Row.movieTitleSort & " (" & Year & ")"
                     End If
-                    al.Add(lvi)
+                    listItems.Add(lvi)
                 End If
             End If
             If My.Settings.TreeType = "GENRES" Then
@@ -83,7 +83,7 @@ Partial Public Class MenuStrip
                         lvi.ForeColor = Color.Black
                         lvi.Text = Row.movieTitle & " (" & Year & ")"
                     End If
-                    al.Add(lvi)
+                    listItems.Add(lvi)
                 Else
                     If Row.genres.ToString.Length = 0 Then
                         lvi.Tag = Row.idMovie
@@ -94,7 +94,7 @@ Partial Public Class MenuStrip
                         lvi.ForeColor = Color.Black
                         lvi.Text = Row.movieTitleSort & " (" & Year & ")"
                     End If
-                    al.Add(lvi)
+                    listItems.Add(lvi)
                 End If
             End If
 
@@ -102,11 +102,11 @@ Partial Public Class MenuStrip
 
         ' The list is sorted in an ArrayList and then swapped into ListView1 in one AddRange,
         ' replacing whatever was shown before.
-        SortedListComparer = New SortListArray(blnCharAsc)
-        al.Sort(SortedListComparer)
+        SortedListComparer = New SortListArray(sortAscending)
+        listItems.Sort(SortedListComparer)
         ListView1.Items.Clear()
         ' The typed ToArray gives the ListViewItem array that AddRange takes.
-        ListView1.Items.AddRange(al.ToArray(GetType(ListViewItem)))
+        ListView1.Items.AddRange(listItems.ToArray(GetType(ListViewItem)))
     End Sub
     ''' <summary>
     ''' TV version of the letter filter. Only the GENRES tree type adds items, and there is no year
@@ -114,23 +114,23 @@ Partial Public Class MenuStrip
     ''' </summary>
     Private Sub sortMoviesByLetterTV()
 
-        Dim al As New ArrayList
-        Dim blnCharAsc As Boolean = True
+        Dim listItems As New ArrayList
+        Dim sortAscending As Boolean = True
 
         Dim SortedListComparer As SortListArray
 
-        Dim movies = From s In MysqlDtTVShow.Rows.Cast(Of System.Data.DataRow)() _
-        Where s("c00").ToString.StartsWith(cboLetter.Text, True, Nothing)
+        Dim shows = From showRow In MysqlDtTVShow.Rows.Cast(Of System.Data.DataRow)() _
+        Where showRow("c00").ToString.StartsWith(cboLetter.Text, True, Nothing)
         Select _
-            movieTitle = s("c00"), _
-            movieTitleSort = s("c15").ToString, _
-            idShow = s("idShow"), _
-            sortTitle = s("c15"), _
-            genres = s("c08")
+            movieTitle = showRow("c00"), _
+            movieTitleSort = showRow("c15").ToString, _
+            idShow = showRow("idShow"), _
+            sortTitle = showRow("c15"), _
+            genres = showRow("c08")
 
-        For Each Row In movies
+        For Each Row In shows
 
-            Dim Answer As String = Row.movieTitle
+            Dim title As String = Row.movieTitle
             Dim TitleSort As String = Row.movieTitleSort
 
             Dim lvi As New ListViewItem
@@ -145,7 +145,7 @@ Partial Public Class MenuStrip
                         lvi.ForeColor = Color.Black
                         lvi.Text = Row.movieTitle
                     End If
-                    al.Add(lvi)
+                    listItems.Add(lvi)
                 Else
                     If Row.genres.ToString.Length = 0 Then
                         lvi.Tag = Row.idShow
@@ -156,15 +156,15 @@ Partial Public Class MenuStrip
                         lvi.ForeColor = Color.Black
                         lvi.Text = Row.movieTitleSort
                     End If
-                    al.Add(lvi)
+                    listItems.Add(lvi)
                 End If
             End If
         Next
 
-        SortedListComparer = New SortListArray(blnCharAsc)
-        al.Sort(SortedListComparer)
+        SortedListComparer = New SortListArray(sortAscending)
+        listItems.Sort(SortedListComparer)
         ListView1.Items.Clear()
-        ListView1.Items.AddRange(al.ToArray(GetType(ListViewItem)))
+        ListView1.Items.AddRange(listItems.ToArray(GetType(ListViewItem)))
 
     End Sub
     ''' <summary>
@@ -189,26 +189,26 @@ Partial Public Class MenuStrip
     ''' nothing to return and throws.
     ''' </summary>
     Private Sub latestMovies()
-        Dim al As New ArrayList
-        Dim blnCharAsc As Boolean = True
+        Dim listItems As New ArrayList
+        Dim sortAscending As Boolean = True
 
         Dim SortedListComparer As SortListArray
 
         Dim lastID As Integer = (Aggregate q In MysqlDtMovies Into Max(CInt(q("idMovie")))) - 10
 
-        Dim movies = From s In MysqlDtMovies.Rows.Cast(Of System.Data.DataRow)() _
-         Where s("idMovie") > lastID
+        Dim movies = From movieRow In MysqlDtMovies.Rows.Cast(Of System.Data.DataRow)() _
+         Where movieRow("idMovie") > lastID
         Select _
-            movieTitleSort = s("c10").ToString, _
-            movieTitle = s("c00").ToString, _
-            year = s("c07"), _
-            idMovie = s("idMovie"), _
-            idSet = s("idSet"), _
-            genres = s("c14").ToString
+            movieTitleSort = movieRow("c10").ToString, _
+            movieTitle = movieRow("c00").ToString, _
+            year = movieRow("c07"), _
+            idMovie = movieRow("idMovie"), _
+            idSet = movieRow("idSet"), _
+            genres = movieRow("c14").ToString
 
         For Each Row In movies
 
-            Dim Answer As String = Row.movieTitle
+            Dim title As String = Row.movieTitle
             ' Like the letter views, this uses SortTitle and falls back to Title when SortTitle is
             ' empty.
             Dim TitleSort As String = Row.movieTitleSort
@@ -238,7 +238,7 @@ Partial Public Class MenuStrip
                     End If
                 End If
 
-                al.Add(lvi)
+                listItems.Add(lvi)
             Else
 
                 lvi.Text = Row.movieTitleSort & " (" & Year & ")"
@@ -260,16 +260,16 @@ Partial Public Class MenuStrip
                     End If
                 End If
 
-                al.Add(lvi)
+                listItems.Add(lvi)
             End If
 
         Next
 
-        SortedListComparer = New SortListArray(blnCharAsc)
-        al.Sort(SortedListComparer)
+        SortedListComparer = New SortListArray(sortAscending)
+        listItems.Sort(SortedListComparer)
 
         ListView1.Items.Clear()
-        ListView1.Items.AddRange(al.ToArray(GetType(ListViewItem)))
+        ListView1.Items.AddRange(listItems.ToArray(GetType(ListViewItem)))
 
     End Sub
 
@@ -279,25 +279,25 @@ Partial Public Class MenuStrip
     ''' </summary>
     Private Sub latestTVShows()
 
-        Dim al As New ArrayList
-        Dim blnCharAsc As Boolean = True
+        Dim listItems As New ArrayList
+        Dim sortAscending As Boolean = True
 
         Dim SortedListComparer As SortListArray
 
         Dim lastID As Integer = (Aggregate q In MysqlDtTVShow Into Max(CInt(q("idShow")))) - 10
 
-        Dim movies = From s In MysqlDtTVShow.Rows.Cast(Of System.Data.DataRow)() _
-        Where s("idShow") > lastID
+        Dim shows = From showRow In MysqlDtTVShow.Rows.Cast(Of System.Data.DataRow)() _
+        Where showRow("idShow") > lastID
         Select _
-            movieTitle = s("c00"), _
-            movieTitleSort = s("c15").ToString, _
-            idShow = s("idShow"), _
-            sortTitle = s("c15"), _
-            genres = s("c08").ToString
+            movieTitle = showRow("c00"), _
+            movieTitleSort = showRow("c15").ToString, _
+            idShow = showRow("idShow"), _
+            sortTitle = showRow("c15"), _
+            genres = showRow("c08").ToString
 
-        For Each Row In movies
+        For Each Row In shows
 
-            Dim Answer As String = Row.movieTitle
+            Dim title As String = Row.movieTitle
             Dim TitleSort As String = Row.movieTitleSort
 
             Dim lvi As New ListViewItem
@@ -312,7 +312,7 @@ Partial Public Class MenuStrip
                     End If
                 End If
 
-                al.Add(lvi)
+                listItems.Add(lvi)
             Else
                 lvi.Text = Row.movieTitleSort
                 lvi.Tag = Row.idShow
@@ -324,15 +324,15 @@ Partial Public Class MenuStrip
                     End If
                 End If
 
-                al.Add(lvi)
+                listItems.Add(lvi)
             End If
 
         Next
 
-        SortedListComparer = New SortListArray(blnCharAsc)
-        al.Sort(SortedListComparer)
+        SortedListComparer = New SortListArray(sortAscending)
+        listItems.Sort(SortedListComparer)
         ListView1.Items.Clear()
-        ListView1.Items.AddRange(al.ToArray(GetType(ListViewItem)))
+        ListView1.Items.AddRange(listItems.ToArray(GetType(ListViewItem)))
     End Sub
 
     ''' <summary>
@@ -340,19 +340,19 @@ Partial Public Class MenuStrip
     ''' </summary>
     Private Sub latestMovies1()
 
-        Dim al As New ArrayList
-        Dim blnCharAsc As Boolean = True
+        Dim listItems As New ArrayList
+        Dim sortAscending As Boolean = True
 
         Dim SortedListComparer As SortListArray
 
         Dim lastID As Integer = (Aggregate q In MysqlDtMovies Into Max(CInt(q("idMovie")))) - 10
 
-        Dim movies = From s In MysqlDtMovies.Rows.Cast(Of System.Data.DataRow)() Where s("idMovie") > lastID
-                    Select movieTitle = s("Title"), movieTitleSort = s("CompareTitle"), year = s("Year"), idMovie = s("idMovie")
+        Dim movies = From movieRow In MysqlDtMovies.Rows.Cast(Of System.Data.DataRow)() Where movieRow("idMovie") > lastID
+                    Select movieTitle = movieRow("Title"), movieTitleSort = movieRow("CompareTitle"), year = movieRow("Year"), idMovie = movieRow("idMovie")
 
         For Each Row In movies
 
-            Dim Answer As String = Row.movieTitle
+            Dim title As String = Row.movieTitle
             Dim TitleSort As String = Row.movieTitleSort
             Dim Year As String = CStr(Row.year)
 
@@ -360,20 +360,20 @@ Partial Public Class MenuStrip
             If TitleSort.Length = 0 Then
                 lvi.Text = Row.movieTitle & " (" & Year & ")"
                 lvi.Tag = Row.idMovie
-                al.Add(lvi)
+                listItems.Add(lvi)
             Else
 
                 lvi.Text = Row.movieTitleSort & " (" & Year & ")"
                 lvi.Tag = Row.idMovie
-                al.Add(lvi)
+                listItems.Add(lvi)
             End If
 
         Next
 
-        SortedListComparer = New SortListArray(blnCharAsc)
-        al.Sort(SortedListComparer)
+        SortedListComparer = New SortListArray(sortAscending)
+        listItems.Sort(SortedListComparer)
         ListView1.Items.Clear()
-        ListView1.Items.AddRange(al.ToArray(GetType(ListViewItem)))
+        ListView1.Items.AddRange(listItems.ToArray(GetType(ListViewItem)))
 
     End Sub
 
@@ -489,8 +489,8 @@ Partial Public Class MenuStrip
 
     Private Sub SettingsToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles SettingsToolStripMenuItem.Click
 
-        Dim frmSettings As New frmSettings
-        frmSettings.Show()
+        Dim settingsForm As New frmSettings
+        settingsForm.Show()
 
     End Sub
 
