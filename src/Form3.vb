@@ -28,56 +28,56 @@ Public Class Form3
         PictureBox1.Image = Nothing
 
         If My.Settings.FilePath.Contains("smb:") Then
-            Dim index As Int32
-            Dim temp1 As String
-            Dim temp2 As String
-            Dim path As String
+            Dim dotIndex As Int32
+            Dim fullFilePath As String
+            Dim thumbName As String
+            Dim thumbPath As String
 
             ' For a DVD folder the thumbnail is named after the folder. FilePath must end with a
             ' separator.
             If My.Settings.FileWithExt.Contains("VIDEO_TS") Then
-                temp1 = My.Settings.FilePath & My.Settings.FileWithExt
-                Dim length As Int32
-                length = My.Settings.FilePath.Length
-                Dim temp As String
-                temp = My.Settings.FilePath
-                Dim sub1 As String
-                sub1 = temp.Substring(0, length - 1)
-                Dim index1 As Int32
-                index1 = sub1.LastIndexOf("/")
-                Dim sub2 As String
+                fullFilePath = My.Settings.FilePath & My.Settings.FileWithExt
+                Dim folderPathLength As Int32
+                folderPathLength = My.Settings.FilePath.Length
+                Dim folderPath As String
+                folderPath = My.Settings.FilePath
+                Dim folderWithoutSlash As String
+                folderWithoutSlash = folderPath.Substring(0, folderPathLength - 1)
+                Dim lastSlash As Int32
+                lastSlash = folderWithoutSlash.LastIndexOf("/")
+                Dim folderName As String
                 ' Takes the characters between the last two separators: "Movies/Film/" gives
                 ' "Film", so the thumbnail is "Film.tbn" inside that folder.
-                sub2 = temp.Substring(index1 + 1, length - index1 - 2)
-                temp2 = sub2 & ".tbn"
-                path = My.Settings.FilePath & temp2
-                Dim path1 As String
-                Dim path2 As String
-                path1 = path.Replace("smb:", "")
-                path2 = path1.Replace("/", "\")
-                If System.IO.File.Exists(path2) Then
-                    AutosizeImage(path2, PictureBox1, PictureBoxSizeMode.CenterImage)
+                folderName = folderPath.Substring(lastSlash + 1, folderPathLength - lastSlash - 2)
+                thumbName = folderName & ".tbn"
+                thumbPath = My.Settings.FilePath & thumbName
+                Dim thumbWithoutSmb As String
+                Dim localThumbPath As String
+                thumbWithoutSmb = thumbPath.Replace("smb:", "")
+                localThumbPath = thumbWithoutSmb.Replace("/", "\")
+                If System.IO.File.Exists(localThumbPath) Then
+                    AutosizeImage(localThumbPath, PictureBox1, PictureBoxSizeMode.CenterImage)
                 End If
             Else
                 ' FileWithExt must contain a dot, or Substring(0, -1) throws. For example,
                 ' "Film.avi" gives "Film.tbn".
-                index = My.Settings.FileWithExt.LastIndexOf(".")
-                Dim temp As String
-                temp = My.Settings.FileWithExt.Substring(0, index)
-                temp2 = temp & ".tbn"
-                Dim index1 As Int32
+                dotIndex = My.Settings.FileWithExt.LastIndexOf(".")
+                Dim fileBaseName As String
+                fileBaseName = My.Settings.FileWithExt.Substring(0, dotIndex)
+                thumbName = fileBaseName & ".tbn"
+                Dim lastSlash As Int32
                 ' FilePath ends in the file name, so the text after its last "/" is cut to get the
                 ' folder.
-                index1 = My.Settings.FilePath.LastIndexOf("/")
-                Dim sub1 As String
-                sub1 = My.Settings.FilePath.Substring(0, index1)
-                path = sub1 & "/" & temp2
-                Dim path1 As String
-                Dim path2 As String
-                path1 = path.Replace("smb:", "")
-                path2 = path1.Replace("/", "\")
-                If System.IO.File.Exists(path2) Then
-                    AutosizeImage(path2, PictureBox1, PictureBoxSizeMode.CenterImage)
+                lastSlash = My.Settings.FilePath.LastIndexOf("/")
+                Dim folderPath As String
+                folderPath = My.Settings.FilePath.Substring(0, lastSlash)
+                thumbPath = folderPath & "/" & thumbName
+                Dim thumbWithoutSmb As String
+                Dim localThumbPath As String
+                thumbWithoutSmb = thumbPath.Replace("smb:", "")
+                localThumbPath = thumbWithoutSmb.Replace("/", "\")
+                If System.IO.File.Exists(localThumbPath) Then
+                    AutosizeImage(localThumbPath, PictureBox1, PictureBoxSizeMode.CenterImage)
                 End If
             End If
         End If
@@ -85,44 +85,44 @@ Public Class Form3
         ' This is the exact opposite of the smb: test, so only one lookup runs.
         If Not My.Settings.FilePath.Contains("smb:") Then
             If My.Settings.FileWithExt.Contains("VIDEO_TS") Then
-                Dim temp1 As String
-                Dim temp2 As String
-                Dim path As String
+                Dim fullFilePath As String
+                Dim thumbName As String
+                Dim thumbPath As String
 
-                temp1 = My.Settings.FilePath & My.Settings.FileWithExt
-                Dim length As Int32
-                length = My.Settings.FilePath.Length
-                Dim temp As String
-                temp = My.Settings.FilePath
-                Dim sub1 As String
-                sub1 = temp.Substring(0, length - 1)
-                Dim index1 As Int32
-                index1 = sub1.LastIndexOf("\")
-                Dim sub2 As String
+                fullFilePath = My.Settings.FilePath & My.Settings.FileWithExt
+                Dim folderPathLength As Int32
+                folderPathLength = My.Settings.FilePath.Length
+                Dim folderPath As String
+                folderPath = My.Settings.FilePath
+                Dim folderWithoutSlash As String
+                folderWithoutSlash = folderPath.Substring(0, folderPathLength - 1)
+                Dim lastSlash As Int32
+                lastSlash = folderWithoutSlash.LastIndexOf("\")
+                Dim folderName As String
                 ' For example, "D:\Movies\Film\" gives "Film", so the path is
                 ' "D:\Movies\Film\Film.tbn".
-                sub2 = temp.Substring(index1 + 1, length - index1 - 2)
-                temp2 = sub2 & ".tbn"
-                path = My.Settings.FilePath & temp2
-                If System.IO.File.Exists(path) Then
-                    AutosizeImage(path, PictureBox1, PictureBoxSizeMode.CenterImage)
+                folderName = folderPath.Substring(lastSlash + 1, folderPathLength - lastSlash - 2)
+                thumbName = folderName & ".tbn"
+                thumbPath = My.Settings.FilePath & thumbName
+                If System.IO.File.Exists(thumbPath) Then
+                    AutosizeImage(thumbPath, PictureBox1, PictureBoxSizeMode.CenterImage)
                 End If
             Else
-                Dim temp1 As String
-                Dim temp2 As String
-                Dim path As String
+                Dim fileBaseName As String
+                Dim thumbName As String
+                Dim thumbPath As String
 
-                Dim index As Int32
-                index = My.Settings.FileWithExt.LastIndexOf(".")
-                temp1 = My.Settings.FileWithExt.Substring(0, index)
-                temp2 = temp1 & ".tbn"
-                Dim index1 As Int32
-                index1 = My.Settings.FilePath.LastIndexOfAny({"\"c, "/"c})
-                Dim sub1 As String
-                sub1 = My.Settings.FilePath.Substring(0, index1)
-                path = IO.Path.Combine(sub1, temp2)
-                If System.IO.File.Exists(path) Then
-                    AutosizeImage(path, PictureBox1, PictureBoxSizeMode.CenterImage)
+                Dim dotIndex As Int32
+                dotIndex = My.Settings.FileWithExt.LastIndexOf(".")
+                fileBaseName = My.Settings.FileWithExt.Substring(0, dotIndex)
+                thumbName = fileBaseName & ".tbn"
+                Dim lastSlash As Int32
+                lastSlash = My.Settings.FilePath.LastIndexOfAny({"\"c, "/"c})
+                Dim folderPath As String
+                folderPath = My.Settings.FilePath.Substring(0, lastSlash)
+                thumbPath = IO.Path.Combine(folderPath, thumbName)
+                If System.IO.File.Exists(thumbPath) Then
+                    AutosizeImage(thumbPath, PictureBox1, PictureBoxSizeMode.CenterImage)
                 End If
             End If
         End If
@@ -139,9 +139,9 @@ Public Class Form3
             If System.IO.File.Exists(ImagePath) Then
                 ' Bitmap.FromFile keeps the file locked until disposed, so both branches draw into
                 ' a copy and dispose the original.
-                Dim imgi As Bitmap = Bitmap.FromFile(ImagePath) 'load the image
-                Dim ratioX As Double = (imgi.Width / picBox.Width)
-                Dim ratioY As Double = (imgi.Height / picBox.Height)
+                Dim sourceImage As Bitmap = Bitmap.FromFile(ImagePath) 'load the image
+                Dim ratioX As Double = (sourceImage.Width / picBox.Width)
+                Dim ratioY As Double = (sourceImage.Height / picBox.Height)
                 ' Shrinks only, by the larger ratio. A 418x590 image in the 209x295 box gives
                 ' ratios 2 and 2, so it becomes 209x295.
                 If ratioX > 1 Or ratioY > 1 Then
@@ -151,27 +151,27 @@ Public Class Form3
                     Else
                         ratio = ratioY
                     End If
-                    Dim newHeight As Int32 = imgi.Height / ratio
-                    Dim newWidth As Int32 = imgi.Width / ratio
-                    Dim cpy As New Bitmap(newWidth, newHeight) 'create a duplicate
+                    Dim newHeight As Int32 = sourceImage.Height / ratio
+                    Dim newWidth As Int32 = sourceImage.Width / ratio
+                    Dim imageCopy As New Bitmap(newWidth, newHeight) 'create a duplicate
                     Dim gr As Graphics
-                    cpy.SetResolution(imgi.HorizontalResolution, imgi.VerticalResolution) 'set dpi
-                    gr = Graphics.FromImage(cpy) 'load it to the new graphic
+                    imageCopy.SetResolution(sourceImage.HorizontalResolution, sourceImage.VerticalResolution) 'set dpi
+                    gr = Graphics.FromImage(imageCopy) 'load it to the new graphic
                     gr.InterpolationMode = InterpolationMode.HighQualityBicubic 'set parameters
-                    gr.DrawImage(imgi, New Rectangle(0, 0, newWidth, newHeight), 0, 0, imgi.Width, imgi.Height, GraphicsUnit.Pixel) 'draw
+                    gr.DrawImage(sourceImage, New Rectangle(0, 0, newWidth, newHeight), 0, 0, sourceImage.Width, sourceImage.Height, GraphicsUnit.Pixel) 'draw
                     gr.Dispose()
-                    imgi.Dispose()
-                    picBox.Image = cpy
+                    sourceImage.Dispose()
+                    picBox.Image = imageCopy
                 Else
-                    Dim cpy As New Bitmap(imgi.Width, imgi.Height)
+                    Dim imageCopy As New Bitmap(sourceImage.Width, sourceImage.Height)
                     Dim gr As Graphics
-                    cpy.SetResolution(imgi.HorizontalResolution, imgi.VerticalResolution)
-                    gr = Graphics.FromImage(cpy)
+                    imageCopy.SetResolution(sourceImage.HorizontalResolution, sourceImage.VerticalResolution)
+                    gr = Graphics.FromImage(imageCopy)
                     gr.InterpolationMode = InterpolationMode.HighQualityBicubic
-                    gr.DrawImage(imgi, New Rectangle(0, 0, imgi.Width, imgi.Height), 0, 0, imgi.Width, imgi.Height, GraphicsUnit.Pixel)
+                    gr.DrawImage(sourceImage, New Rectangle(0, 0, sourceImage.Width, sourceImage.Height), 0, 0, sourceImage.Width, sourceImage.Height, GraphicsUnit.Pixel)
                     gr.Dispose()
-                    imgi.Dispose()
-                    picBox.Image = cpy
+                    sourceImage.Dispose()
+                    picBox.Image = imageCopy
                 End If
             Else
                 picBox.Image = Nothing
