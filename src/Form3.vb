@@ -29,14 +29,12 @@ Public Class Form3
 
         If My.Settings.FilePath.Contains("smb:") Then
             Dim dotIndex As Int32
-            Dim fullFilePath As String
             Dim thumbName As String
             Dim thumbPath As String
 
             ' For a DVD folder the thumbnail is named after the folder. FilePath must end with a
             ' separator.
             If My.Settings.FileWithExt.Contains("VIDEO_TS") Then
-                fullFilePath = My.Settings.FilePath & My.Settings.FileWithExt
                 Dim folderPathLength As Int32
                 folderPathLength = My.Settings.FilePath.Length
                 Dim folderPath As String
@@ -85,11 +83,9 @@ Public Class Form3
         ' This is the exact opposite of the smb: test, so only one lookup runs.
         If Not My.Settings.FilePath.Contains("smb:") Then
             If My.Settings.FileWithExt.Contains("VIDEO_TS") Then
-                Dim fullFilePath As String
                 Dim thumbName As String
                 Dim thumbPath As String
 
-                fullFilePath = My.Settings.FilePath & My.Settings.FileWithExt
                 Dim folderPathLength As Int32
                 folderPathLength = My.Settings.FilePath.Length
                 Dim folderPath As String

@@ -51,7 +51,6 @@ Partial Public Class MenuStrip
                 Dim mypasswordname As String = myArrayProfiles(f).SubItems(5).Text
 
 
-                Dim lvitem3 As ListViewItem = New ListViewItem
         
                 If Not myprofilename.ToUpper = UCase(chosen) Then
                     keptProfiles.Add(New ListViewItem(New String() {myprofilename, myhostname, myportname, mydatabasename, myusername, mypasswordname}))

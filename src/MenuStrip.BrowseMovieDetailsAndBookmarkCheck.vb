@@ -91,7 +91,6 @@ Partial Public Class MenuStrip
             ' Example: "/dvd/Movie/VIDEO_TS/VIDEO_TS.IFO" gives lastSlash 4 and dvdFolderTail
             ' "Movie/VIDEO_TS/", the end of the DVD's folder path without the file name.
             If bookmarkFile.LastIndexOf("VIDEO_TS.IFO") <> -1 Then
-                Dim bookmarkPathLength As Integer = bookmarkPath.Length
                 Dim videoTsIndex As Integer = bookmarkPath.IndexOf("/VIDEO_TS")
                 Dim dvdFolderPath As String = bookmarkPath.Substring(0, videoTsIndex)
                 Dim lastSlash As Integer = dvdFolderPath.LastIndexOf("/")
@@ -306,14 +305,10 @@ Partial Public Class MenuStrip
                       Where movie.idMovie = movieId
                       Select movie.runtime).SingleOrDefault
 
-            Dim secondsPerHour As Integer = 60 ^ 2
             Dim secondsPerMinute As Integer = 60
             ' Runtime is in seconds and is rounded, not truncated. 5400 shows "90 minutes", and
             ' 5490 (91.5) rounds to even and shows "92 minutes".
             Dim runtimeMinutes As Integer = CInt(Val(runtimeSeconds) / secondsPerMinute)
-            Dim runtimeHours As Integer = runtimeMinutes / 60
-            Dim runtimeHoursInMinutes As Integer = runtimeHours * 60
-            Dim minutesPastHours As Integer = runtimeMinutes - runtimeHoursInMinutes
 
 
             If runtimeSeconds = Nothing Then
@@ -381,7 +376,6 @@ Partial Public Class MenuStrip
                                             Select tx.cachedurl).Single
 
                     If cachedFile.Length > 0 Then
-                        Dim ApplicationDataFolder As String = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData)
                         ' The cached url uses "/" and is turned into a path under the Thumbnails
                         ' folder of the media center's userdata.
                         Dim thumbnailFile As String = Path.Combine(xbmcUserdataFolder(), "Thumbnails", cachedFile.ToString().Replace("/", Path.DirectorySeparatorChar))

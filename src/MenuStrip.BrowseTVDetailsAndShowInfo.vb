@@ -239,7 +239,6 @@ Partial Public Class MenuStrip
     'Gets the movie infomation
     Private Sub getMovieDetails()
         Dim selectedMovieCollections As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
-        Dim Actor As System.Collections.ArrayList = New System.Collections.ArrayList
         Dim myDataRow As DataRow
 
         myDataRow = MysqlDtSets.NewRow()
