@@ -60,10 +60,10 @@ Partial Public Class MenuStrip
             Next
 
 
-        ' myArrayProfiles and myArry must be refilled together. myArry holds just the profile
+        ' myArrayProfiles and profileNames must be refilled together. profileNames holds just the profile
         ' names, in the same order as the profiles.
         myArrayProfiles.Clear()
-        myArry.Clear()
+        profileNames.Clear()
         myArrayProfiles.AddRange(myarry2.ToArray(GetType(ListViewItem)))
 
 
@@ -71,7 +71,7 @@ Partial Public Class MenuStrip
 
             Dim mytext001 As String
             mytext001 = myArrayProfiles(t).SubItems(0).Text
-            myArry.Add(mytext001)
+            profileNames.Add(mytext001)
 
         Next
 

@@ -426,7 +426,7 @@ Partial Public Class MenuStrip
     End Sub
     Private Sub Button19_Click_1(sender As System.Object, e As System.EventArgs) Handles Button19.Click
 
-        getFolder()
+        chooseBackupFile()
 
     End Sub
     Private Sub Button23_Click_1(sender As System.Object, e As System.EventArgs) Handles Button23.Click

@@ -27,8 +27,8 @@ Partial Public Class MenuStrip
         SLitecommand = New SQLiteCommand
         myNodes = New ArrayList
         myArrayProfiles = New ArrayList
-        myArray = New ArrayList
-        myArry = New ArrayList
+        profileRecords = New ArrayList
+        profileNames = New ArrayList
 
         MysqlDtMovies = New DataTable : MysqlDtSets = New DataTable : MysqlDtSetlinkmovie = New DataTable
         MysqlDtGenres = New DataTable : MysqlDtGenreslinkmovie = New DataTable : MysqlDtTVShow = New DataTable

@@ -7,8 +7,8 @@ Partial Public Class MenuStrip
 
 
     Private myArrayProfiles As ArrayList
-    Private myArray As ArrayList
-    Private myArry As ArrayList
+    Private profileRecords As ArrayList
+    Private profileNames As ArrayList
 
     Friend WithEvents OpenFileDialog1 As System.Windows.Forms.OpenFileDialog
 
@@ -29,7 +29,6 @@ Partial Public Class MenuStrip
                 ' DBNull.ToString gives "", and VB treats "" as equal to Nothing, so rows with a
                 ' NULL playCount are skipped: playCount "" is left out, "2" is kept.
                 If playCount <> Nothing Then
-                    Dim lvi As New ListViewItem
                     ' Column 5 stays Nothing until a matching path row is found below.
                     myLinkList.Add(New ListViewItem(New String() {idFile, idPath, strFilename, playCount, lastPlayed, Nothing}))
 
@@ -67,13 +66,13 @@ Partial Public Class MenuStrip
 
         ' Connector/NET binds these parameters by name, so the AddWithValue calls need not follow
         ' their order in the SQL.
-        Dim addParameters_cmd As New MySqlCommand("UPDATE bookmark SET timeInSeconds =?timeInSeconds ,totalTimeInSeconds = ?totalTimeInSeconds,player = ?player,type = ?type WHERE idFile = ?idFile", MysqlConn)
-        addParameters_cmd.Parameters.AddWithValue("?idFile", "879")
-        addParameters_cmd.Parameters.AddWithValue("?timeInSeconds", "10")
-        addParameters_cmd.Parameters.AddWithValue("?totalTimeInSeconds", "10")
-        addParameters_cmd.Parameters.AddWithValue("?player", "AA10")
-        addParameters_cmd.Parameters.AddWithValue("?type", "10")
-        addParameters_cmd.ExecuteNonQuery()
+        Dim updateBookmarkCmd As New MySqlCommand("UPDATE bookmark SET timeInSeconds =?timeInSeconds ,totalTimeInSeconds = ?totalTimeInSeconds,player = ?player,type = ?type WHERE idFile = ?idFile", MysqlConn)
+        updateBookmarkCmd.Parameters.AddWithValue("?idFile", "879")
+        updateBookmarkCmd.Parameters.AddWithValue("?timeInSeconds", "10")
+        updateBookmarkCmd.Parameters.AddWithValue("?totalTimeInSeconds", "10")
+        updateBookmarkCmd.Parameters.AddWithValue("?player", "AA10")
+        updateBookmarkCmd.Parameters.AddWithValue("?type", "10")
+        updateBookmarkCmd.ExecuteNonQuery()
 
         MsgBox("done")
 
@@ -131,18 +130,18 @@ Partial Public Class MenuStrip
         CreateMySqlCommand("DELETE FROM bookmark", MysqlConn)
         ' There is no WHERE clause, so playCount and lastPlayed are overwritten on every row in
         ' files.
-        Dim addsatusfield_cmd As New MySqlCommand("UPDATE files SET playCount =?playCount ,lastPlayed = ?lastPlayed", MysqlConn)
-        addsatusfield_cmd.Parameters.AddWithValue("?playCount", vbNullString)
-        addsatusfield_cmd.Parameters.AddWithValue("?lastPlayed", vbNullString)
-        addsatusfield_cmd.ExecuteNonQuery()
+        Dim resetPlayStatusCmd As New MySqlCommand("UPDATE files SET playCount =?playCount ,lastPlayed = ?lastPlayed", MysqlConn)
+        resetPlayStatusCmd.Parameters.AddWithValue("?playCount", vbNullString)
+        resetPlayStatusCmd.Parameters.AddWithValue("?lastPlayed", vbNullString)
+        resetPlayStatusCmd.ExecuteNonQuery()
 
         MsgBox("done")
 
     End Sub
     Private Sub AboutToolStripMenuItem1_Click(sender As Object, e As EventArgs) Handles AboutToolStripMenuItem1.Click
 
-        Dim F As New frmAbout
-        F.Show()
+        Dim aboutForm As New frmAbout
+        aboutForm.Show()
     End Sub
     ''' <summary>
     ''' Needs MysqlConn and the three DataTables to be set. If no connection was ever made, these
@@ -163,10 +162,10 @@ Partial Public Class MenuStrip
     End Sub
 
     Private Sub Button14_Click(sender As Object, e As EventArgs)
-        getFolder()
+        chooseBackupFile()
 
     End Sub
-    Private Sub getFolder()
+    Private Sub chooseBackupFile()
 
         OpenFileDialog1.Title = "Please Select a File"
 
@@ -211,24 +210,24 @@ Partial Public Class MenuStrip
     ''' name@path#user$password%database^port.
     ''' </summary>
     Private Sub splitProfiles()
-        myArray.Clear()
-        myArry.Clear()
+        profileRecords.Clear()
+        profileNames.Clear()
 
-        Dim Delimited As String = My.Settings.Profiles
+        Dim profilesSetting As String = My.Settings.Profiles
         Dim splitArray() As String
-        splitArray = Delimited.Split("|"c)
+        splitArray = profilesSetting.Split("|"c)
         For Each t As String In splitArray
             ' Skips the empty segments produced by the leading and trailing "|" that addNewProfile
             ' writes.
             If t.Length > 0 Then
-                myArray.Add(t.Trim)
+                profileRecords.Add(t.Trim)
             End If
         Next
         ' Entries are sorted as whole strings, so profiles come out in alphabetical order of their
         ' names.
-        myArray.Sort()
+        profileRecords.Sort()
 
-        For Each item In myArray
+        For Each item In profileRecords
             Dim profileName As String = ""
             Dim mypath As String = ""
             Dim myuser As String = ""
@@ -236,34 +235,33 @@ Partial Public Class MenuStrip
             Dim mydatabase As String = ""
             Dim myport As String = ""
 
-            Dim mystrLine As String = item.ToString
-            Dim mylength As Int32 = item.ToString.Length
+            Dim profileLine As String = item.ToString
+            Dim lineLength As Int32 = item.ToString.Length
             ' Each marker must appear once and in this order. If one is missing, IndexOf returns
             ' -1 and Substring throws. A field that contains a marker character is split in the
             ' wrong place.
-            Dim profile As Int32 = item.ToString.IndexOf("@")
-            Dim path As Int32 = item.ToString.IndexOf("#")
-            Dim user As Int32 = item.ToString.IndexOf("$")
-            Dim password As Int32 = item.ToString.IndexOf("%")
-            Dim database As Int32 = item.ToString.IndexOf("^")
+            Dim nameEnd As Int32 = item.ToString.IndexOf("@")
+            Dim pathEnd As Int32 = item.ToString.IndexOf("#")
+            Dim userEnd As Int32 = item.ToString.IndexOf("$")
+            Dim passwordEnd As Int32 = item.ToString.IndexOf("%")
+            Dim databaseEnd As Int32 = item.ToString.IndexOf("^")
 
             ' Worked example for "a@h#u$p%d^3306": the markers are at 1, 3, 5, 7 and 9. That gives
             ' name "a", path "h", user "u", password "p", database "d" and port "3306" (from index
             ' 10 to the end).
-            profileName = mystrLine.Substring(0, profile)
-            mypath = mystrLine.Substring(profile + 1, path - profile - 1)
-            myuser = mystrLine.Substring(path + 1, user - path - 1)
-            mypassword = mystrLine.Substring(user + 1, password - user - 1)
-            mydatabase = mystrLine.Substring(password + 1, database - password - 1)
-            myport = mystrLine.Substring(database + 1, mylength - database - 1)
-            Dim li As New ListViewItem
+            profileName = profileLine.Substring(0, nameEnd)
+            mypath = profileLine.Substring(nameEnd + 1, pathEnd - nameEnd - 1)
+            myuser = profileLine.Substring(pathEnd + 1, userEnd - pathEnd - 1)
+            mypassword = profileLine.Substring(userEnd + 1, passwordEnd - userEnd - 1)
+            mydatabase = profileLine.Substring(passwordEnd + 1, databaseEnd - passwordEnd - 1)
+            myport = profileLine.Substring(databaseEnd + 1, lineLength - databaseEnd - 1)
             myArrayProfiles.Add(New ListViewItem(New String() {profileName, mypath, myuser, mypassword, mydatabase, myport}))
 
         Next
-        ' myArry receives the profile names in the same order as myArrayProfiles.
+        ' profileNames receives the profile names in the same order as myArrayProfiles.
         For pv As Integer = 0 To myArrayProfiles.Count - 1
             Dim pname As String = myArrayProfiles(pv).SubItems(0).Text
-            myArry.Add(pname)
+            profileNames.Add(pname)
         Next
 
     End Sub
@@ -282,7 +280,7 @@ Partial Public Class MenuStrip
 
     End Sub
     Private Sub addNewProfile()
-        myArry.Clear()
+        profileNames.Clear()
 
         Dim profileName As String = My.Settings.ProfileName
         Dim mypath As String = My.Settings.Localhost
@@ -290,20 +288,19 @@ Partial Public Class MenuStrip
         Dim mypassword As String = My.Settings.Password
         Dim mydatabase As String = My.Settings.Database
         Dim myport As String = My.Settings.Port
-        Dim myArryTemp As New ArrayList
-        Dim strTemp As String
-        Dim myarrTemp() As String
+        Dim profileLines As New ArrayList
+        Dim joinedLines As String
+        Dim terminatedLines() As String
         Dim arrayCounter As Integer
 
-        Dim arrLen As Integer
-        Dim li As New ListViewItem
+        Dim lineCount As Integer
         ' The current settings, in the order frmSettings stores and reads them: name, host,
         ' database, port, user, password.
         myArrayProfiles.Add(New ListViewItem(New String() {profileName, mypath, mydatabase, myport, myuser, mypassword}))
 
         For pv As Integer = 0 To myArrayProfiles.Count - 1
             Dim pname As String = myArrayProfiles(pv).SubItems(0).Text
-            myArry.Add(pname)
+            profileNames.Add(pname)
 
 
         Next
@@ -317,24 +314,24 @@ Partial Public Class MenuStrip
             myport = myArrayProfiles(cnt).SubItems(5).Text
 
             ' Must produce the same marker order that splitProfiles parses.
-            myArryTemp.Add(profileName & "@" & mypath & "#" & myuser & "$" & mypassword & "%" & mydatabase & "^" & myport)
+            profileLines.Add(profileName & "@" & mypath & "#" & myuser & "$" & mypassword & "%" & mydatabase & "^" & myport)
 
         Next
-        arrLen = 0
+        lineCount = 0
         arrayCounter = 0
-        arrLen = myArryTemp.Count
-        ' ReDim makes arrLen + 1 slots, so the last one stays Nothing. String.Join treats it as an
+        lineCount = profileLines.Count
+        ' ReDim makes lineCount + 1 slots, so the last one stays Nothing. String.Join treats it as an
         ' empty string.
-        ReDim myarrTemp(arrLen)
-        While arrayCounter <= arrLen - 1
+        ReDim terminatedLines(lineCount)
+        While arrayCounter <= lineCount - 1
 
-            myarrTemp(arrayCounter) = myArryTemp(arrayCounter) & "|"
+            terminatedLines(arrayCounter) = profileLines(arrayCounter) & "|"
             arrayCounter += 1
         End While
-        strTemp = String.Join("", myarrTemp)
+        joinedLines = String.Join("", terminatedLines)
         ' For two profiles the result is "|a@...^pw1|b@...^pw2|". The empty segments at either
         ' end are dropped by splitProfiles.
-        My.Settings.Profiles = "|" & strTemp
+        My.Settings.Profiles = "|" & joinedLines
     End Sub
 
 

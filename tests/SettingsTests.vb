@@ -78,7 +78,7 @@ Public Class SettingsTests
         s.btnClose.PerformClick()
         Dim f2 = Show(New MainWindow)
         Assert.Empty(Messages)
-        Assert.Equal(New Object() {"a", "b"}, CType(PrivateField(f2, "myArry"), ArrayList).ToArray())
+        Assert.Equal(New Object() {"a", "b"}, CType(PrivateField(f2, "profileNames"), ArrayList).ToArray())
         Close(f2)
         s = OpenSettings(f)
         Assert.Equal(New Object() {"a", "b"}, s.ComboBox3.Items.Cast(Of Object).ToArray())
