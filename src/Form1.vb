@@ -15,16 +15,16 @@ Public Class Form1
     Dim m_rowPosition As Integer = 0
 
     Dim MysqlConn As New MySqlConnection
-    Dim MySqlDataAdapter As MySqlDataAdapter
-    Dim MysqlCommandBuilder As MySqlCommandBuilder
-    Dim MysqlDtMovies As New DataTable
+    Dim MysqlAdapter As MySqlDataAdapter
+    Dim MysqlBuilder As MySqlCommandBuilder
+    Dim MysqlDtSetlinkmovie As New DataTable
     Dim MysqlRowPosition As Integer = 0
 
     ''' <summary>
     ''' Opens MySQL and loads every set–movie link. Only MySqlException is caught, so other
     ''' exceptions, such as opening an already open connection, reach the caller.
     ''' </summary>
-    Private Sub sql()
+    Private Sub connectMySQL()
         Dim server As String = "dbhost.example"
 
         Dim database As String = "xbmc_video60"
@@ -38,13 +38,13 @@ Public Class Form1
 
             MysqlConn.Open()
 
-            MySqlDataAdapter = New MySqlDataAdapter("SELECT * FROM setlinkmovie", MysqlConn)
+            MysqlAdapter = New MySqlDataAdapter("SELECT * FROM setlinkmovie", MysqlConn)
 
             ' The builder supplies insert, update and delete commands from the SELECT. It can only
             ' build update and delete if the table has a primary or unique key.
-            MysqlCommandBuilder = New MySqlCommandBuilder(MySqlDataAdapter)
+            MysqlBuilder = New MySqlCommandBuilder(MysqlAdapter)
 
-            MySqlDataAdapter.Fill(MysqlDtMovies)
+            MysqlAdapter.Fill(MysqlDtSetlinkmovie)
             MsgBox("Connection to Database has been opened.")
 
         Catch ex As MySqlException
@@ -53,7 +53,6 @@ Public Class Form1
     End Sub
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
 
-        Dim conn As New OleDbConnection
         ' Opening an already open connection throws, so a second click before Close fails here.
         m_cnADONetConnection.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=C:\temp\contacts.mdb"
         m_cnADONetConnection.Open()
@@ -72,12 +71,12 @@ Public Class Form1
     Private Sub ShowCurrentRecordMySQL()
 
         ' Callers must keep MysqlRowPosition within 0 to Count - 1 whenever rows exist.
-        If MysqlDtMovies.Rows.Count = 0 Then
+        If MysqlDtSetlinkmovie.Rows.Count = 0 Then
             txtContactName.Text = ""
             txtState.Text = ""
         Else
-            txtContactName.Text = MysqlDtMovies.Rows(MysqlRowPosition)("idSet").ToString
-            txtState.Text = MysqlDtMovies.Rows(MysqlRowPosition)("idMovie").ToString
+            txtContactName.Text = MysqlDtSetlinkmovie.Rows(MysqlRowPosition)("idSet").ToString
+            txtState.Text = MysqlDtSetlinkmovie.Rows(MysqlRowPosition)("idMovie").ToString
         End If
 
     End Sub
@@ -111,7 +110,7 @@ Public Class Form1
     End Sub
 
     Private Sub Button6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button6.Click
-        If MysqlRowPosition < MysqlDtMovies.Rows.Count - 1 Then
+        If MysqlRowPosition < MysqlDtSetlinkmovie.Rows.Count - 1 Then
             MysqlRowPosition += 1
             ShowCurrentRecordMySQL()
         End If
@@ -119,8 +118,8 @@ Public Class Form1
 
     Private Sub Button7_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button7.Click
         ' An empty table leaves the position unchanged. Five rows give position 4.
-        If MysqlDtMovies.Rows.Count > 0 Then
-            MysqlRowPosition = MysqlDtMovies.Rows.Count - 1
+        If MysqlDtSetlinkmovie.Rows.Count > 0 Then
+            MysqlRowPosition = MysqlDtSetlinkmovie.Rows.Count - 1
             ShowCurrentRecordMySQL()
         End If
 
@@ -128,37 +127,37 @@ Public Class Form1
 
     Private Sub Button8_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button8.Click
         ' Edits stay in the DataTable until a later adapter Update, such as Button9's, sends them.
-        If MysqlDtMovies.Rows.Count = 0 Then Exit Sub
-        MysqlDtMovies.Rows(MysqlRowPosition)("idSet") = txtIDSet.Text
-        MysqlDtMovies.Rows(MysqlRowPosition)("idMovie") = txtIDMovie.Text
+        If MysqlDtSetlinkmovie.Rows.Count = 0 Then Exit Sub
+        MysqlDtSetlinkmovie.Rows(MysqlRowPosition)("idSet") = txtIDSet.Text
+        MysqlDtSetlinkmovie.Rows(MysqlRowPosition)("idMovie") = txtIDMovie.Text
 
 
         ' Parameters take the values of each inserted row from its columns, not the text boxes.
-        MySqlDataAdapter.InsertCommand = New MySqlCommand("INSERT INTO setlinkmovie (idSet, idMovie) VALUES(@idSet, @idMovie)", MysqlConn)
-        MySqlDataAdapter.InsertCommand.Parameters.Add("@idSet", MySqlDbType.Int32, 0, "idSet")
-        MySqlDataAdapter.InsertCommand.Parameters.Add("@idMovie", MySqlDbType.Int32, 0, "idMovie")
+        MysqlAdapter.InsertCommand = New MySqlCommand("INSERT INTO setlinkmovie (idSet, idMovie) VALUES(@idSet, @idMovie)", MysqlConn)
+        MysqlAdapter.InsertCommand.Parameters.Add("@idSet", MySqlDbType.Int32, 0, "idSet")
+        MysqlAdapter.InsertCommand.Parameters.Add("@idMovie", MySqlDbType.Int32, 0, "idMovie")
 
 
     End Sub
 
     Private Sub Button9_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button9.Click
         ' CInt throws on empty or non-numeric text before any row is added.
-        Dim name As Integer = CInt(txtIDSet.Text)
-        Dim state As Integer = CInt(txtIDMovie.Text)
+        Dim idSet As Integer = CInt(txtIDSet.Text)
+        Dim idMovie As Integer = CInt(txtIDMovie.Text)
 
-        Dim drMysql As DataRow = MysqlDtMovies.NewRow()
-        drMysql("idSet") = name
-        drMysql("idMovie") = state
-        MysqlDtMovies.Rows.Add(drMysql)
+        Dim drMysql As DataRow = MysqlDtSetlinkmovie.NewRow()
+        drMysql("idSet") = idSet
+        drMysql("idMovie") = idMovie
+        MysqlDtSetlinkmovie.Rows.Add(drMysql)
         ' Update sends every pending change in the table, including Button8 edits. Rows.Add
         ' appends, so the new row is the last one.
-        MySqlDataAdapter.Update(MysqlDtMovies)
+        MysqlAdapter.Update(MysqlDtSetlinkmovie)
 
-        MysqlRowPosition = MysqlDtMovies.Rows.Count - 1
+        MysqlRowPosition = MysqlDtSetlinkmovie.Rows.Count - 1
         ShowCurrentRecordMySQL()
 
-        name = 0
-        state = 0
+        idSet = 0
+        idMovie = 0
 
     End Sub
 
@@ -177,7 +176,7 @@ Public Class Form1
         ShowCurrentRecord()
     End Sub
     Private Sub Button11_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button11.Click
-        sql()
+        connectMySQL()
     End Sub
 
     Private Sub Button12_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button12.Click
@@ -193,9 +192,9 @@ Public Class Form1
     ''' </summary>
     Private Sub fillListView()
         ListView1.Items.Clear()
-        Dim listViewItem As ListViewItem
-        Dim iDMovies As String
-        Dim iDSets As String
+        Dim linkItem As ListViewItem
+        Dim idMovie As String
+        Dim idSet As String
 
 
         ShowCurrentRecordMySQL()
@@ -204,15 +203,15 @@ Public Class Form1
         Dim newNode As TreeNode
         newNode = TreeView1.Nodes.Add("Movies")
 
-        For a As Integer = 0 To MysqlDtMovies.Rows.Count - 1
-            iDSets = MysqlDtMovies.Rows(a)("idSet").ToString
-            iDMovies = MysqlDtMovies.Rows(a)("idMovie").ToString
+        For a As Integer = 0 To MysqlDtSetlinkmovie.Rows.Count - 1
+            idSet = MysqlDtSetlinkmovie.Rows(a)("idSet").ToString
+            idMovie = MysqlDtSetlinkmovie.Rows(a)("idMovie").ToString
 
-            listViewItem = New ListViewItem(New String() {iDSets, iDMovies})
-            listViewResult.Add(listViewItem)
-            ListBox1.Items.Add(MysqlDtMovies.Rows(a)("idSet").ToString())
+            linkItem = New ListViewItem(New String() {idSet, idMovie})
+            listViewResult.Add(linkItem)
+            ListBox1.Items.Add(MysqlDtSetlinkmovie.Rows(a)("idSet").ToString())
             ' Node text is idSet and the Tag carries idMovie for AfterSelect.
-            newNode.Nodes.Add(iDSets).Tag = iDMovies
+            newNode.Nodes.Add(idSet).Tag = idMovie
 
         Next
         TreeView1.ExpandAll()
@@ -221,9 +220,9 @@ Public Class Form1
 
     Private Sub Button13_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button13.Click
 
-        Dim listViewItem As ListViewItem
-        Dim iDMovies As String
-        Dim iDSets As String
+        Dim linkItem As ListViewItem
+        Dim idMovie As String
+        Dim idSet As String
         ListView1.Items.Clear()
         ShowCurrentRecordMySQL()
         Dim listViewResult As New ArrayList()
@@ -231,14 +230,14 @@ Public Class Form1
         Dim newNode As TreeNode
         newNode = TreeView1.Nodes.Add("Movies")
 
-        For a As Integer = 0 To MysqlDtMovies.Rows.Count - 1
-            iDSets = MysqlDtMovies.Rows(a)("idSet").ToString
-            iDMovies = MysqlDtMovies.Rows(a)("idMovie").ToString
+        For a As Integer = 0 To MysqlDtSetlinkmovie.Rows.Count - 1
+            idSet = MysqlDtSetlinkmovie.Rows(a)("idSet").ToString
+            idMovie = MysqlDtSetlinkmovie.Rows(a)("idMovie").ToString
 
-            listViewItem = New ListViewItem(New String() {iDSets, iDMovies})
-            listViewResult.Add(listViewItem)
-            ListBox1.Items.Add(MysqlDtMovies.Rows(a)("idSet").ToString())
-            newNode.Nodes.Add(iDSets).Tag = iDMovies
+            linkItem = New ListViewItem(New String() {idSet, idMovie})
+            listViewResult.Add(linkItem)
+            ListBox1.Items.Add(MysqlDtSetlinkmovie.Rows(a)("idSet").ToString())
+            newNode.Nodes.Add(idSet).Tag = idMovie
 
         Next
         TreeView1.ExpandAll()
@@ -260,9 +259,9 @@ Public Class Form1
         CreateMySqlCommand("DELETE FROM setlinkmovie WHERE idMovie = 1135", MysqlConn)
         ListView1.Items.Clear()
         ' Fill adds to existing rows, so the table is cleared first.
-        MysqlDtMovies.Clear()
+        MysqlDtSetlinkmovie.Clear()
 
-        MySqlDataAdapter.Fill(MysqlDtMovies)
+        MysqlAdapter.Fill(MysqlDtSetlinkmovie)
         ' The table may now be shorter, so show the first record again.
         MysqlRowPosition = 0
         fillListView()
