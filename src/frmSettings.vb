@@ -17,7 +17,7 @@ Public Class frmSettings
     Private Sub OpenFileDialog1_FileOk(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles OpenFileDialog1.FileOk
         Dim myStream As Stream = OpenFileDialog1.OpenFile()
         myStream.Close()
-        txtLocalDatabase.Text = OpenFileDialog1.FileName.ToString()
+        txtLocalDatabase.Text = OpenFileDialog1.FileName
         ' The local path is saved immediately, without waiting for btnSave.
         My.Settings.LocalDatabase = txtLocalDatabase.Text
         My.Settings.Save()
