@@ -59,10 +59,10 @@ Partial Public Class MenuStrip
             Next
 
 
-        ' myArrayProfiles and myArry must be refilled together. myArry holds just the profile
+        ' myArrayProfiles and profileNames must be refilled together. profileNames holds just the profile
         ' names, in the same order as the profiles.
         myArrayProfiles.Clear()
-        myArry.Clear()
+        profileNames.Clear()
         myArrayProfiles.AddRange(keptProfiles.ToArray(GetType(ListViewItem)))
 
 
@@ -70,7 +70,7 @@ Partial Public Class MenuStrip
 
             Dim profileName As String
             profileName = myArrayProfiles(t).SubItems(0).Text
-            myArry.Add(profileName)
+            profileNames.Add(profileName)
 
         Next
 
