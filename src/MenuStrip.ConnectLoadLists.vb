@@ -91,7 +91,7 @@ Partial Public Class MenuStrip
     ''' and SQLite never leaves the other open. Sort titles and orphaned sets are fixed before the
     ''' list is built, so the list shows the corrected data.
     ''' </summary>
-    Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ConnectToolStripMenuItem.Click
+    Private Sub ConnectToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ConnectToolStripMenuItem.Click
         Try
             If My.Settings.Connection = "MySQL" Then
                 If MysqlConn.State <> ConnectionState.Closed Then
@@ -262,7 +262,7 @@ Partial Public Class MenuStrip
     ''' Group, TreeType and Search are forced to MOVIES, SETS and YES on every start, whatever was
     ''' saved. The tables start empty here, so the connect is not preceded by clearDataTables.
     ''' </summary>
-    Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuStrip_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             My.Settings.Group = "MOVIES"
             ' Paired with ResumeDrawing in Finally, so the many control changes paint once.
@@ -351,7 +351,7 @@ Partial Public Class MenuStrip
     ''' Handles the Disconnect menu item. TreeType goes back to SETS and txtNewSet is re-enabled, so
     ''' the next connect starts from the default state.
     ''' </summary>
-    Private Sub Button5_Click(sender As System.Object, e As System.EventArgs) Handles DisconnectToolStripMenuItem.Click
+    Private Sub DisconnectToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles DisconnectToolStripMenuItem.Click
         Try
 
             My.Settings.TreeType = "SETS"
