@@ -379,18 +379,17 @@ Partial Public Class MenuStrip
     ''' </summary>
     Private Sub fillListBox_Eden()
         Dim myArrayList_ListView As New ArrayList()
-        Dim descendingOrder As Boolean = True
+        Dim ascendingOrder As Boolean = True
         Dim i As Integer
 
 
         If MysqlDtMovies.Rows.Count <> 0 Then
             For i = 0 To MysqlDtMovies.Rows.Count - 1
 
-                Dim movieSort As String = MysqlDtMovies.Rows(i).Item("c00").ToString
-                Dim movieTitle As String = MysqlDtMovies.Rows(i).Item("c10").ToString
+                Dim movieSortTitle As String = MysqlDtMovies.Rows(i).Item("c10").ToString
                 Dim lvi As New ListViewItem
 
-                If movieTitle.Length = 0 Then
+                If movieSortTitle.Length = 0 Then
                     lvi.Text = MysqlDtMovies.Rows(i).Item("c00").ToString
                     lvi.Tag = MysqlDtMovies.Rows(i).Item("idMovie").ToString
                     myArrayList_ListView.Add(lvi)
@@ -402,7 +401,7 @@ Partial Public Class MenuStrip
 
             Next
 
-            Dim sorter As New SortListArray(descendingOrder)
+            Dim sorter As New SortListArray(ascendingOrder)
             myArrayList_ListView.Sort(sorter)
             ' AddRange appends and this method never clears ListView1, so the caller must clear it
             ' first.
@@ -417,11 +416,10 @@ Partial Public Class MenuStrip
     ''' </summary>
     Private Sub fillListBox_Frodo()
         Dim myArrayList_ListView As New ArrayList()
-        Dim descendingOrder As Boolean = True
+        Dim ascendingOrder As Boolean = True
         Dim item_set_ID As String
         Dim item_sortTitle As String
         Dim item_year As String
-        Dim item_Genre As String
         ' The query is deferred and runs in the For Each below. Rows with Deleted = 1 are skipped,
         ' but the count check includes them, so a table holding only deleted rows still clears the
         ' list to empty.
@@ -434,11 +432,10 @@ Partial Public Class MenuStrip
         If MysqlDtMovies.Rows.Count <> 0 Then
             For Each item In qry
 
-                item_Genre = item.c00.ToString
                 item_sortTitle = item.c10.ToString
                 item_year = item.c07.ToString
                 item_set_ID = item.idSet.ToString
-                Dim movieArt As String = item.c14.ToString
+                Dim item_genres As String = item.c14.ToString
                 Dim lvi As New ListViewItem
 
                 If item_sortTitle.Length = 0 Then
@@ -460,7 +457,7 @@ Partial Public Class MenuStrip
                     End If
 
                     If My.Settings.TreeType = "GENRES" Then
-                        If movieArt.ToString.Length = 0 Then
+                        If item_genres.ToString.Length = 0 Then
                             lvi.ForeColor = Color.Red
                             lvi.Text = lvi.Text + " *"
                         End If
@@ -481,7 +478,7 @@ Partial Public Class MenuStrip
                     End If
 
                     If My.Settings.TreeType = "GENRES" Then
-                        If movieArt.ToString.Length = 0 Then
+                        If item_genres.ToString.Length = 0 Then
                             lvi.ForeColor = Color.Red
                             lvi.Text = lvi.Text + " *"
                         End If
@@ -492,7 +489,7 @@ Partial Public Class MenuStrip
 
             Next
 
-            Dim sorter As New SortListArray(descendingOrder)
+            Dim sorter As New SortListArray(ascendingOrder)
             myArrayList_ListView.Sort(sorter)
 
             ' Cleared here, unlike in fillListBox_Eden, so repeated calls replace the items rather
@@ -508,9 +505,8 @@ Partial Public Class MenuStrip
     ''' </summary>
     Private Sub fillListBox_Frodo_TV()
         Dim myArrayList_ListView As New ArrayList()
-        Dim descendingOrder As Boolean = True
+        Dim ascendingOrder As Boolean = True
         Dim item_sortTitle As String
-        Dim item_Genre As String
 
         Dim qry = From item1 As DataRow In MysqlDtTVShow.Rows
                      Select c00 = item1.Item("c00"), c15 = item1.Item("c15"), idShow = item1.Item("idShow"), c08 = item1.Item("c08")
@@ -519,9 +515,8 @@ Partial Public Class MenuStrip
             For Each item In qry
 
 
-                item_Genre = item.c00.ToString
                 item_sortTitle = item.c15.ToString
-                Dim item_thumb As String = item.c08.ToString
+                Dim item_genres As String = item.c08.ToString
 
                 Dim lvi As New ListViewItem
                 If item_sortTitle.Length = 0 Then
@@ -529,7 +524,7 @@ Partial Public Class MenuStrip
                     lvi.Tag = item.idShow.ToString
 
                     If My.Settings.TreeType = "GENRES" Then
-                        If item_thumb.ToString.Length = 0 Then
+                        If item_genres.ToString.Length = 0 Then
                             lvi.ForeColor = Color.Red
                             lvi.Text = lvi.Text + " *"
                         End If
@@ -541,7 +536,7 @@ Partial Public Class MenuStrip
                     lvi.Tag = item.idShow.ToString
 
                     If My.Settings.TreeType = "GENRES" Then
-                        If item_thumb.ToString.Length = 0 Then
+                        If item_genres.ToString.Length = 0 Then
                             lvi.ForeColor = Color.Red
                             lvi.Text = lvi.Text + " *"
                         End If
@@ -552,7 +547,7 @@ Partial Public Class MenuStrip
 
             Next
 
-            Dim sorter As New SortListArray(descendingOrder)
+            Dim sorter As New SortListArray(ascendingOrder)
             myArrayList_ListView.Sort(sorter)
 
             ListView1.Items.Clear()
