@@ -383,7 +383,7 @@ Partial Public Class MenuStrip
                 If Me.cboMain.Text.ToString.Length > 0 Then
                     loadListViewFromComboTV()
                 Else
-                    fillListBox_Frodo_TV()
+                    fillListView_Frodo_TV()
                 End If
 
 
@@ -449,7 +449,7 @@ Partial Public Class MenuStrip
                 If Me.cboMain.Text.ToString.Length > 0 Then
                     loadListViewFromCombo()
                 Else
-                    fillListBox_Frodo()
+                    fillListView_Frodo()
                 End If
 
             End If

@@ -359,7 +359,7 @@ Partial Public Class MenuStrip
 
                 Label1.Text = "Status: Connected"
                 Label1.BackColor = Color.LightGreen
-                fillListBox_Frodo()
+                fillListView_Frodo()
 
                 If My.Settings.TreeType = "SETS" Then
 
@@ -416,7 +416,7 @@ Partial Public Class MenuStrip
 
             Label1.Text = "Status: Connected"
             Label1.BackColor = Color.LightGreen
-            fillListBox_Frodo()
+            fillListView_Frodo()
 
             If My.Settings.TreeType = "SETS" Then
 

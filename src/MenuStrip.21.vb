@@ -574,7 +574,7 @@ Partial Public Class MenuStrip
   
         ListView1.Items.Clear()
 
-        fillListBox_Frodo()
+        fillListView_Frodo()
 
 
     End Sub

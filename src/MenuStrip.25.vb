@@ -102,7 +102,7 @@ Partial Public Class MenuStrip
 
             ListView1.Items.Clear()
 
-            fillListBox_Frodo()
+            fillListView_Frodo()
 
             fillTreeView_Frodo_Sets()
 
@@ -140,7 +140,7 @@ Partial Public Class MenuStrip
 
             ListView1.Items.Clear()
 
-            fillListBox_Frodo()
+            fillListView_Frodo()
 
         Else
 
@@ -271,7 +271,7 @@ Partial Public Class MenuStrip
 
             ListView1.Items.Clear()
 
-            fillListBox_Frodo_TV()
+            fillListView_Frodo_TV()
 
         Else
 

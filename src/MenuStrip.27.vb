@@ -430,7 +430,7 @@ Partial Public Class MenuStrip
             Button21.Text = "Genres"
             Button22.Visible = False
 
-            fillListBox_Frodo_TV()
+            fillListView_Frodo_TV()
             fillTreeView_Frodo_Genres_TV()
             ToolStripButton7.Text = "Latest TV Series"
 
@@ -484,7 +484,7 @@ Partial Public Class MenuStrip
         txtFind.Text = Nothing
         txtNewSet.Text = Nothing
         ListView1.Items.Clear()
-        fillListBox_Frodo()
+        fillListView_Frodo()
     End Sub
 
     Private Sub SettingsToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles SettingsToolStripMenuItem.Click

@@ -390,7 +390,7 @@ Partial Public Class MenuStrip
         End If
 
         ' clearDataTables emptied the list and tree: they show the restored library again.
-        fillListBox_Frodo()
+        fillListView_Frodo()
         If My.Settings.TreeType = "SETS" Then fillTreeView_Frodo_Sets()
 
         MsgBox("Job Completed")

@@ -39,7 +39,7 @@ Partial Public Class MenuStrip
                             If cboMain.Text.ToString.Length > 0 Then
                                 loadListViewFromComboTV()
                             Else
-                                fillListBox_Frodo_TV()
+                                fillListView_Frodo_TV()
                             End If
                         End If
                     End If
@@ -56,7 +56,7 @@ Partial Public Class MenuStrip
                             If cboMain.Text.ToString.Length > 0 Then
                                 loadListViewFromComboTV()
                             Else
-                                fillListBox_Frodo_TV()
+                                fillListView_Frodo_TV()
                             End If
                         End If
                     End If
@@ -75,7 +75,7 @@ Partial Public Class MenuStrip
                                 If cboMain.Text.ToString.Length > 0 Then
                                     loadListViewFromComboTV()
                                 Else
-                                    fillListBox_Frodo_TV()
+                                    fillListView_Frodo_TV()
                                 End If
                                 SQLconnect.Close()
                             End If
@@ -100,7 +100,7 @@ Partial Public Class MenuStrip
                             If cboMain.Text.ToString.Length > 0 Then
                                 loadListViewFromCombo()
                             Else
-                                fillListBox_Frodo()
+                                fillListView_Frodo()
                             End If
                         End If
                         If My.Settings.TreeType = "GENRES" Then
@@ -113,7 +113,7 @@ Partial Public Class MenuStrip
                             If cboMain.Text.ToString.Length > 0 Then
                                 loadListViewFromCombo()
                             Else
-                                fillListBox_Frodo()
+                                fillListView_Frodo()
                             End If
                         End If
                     End If
@@ -130,7 +130,7 @@ Partial Public Class MenuStrip
                             If cboMain.Text.ToString.Length > 0 Then
                                 loadListViewFromCombo()
                             Else
-                                fillListBox_Frodo()
+                                fillListView_Frodo()
                             End If
                         End If
                         If My.Settings.TreeType = "GENRES" Then
@@ -143,7 +143,7 @@ Partial Public Class MenuStrip
                             If cboMain.Text.ToString.Length > 0 Then
                                 loadListViewFromCombo()
                             Else
-                                fillListBox_Frodo()
+                                fillListView_Frodo()
                             End If
                         End If
                     End If
@@ -159,7 +159,7 @@ Partial Public Class MenuStrip
                             If cboMain.Text.ToString.Length > 0 Then
                                 loadListViewFromCombo()
                             Else
-                                fillListBox_Frodo()
+                                fillListView_Frodo()
                             End If
                             SQLconnect.Close()
                         End If
@@ -170,7 +170,7 @@ Partial Public Class MenuStrip
                             If cboMain.Text.ToString.Length > 0 Then
                                 loadListViewFromCombo()
                             Else
-                                fillListBox_Frodo()
+                                fillListView_Frodo()
                             End If
                             SQLconnect.Close()
                         End If

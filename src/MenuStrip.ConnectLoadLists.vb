@@ -108,7 +108,7 @@ Partial Public Class MenuStrip
                 ConnectToMySQL_Frodo()
                 fixSortTitle()
                 fixOrphanedSets()
-                fillListBox_Frodo()
+                fillListView_Frodo()
 
                 ' The tree, set autocomplete and right-click set menu are built only in SETS mode.
                 If My.Settings.TreeType = "SETS" Then
@@ -134,7 +134,7 @@ Partial Public Class MenuStrip
                 connectToSQLite_Frodo()
                 fixSortTitle_SQLite()
                 fixOrphanedSets_SQLite()
-                fillListBox_Frodo()
+                fillListView_Frodo()
 
                 If My.Settings.TreeType = "SETS" Then
                     getAutocomplete_Sets()
@@ -289,7 +289,7 @@ Partial Public Class MenuStrip
                     fixSortTitle()
                     fixSortTitle_TV()
                     fixOrphanedSets()
-                    fillListBox_Frodo()
+                    fillListView_Frodo()
 
                     If My.Settings.TreeType = "SETS" Then
                         getAutocomplete_Sets()
@@ -305,7 +305,7 @@ Partial Public Class MenuStrip
                     fixSortTitle_SQLite()
                     fixSortTitle_SQLite_TV()
                     fixOrphanedSets_SQLite()
-                    fillListBox_Frodo()
+                    fillListView_Frodo()
 
                     If My.Settings.TreeType = "SETS" Then
                         getAutocomplete_Sets()
@@ -374,10 +374,10 @@ Partial Public Class MenuStrip
     End Sub
 
     ''' <summary>
-    ''' Uses the same title choice as fillListBox_Frodo, but without the Deleted filter, the year or
+    ''' Uses the same title choice as fillListView_Frodo, but without the Deleted filter, the year or
     ''' the star markers.
     ''' </summary>
-    Private Sub fillListBox_Eden()
+    Private Sub fillListView_Eden()
         Dim myArrayList_ListView As New ArrayList()
         Dim ascendingOrder As Boolean = True
         Dim i As Integer
@@ -414,7 +414,7 @@ Partial Public Class MenuStrip
     ''' idMovie as text. The star marks set membership in SETS mode and an empty c14 in GENRES mode.
     ''' Any other TreeType adds no colour or star.
     ''' </summary>
-    Private Sub fillListBox_Frodo()
+    Private Sub fillListView_Frodo()
         Dim myArrayList_ListView As New ArrayList()
         Dim ascendingOrder As Boolean = True
         Dim item_set_ID As String
@@ -492,7 +492,7 @@ Partial Public Class MenuStrip
             Dim sorter As New SortListArray(ascendingOrder)
             myArrayList_ListView.Sort(sorter)
 
-            ' Cleared here, unlike in fillListBox_Eden, so repeated calls replace the items rather
+            ' Cleared here, unlike in fillListView_Eden, so repeated calls replace the items rather
             ' than append to them.
             ListView1.Items.Clear()
             ListView1.Items.AddRange(DirectCast(myArrayList_ListView.ToArray(GetType(ListViewItem)), ListViewItem()))
@@ -503,7 +503,7 @@ Partial Public Class MenuStrip
     ''' Shows are named by c15 when it is non-empty, else by c00, with no year. Only GENRES mode
     ''' marks items, in red with a star when c08 is empty. SETS mode leaves them uncoloured.
     ''' </summary>
-    Private Sub fillListBox_Frodo_TV()
+    Private Sub fillListView_Frodo_TV()
         Dim myArrayList_ListView As New ArrayList()
         Dim ascendingOrder As Boolean = True
         Dim item_sortTitle As String

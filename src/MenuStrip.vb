@@ -137,7 +137,7 @@ Partial Public Class MenuStrip
                 Label1.BackColor = Color.LightGreen
 
                 'The following command(s) reads the data into the list box! 
-                fillListBox_Frodo()
+                fillListView_Frodo()
                 ' This is a case-sensitive string compare, so the set tree is built only for
                 ' exactly "SETS". The autocomplete list is loaded before the tree.
                 If My.Settings.TreeType = "SETS" Then

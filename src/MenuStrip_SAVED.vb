@@ -198,7 +198,7 @@ Partial Public Class MenuStrip
                 txtNewSet.Text = Nothing
                 ListView1.Items.Clear()
 
-                fillListBox_Frodo()
+                fillListView_Frodo()
 
 
             End If
@@ -209,7 +209,7 @@ Partial Public Class MenuStrip
                 txtNewSet.Text = Nothing
                 ListView1.Items.Clear()
 
-                fillListBox_Frodo_TV()
+                fillListView_Frodo_TV()
 
 
             End If
@@ -296,7 +296,7 @@ Partial Public Class MenuStrip
 
                 getGenresToRightClick()
 
-                fillListBox_Frodo()
+                fillListView_Frodo()
 
             End If
 
@@ -317,7 +317,7 @@ Partial Public Class MenuStrip
 
                 getGenresToRightClick_TV()
 
-                fillListBox_Frodo_TV()
+                fillListView_Frodo_TV()
 
                 ResumeDrawing(Me)
 
