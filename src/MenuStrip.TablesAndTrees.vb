@@ -57,7 +57,7 @@ Partial Public Class MenuStrip
         Dim myGenreNodes As New ArrayList
         Dim myItemMovieNodes As New ArrayList
 
-        Dim desc As Boolean = True
+        Dim ascendingOrder As Boolean = True
 
         If Not MysqlDtSets.Rows.Count = 0 Then
             For i = 0 To MysqlDtSets.Rows.Count - 1
@@ -85,16 +85,16 @@ Partial Public Class MenuStrip
                 For jj = 0 To MysqlDtMovies.Rows.Count - 1
 
                     ' Ids are compared as text, so both tables must format them the same way.
-                    Dim idmovieX As String = MysqlDtMovies.Rows(jj).Item("idMovie").ToString() ' inner select
+                    Dim rowMovieID As String = MysqlDtMovies.Rows(jj).Item("idMovie").ToString() ' inner select
 
-                    If movieID = idmovieX Then
+                    If movieID = rowMovieID Then
                         Dim item As New ListViewItem
 
                         Dim movieName As String = MysqlDtMovies.Rows(jj).Item("c00").ToString()
-                        Dim movieTitle As String = MysqlDtMovies.Rows(jj).Item("c10").ToString()
+                        Dim movieSortTitle As String = MysqlDtMovies.Rows(jj).Item("c10").ToString()
                         ' The title in c10 is used when it is not empty; otherwise the name in c00
                         ' is used.
-                        If movieTitle.Length = 0 Then
+                        If movieSortTitle.Length = 0 Then
                             item.Text = MysqlDtMovies.Rows(jj).Item("c00").ToString()
                         Else
                             item.Text = MysqlDtMovies.Rows(jj).Item("c10").ToString()
@@ -113,33 +113,33 @@ Partial Public Class MenuStrip
             Next
         End If
 
-        '3. Add seperate list of tvitems to the proper set.
-        For Each Snodes As TreeNode In myNodes
+        '3. Add seperate list of movieItems to the proper set.
+        For Each setNode As TreeNode In myNodes
 
-            Dim sNames As String = Snodes.Text
-            Dim str As String = CType(Snodes.Tag, String)
+            Dim sNames As String = setNode.Text
+            Dim setTag As String = CType(setNode.Tag, String)
             ' For "12|SETS" the bar is at index 2, so IDSet is "12". Every node here comes from
             ' the loop above, so the bar is always present.
-            Dim index As Integer = str.IndexOf("|")
-            Dim IDSet As String = str.Substring(0, index)
+            Dim index As Integer = setTag.IndexOf("|")
+            Dim IDSet As String = setTag.Substring(0, index)
 
-            For Each tvitem As Object In myItemMovieNodes
-                ' tvitem is typed Object, so these reads of the ListViewItem's Name, Tag and Text
+            For Each movieItem As Object In myItemMovieNodes
+                ' movieItem is typed Object, so these reads of the ListViewItem's Name, Tag and Text
                 ' are late-bound and need Option Strict Off.
-                Dim name As String = tvitem.name
-                Dim tag As String = tvitem.tag
-                Dim text As String = tvitem.text
+                Dim name As String = movieItem.name
+                Dim tag As String = movieItem.tag
+                Dim text As String = movieItem.text
 
                 If IDSet = name Then
                     Dim treeNode As TreeNode = New TreeNode
                     treeNode.Text = text
                     treeNode.Tag = CType(tag & "|ITEMS", String)
-                    Snodes.Nodes.Add(treeNode)
+                    setNode.Nodes.Add(treeNode)
                 End If
             Next
         Next
         ' 4. sort all the nodes.
-        Dim sorter = New SortListArray(desc)
+        Dim sorter = New SortListArray(ascendingOrder)
         ' Only the top-level set nodes are reordered; their child nodes are not sorted.
         myNodes.Sort(sorter)
 
@@ -177,20 +177,20 @@ Partial Public Class MenuStrip
 
 
         'Genres To Movieid
-        Dim p = _
+        Dim genreNames = _
                 From genreRow In MysqlDtGenres.Rows.Cast(Of DataRow)().OrderBy(Function(row) row.Item(1)) _
                 Select IDGenre = genreRow.Item(0), _
                     ItemGenre = genreRow.Item(1)
 
 
         ' Movieid to Genresid.
-        Dim q = _
+        Dim genreLinks = _
                 From GenreLinkRow In MysqlDtGenreslinkmovie.Rows.Cast(Of DataRow)() _
                 Select IDGenre = GenreLinkRow.Item("idGenre"), _
                     IDMovie = GenreLinkRow.Item("idMovie")
 
         ' MovieID and his tmbdData.
-        Dim r = _
+        Dim movieList = _
             From MovieRow In MysqlDtMovies.Rows.Cast(Of DataRow)().OrderBy(Function(row) row.Item("c10")) _
             Select IDMovie = MovieRow.Item(0), _
                 movieName = MovieRow.Item(2), _
@@ -198,42 +198,42 @@ Partial Public Class MenuStrip
                 movieYear = MovieRow.Item("c07")
 
 
-        ' p is ordered by column 1, the genre text.
-        Dim q2 = _
-                From ItemGM In p _
-                Join ItemsGL In q On ItemGM.IDGenre Equals ItemsGL.IDGenre _
-                Select ItemGM.IDGenre, _
-                    ItemGM.ItemGenre, _
-                    ItemsGL.IDMovie
+        ' genreNames is ordered by column 1, the genre text.
+        Dim genreMovieIDs = _
+                From genreName In genreNames _
+                Join genreLink In genreLinks On genreName.IDGenre Equals genreLink.IDGenre _
+                Select genreName.IDGenre, _
+                    genreName.ItemGenre, _
+                    genreLink.IDMovie
 
-        ' Join keeps r's order, so q3 stays sorted by c10. Join keys are compared as boxed
+        ' Join keeps movieList's order, so genreMovies stays sorted by c10. Join keys are compared as boxed
         ' Objects, so the id columns must have the same type in both tables.
-        Dim q3 = _
-            From ItemsMV In r _
-            Join ItemGLMathER In q2 On ItemsMV.IDMovie Equals ItemGLMathER.IDMovie _
-            Select ItemGLMathER.IDGenre, _
-                ItemGLMathER.ItemGenre, _
-                ItemsMV.IDMovie, _
-                ItemsMV.movieName, _
-                ItemsMV.movieThe, _
-                year = ItemsMV.movieYear
+        Dim genreMovies = _
+            From movieItem In movieList _
+            Join genreMovieID In genreMovieIDs On movieItem.IDMovie Equals genreMovieID.IDMovie _
+            Select genreMovieID.IDGenre, _
+                genreMovieID.ItemGenre, _
+                movieItem.IDMovie, _
+                movieItem.movieName, _
+                movieItem.movieThe, _
+                year = movieItem.movieYear
 
         Dim Group_Join = _
-            From GLItem In q2 _
-            Group Join MVItem In r On GLItem.IDMovie Equals MVItem.IDMovie Into groupjoin = Group _
+            From GLItem In genreMovieIDs _
+            Group Join MVItem In movieList On GLItem.IDMovie Equals MVItem.IDMovie Into groupjoin = Group _
             Select itemID = GLItem.IDGenre, itemgenre = GLItem.ItemGenre, itemgroup = groupjoin
 
 
 
-        ' Genres come in p's name order and each group keeps q3's order, so no sort call is
+        ' Genres come in genreNames's name order and each group keeps genreMovies's order, so no sort call is
         ' needed. A movie in several genres appears under each one.
-        Dim Group_Join2 = _
-            From GM In p _
-            Group Join GLmMOVIE In q3 On GM.IDGenre Equals GLmMOVIE.IDGenre Into groupjoin = Group _
-            Select itemID = GM.IDGenre, itemgenre = GM.ItemGenre, itemgroup = groupjoin
+        Dim genreGroups = _
+            From genreName In genreNames _
+            Group Join genreMovie In genreMovies On genreName.IDGenre Equals genreMovie.IDGenre Into groupjoin = Group _
+            Select itemID = genreName.IDGenre, itemgenre = genreName.ItemGenre, itemgroup = groupjoin
 
 
-        For Each item In Group_Join2
+        For Each item In genreGroups
 
             Dim treeNodeGenres As New TreeNode()
 
@@ -309,17 +309,17 @@ Partial Public Class MenuStrip
 
 
         ' First Grab the idGenres to GenresText.
-        Dim p = _
+        Dim genreNames = _
             From genreRow In MysqlDtGenres.Rows.Cast(Of DataRow)().OrderBy(Function(row) row.Item(1)) _
             Select IDGenre = genreRow.Item(0), ItemGenre = genreRow.Item(1)
 
         ' Link of idGenres and idShows
-        Dim q = _
+        Dim genreLinks = _
             From GenreLinkRow In MysqlDtGenreslinktvshow.Rows.Cast(Of DataRow)() _
             Select IDGenre = GenreLinkRow.Item("idGenre"), IDShow = GenreLinkRow.Item("idShow")
 
         ' Grab list with idshows and assign c00 or c15.
-        Dim r = _
+        Dim showList = _
             From TVShowRow In MysqlDtTVShow.Rows.Cast(Of DataRow)() _
             Select idShow = TVShowRow.Item(0), c00 = TVShowRow.Item(1), _
                 c01 = TVShowRow.Item(2), _
@@ -328,31 +328,31 @@ Partial Public Class MenuStrip
 
 
         ' Join Genretext to idShows.
-        Dim q2 = _
-            From ItemGM In p _
-            Join ItemsGC In q On ItemGM.IDGenre Equals ItemsGC.IDGenre _
-            Select ItemGM.IDGenre, ItemGM.ItemGenre, ItemsGC.IDShow
+        Dim genreShowIDs = _
+            From genreName In genreNames _
+            Join genreLink In genreLinks On genreName.IDGenre Equals genreLink.IDGenre _
+            Select genreName.IDGenre, genreName.ItemGenre, genreLink.IDShow
 
         ' Add c00 to list.
-        Dim q3 = _
-            From ItemsTV In r _
-            Join ItemGCMathER In q2 On ItemsTV.idShow Equals ItemGCMathER.IDShow _
-            Order By ItemsTV.c15 _
-            Select ItemGCMathER.IDGenre, ItemGCMathER.ItemGenre, ItemsTV.idShow, ItemsTV.c00, ItemsTV.c15
+        Dim genreShows = _
+            From showItem In showList _
+            Join genreShowID In genreShowIDs On showItem.idShow Equals genreShowID.IDShow _
+            Order By showItem.c15 _
+            Select genreShowID.IDGenre, genreShowID.ItemGenre, showItem.idShow, showItem.c00, showItem.c15
 
         Dim q2_r_Group_Join = _
-            From GCItem In q2 _
-            Group Join TVItem In r On GCItem.IDShow Equals TVItem.idShow Into groupjoin = Group _
+            From GCItem In genreShowIDs _
+            Group Join TVItem In showList On GCItem.IDShow Equals TVItem.idShow Into groupjoin = Group _
             Select itemID = GCItem.IDGenre, itemgenre = GCItem.ItemGenre, itemgroup = groupjoin
 
-        ' Genres keep p's name order, and shows inside each genre follow q3's Order By c15.
-        Dim p_q2_Group_Join = _
-            From GC In p _
-            Group Join GCmTV In q3 On GC.IDGenre Equals GCmTV.IDGenre Into groupjoin = Group _
-            Select itemID = GC.IDGenre, itemgenre = GC.ItemGenre, itemgroup = groupjoin
+        ' Genres keep genreNames's name order, and shows inside each genre follow genreShows's Order By c15.
+        Dim genreGroups = _
+            From genreName In genreNames _
+            Group Join genreShow In genreShows On genreName.IDGenre Equals genreShow.IDGenre Into groupjoin = Group _
+            Select itemID = genreName.IDGenre, itemgenre = genreName.ItemGenre, itemgroup = groupjoin
 
 
-        For Each item In p_q2_Group_Join
+        For Each item In genreGroups
 
             Dim treeNodeGenres As New TreeNode()
 
@@ -402,12 +402,12 @@ Partial Public Class MenuStrip
     End Sub
 #End Region
 
-#Region "     Treeview     fillTreeView_Frodo_Genres_TV_WIP()  "
+#Region "     Treeview     splitTVShowGenres()  "
     ''' <summary>
     ''' Splits the c08 genre text of the show whose id is "653" into separate genres, and collects
     ''' them as (show id, genre) pairs.
     ''' </summary>
-    Private Sub fillTreeView_Frodo_Genres_TV_WIP()
+    Private Sub splitTVShowGenres()
 
         myNodes.Clear()
 
@@ -421,52 +421,52 @@ Partial Public Class MenuStrip
         myNodes2.Clear()
         myItemNodes2.Clear()
         Dim myGenres As New ArrayList
-        Dim myGenres2 As New ArrayList
+        Dim showGenrePairs As New ArrayList
 
         ' The id is matched as text against column 0.
-        Dim q36 = _
+        Dim chosenShow = _
              From TVShowRow In MysqlDtTVShow.Rows.Cast(Of DataRow)() Where TVShowRow.Item(0).ToString = "653" _
              Select idShow = TVShowRow.Item(0), c00 = TVShowRow.Item(1), _
                  c01 = TVShowRow.Item(2), _
                  c06 = TVShowRow.Item(7), c08 = TVShowRow.Item(9), _
                  c15 = TVShowRow.Item(14)
 
-        Dim itemgenres = _
-             From tvShow In q36 _
+        Dim showGenres = _
+             From tvShow In chosenShow _
              Select tvShow.idShow, tvShow.c08
 
-        For Each tvShowItem In itemgenres
+        For Each tvShowItem In showGenres
             ' For example, "Drama / Comedy" gives "Drama" and "Comedy" after trimming.
-            Dim s2() As String = tvShowItem.c08.Split(New Char() {"/"c})
-            For Each s As String In s2
+            Dim genreParts() As String = tvShowItem.c08.Split(New Char() {"/"c})
+            For Each s As String In genreParts
                 ' Empty parts, such as those from "Drama//Comedy", are skipped.
                 If (s.Length > 0) Then
 
                     myGenres.Add(s.Trim)
-                    myGenres2.Add(New ListViewItem(New String() {tvShowItem.idShow, s.Trim}))
+                    showGenrePairs.Add(New ListViewItem(New String() {tvShowItem.idShow, s.Trim}))
                 End If
             Next s
         Next
 
 
-        Dim qs77 As IEnumerable(Of Object) = From genre In myGenres.Cast(Of Object)().OrderBy(Function(genre) genre) Select (genre)
+        Dim sortedGenres As IEnumerable(Of Object) = From genre In myGenres.Cast(Of Object)().OrderBy(Function(genre) genre) Select (genre)
 
         'Now distinct()
-        Dim q10 As IEnumerable(Of Object) = qs77.Distinct
+        Dim distinctGenres As IEnumerable(Of Object) = sortedGenres.Distinct
 
-        For Each item In q10
+        For Each item In distinctGenres
             MsgBox(item)
         Next
 
-        For i = 0 To myGenres2.Count - 1
+        For i = 0 To showGenrePairs.Count - 1
             ' Subitems(0) holds the show id and Subitems(1) one trimmed genre, as built in the
             ' split loop.
-            Dim s0 As String = CType(myGenres2(i), Object).Subitems(0).text
-            Dim s1 As String = CType(myGenres2(i), Object).Subitems(1).text
+            Dim showID As String = CType(showGenrePairs(i), Object).Subitems(0).text
+            Dim genreName As String = CType(showGenrePairs(i), Object).Subitems(1).text
 
         Next
 
-        For Each item In myGenres2
+        For Each item In showGenrePairs
         Next
 
         Dim nodeArray(0 To myNodes.Count - 1) As TreeNode
