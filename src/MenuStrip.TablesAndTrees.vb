@@ -44,17 +44,12 @@ Partial Public Class MenuStrip
     ''' </summary>
     Private Sub fillTreeView_Eden()
 
-        '========================================================
-        '===   GrabSetsForListBox      
-        '=== Has to be CTRL-h  17   mysqlDTsets
-        '========================================================
 
         myNodes.Clear()
 
 
         ' Based on Mysqldatatypes  created in FormInitiateMysqlDatatypes()
 
-        Dim myGenreNodes As New ArrayList
         Dim myItemMovieNodes As New ArrayList
 
         Dim ascendingOrder As Boolean = True
@@ -65,7 +60,7 @@ Partial Public Class MenuStrip
                 Dim treeNode As TreeNode = New TreeNode
                 ' The tag format is "idSet|SETS", for example "12|SETS". Step 3 depends on the bar
                 ' being there.
-                treeNode.Tag = CType(MysqlDtSets.Rows(i).Item("idSet").ToString() & "|SETS", String)
+                treeNode.Tag = MysqlDtSets.Rows(i).Item("idSet").ToString() & "|SETS"
                 treeNode.Text = MysqlDtSets.Rows(i).Item("strSet").ToString()
                 myNodes.Add(treeNode)
             Next
@@ -99,10 +94,10 @@ Partial Public Class MenuStrip
                         Else
                             item.Text = MysqlDtMovies.Rows(jj).Item("c10").ToString()
                         End If
-                        item.Tag = CType(MysqlDtMovies.Rows(jj).Item("idMovie").ToString(), String)
+                        item.Tag = MysqlDtMovies.Rows(jj).Item("idMovie").ToString()
                         ' Name carries the set id so step 3 can match each item to its set. An
                         ' item whose set is not in MysqlDtSets is never shown.
-                        item.Name = CType(MysqlDtSetlinkmovie.Rows(i).Item("idSet").ToString, String)
+                        item.Name = MysqlDtSetlinkmovie.Rows(i).Item("idSet").ToString
 
                         ' 1. add them all to middle nodes 
                         myItemMovieNodes.Add(item)
@@ -116,7 +111,6 @@ Partial Public Class MenuStrip
         '3. Add seperate list of movieItems to the proper set.
         For Each setNode As TreeNode In myNodes
 
-            Dim sNames As String = setNode.Text
             Dim setTag As String = CType(setNode.Tag, String)
             ' For "12|SETS" the bar is at index 2, so IDSet is "12". Every node here comes from
             ' the loop above, so the bar is always present.
@@ -133,7 +127,7 @@ Partial Public Class MenuStrip
                 If IDSet = name Then
                     Dim treeNode As TreeNode = New TreeNode
                     treeNode.Text = text
-                    treeNode.Tag = CType(tag & "|ITEMS", String)
+                    treeNode.Tag = tag & "|ITEMS"
                     setNode.Nodes.Add(treeNode)
                 End If
             Next
@@ -168,12 +162,7 @@ Partial Public Class MenuStrip
 
         ' Based on Mysqldatatypes  created in FormInitiateMysqlDatatypes()
 
-        Dim myNodes2 As New ArrayList
-        Dim myItemNodes2 As New ArrayList
 
-        Dim desc As Boolean = True
-        myNodes2.Clear()
-        myItemNodes2.Clear()
 
 
         'Genres To Movieid
@@ -218,10 +207,6 @@ Partial Public Class MenuStrip
                 movieItem.movieThe, _
                 year = movieItem.movieYear
 
-        Dim Group_Join = _
-            From GLItem In genreMovieIDs _
-            Group Join MVItem In movieList On GLItem.IDMovie Equals MVItem.IDMovie Into groupjoin = Group _
-            Select itemID = GLItem.IDGenre, itemgenre = GLItem.ItemGenre, itemgroup = groupjoin
 
 
 
@@ -300,12 +285,7 @@ Partial Public Class MenuStrip
 
         ' Based on Mysqldatatypes  created in FormInitiateMysqlDatatypes()
 
-        Dim myNodes2 As New ArrayList
-        Dim myItemNodes2 As New ArrayList
 
-        Dim desc As Boolean = True
-        myNodes2.Clear()
-        myItemNodes2.Clear()
 
 
         ' First Grab the idGenres to GenresText.
@@ -340,10 +320,6 @@ Partial Public Class MenuStrip
             Order By showItem.c15 _
             Select genreShowID.IDGenre, genreShowID.ItemGenre, showItem.idShow, showItem.c00, showItem.c15
 
-        Dim q2_r_Group_Join = _
-            From GCItem In genreShowIDs _
-            Group Join TVItem In showList On GCItem.IDShow Equals TVItem.idShow Into groupjoin = Group _
-            Select itemID = GCItem.IDGenre, itemgenre = GCItem.ItemGenre, itemgroup = groupjoin
 
         ' Genres keep genreNames's name order, and shows inside each genre follow genreShows's Order By c15.
         Dim genreGroups = _
@@ -414,12 +390,7 @@ Partial Public Class MenuStrip
 
         ' Based on Mysqldatatypes  created in FormInitiateMysqlDatatypes()
 
-        Dim myNodes2 As New ArrayList
-        Dim myItemNodes2 As New ArrayList
 
-        Dim desc As Boolean = True
-        myNodes2.Clear()
-        myItemNodes2.Clear()
         Dim myGenres As New ArrayList
         Dim showGenrePairs As New ArrayList
 
@@ -461,8 +432,8 @@ Partial Public Class MenuStrip
         For i = 0 To showGenrePairs.Count - 1
             ' Subitems(0) holds the show id and Subitems(1) one trimmed genre, as built in the
             ' split loop.
-            Dim showID As String = CType(showGenrePairs(i), Object).Subitems(0).text
-            Dim genreName As String = CType(showGenrePairs(i), Object).Subitems(1).text
+            Dim showID As String = showGenrePairs(i).Subitems(0).text
+            Dim genreName As String = showGenrePairs(i).Subitems(1).text
 
         Next
 
