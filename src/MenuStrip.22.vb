@@ -297,7 +297,7 @@ Partial Public Class MenuStrip
                 MysqlDtMovies.Rows.Clear()
                 MysqlDtSets.Rows.Clear()
                 MySqlDataAdapter1.Fill(MysqlDtMovies)
-                MySqlDataAdapter2.Fill(MysqlDtSets)
+                MySqlDataAdapterSets.Fill(MysqlDtSets)
                 getAutocomplete_Sets()
                 getSetsToRightClick()
 

@@ -28,12 +28,12 @@ Partial Public Class MenuStrip
             If My.Settings.checkBox = "YES" Then
                 If MysqlDtSets.Rows.Count <> 0 Then
                     ' The loop has no early exit, so when two sets share this name the last
-                    ' matching row supplies myIDLink.
+                    ' matching row supplies setIDToLink.
                     For Row = 0 To MysqlDtSets.Rows.Count - 1
                         Dim TTitle As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
                         Dim myID As String = MysqlDtSets.Rows(Row).Item("idSet").ToString
                         If TTitle = txtNewSet.Text Then
-                            myIDLink = myID
+                            setIDToLink = myID
                         End If
                     Next
                 End If
@@ -44,7 +44,7 @@ Partial Public Class MenuStrip
                 For Row = 0 To MysqlDtMovies.Rows.Count - 1
                     Dim RowID As String = MysqlDtMovies.Rows(Row).Item("idSet").ToString
                     Dim RowLinkID As String = MysqlDtMovies.Rows(Row).Item("idMovie").ToString
-                    If RowID = myIDLink Then
+                    If RowID = setIDToLink Then
                         myArrayIds.Add(RowLinkID)
                     End If
                 Next
@@ -71,7 +71,7 @@ Partial Public Class MenuStrip
                             ' A movie holds a single idSet column, so this moves the movie out of
                             ' whatever set it was in before.
                             Dim insCommand As New SQLiteCommand("UPDATE movie SET idSet = @idSet WHERE idMovie = @idMovie", SQLconnect)
-                            insCommand.Parameters.AddWithValue("@idSet", myIDLink)
+                            insCommand.Parameters.AddWithValue("@idSet", setIDToLink)
                             insCommand.Parameters.AddWithValue("@idMovie", DIrRow)
                             ' No transaction wraps these statements. An exception partway keeps
                             ' the rows already changed and only shows a message.
@@ -121,7 +121,7 @@ Partial Public Class MenuStrip
                         Dim TTitle As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
                         Dim myID As String = MysqlDtSets.Rows(Row).Item("idSet").ToString
                         If TTitle = txtNewSet.Text Then
-                            myIDLink = myID
+                            setIDToLink = myID
                         End If
                     Next
                 End If
@@ -134,7 +134,7 @@ Partial Public Class MenuStrip
                         ' No membership check is needed, since no movie can carry an idSet that
                         ' was only just created.
                         Dim insCommand2 As New SQLiteCommand("UPDATE movie SET idSet = @idSet WHERE idMovie = @idMovie", SQLconnect)
-                        insCommand2.Parameters.AddWithValue("@idSet", myIDLink)
+                        insCommand2.Parameters.AddWithValue("@idSet", setIDToLink)
                         insCommand2.Parameters.AddWithValue("@idMovie", TagRow)
                         insCommand2.ExecuteNonQuery()
                     Next
@@ -184,7 +184,7 @@ Partial Public Class MenuStrip
                         Dim TTitle As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
                         Dim myID As String = MysqlDtSets.Rows(Row).Item("idSet").ToString
                         If TTitle = txtNewSet.Text Then
-                            myIDLink = myID
+                            setIDToLink = myID
                         End If
                     Next
                 End If
@@ -192,7 +192,7 @@ Partial Public Class MenuStrip
                 For Row = 0 To MysqlDtMovies.Rows.Count - 1
                     Dim RowID As String = MysqlDtMovies.Rows(Row).Item("idSet").ToString
                     Dim RowLinkID As String = MysqlDtMovies.Rows(Row).Item("idMovie").ToString
-                    If RowID = myIDLink Then
+                    If RowID = setIDToLink Then
                         myArrayIds.Add(RowLinkID)
                     End If
                 Next
@@ -214,7 +214,7 @@ Partial Public Class MenuStrip
                             ' Parameters are written with the ? prefix here, and the names passed
                             ' to AddWithValue must match those in the SQL text.
                             Dim insCommand As New MySqlCommand("UPDATE movie SET idSet = ?idSet WHERE idMovie = ?idMovie", MysqlConn)
-                            insCommand.Parameters.AddWithValue("?idSet", myIDLink)
+                            insCommand.Parameters.AddWithValue("?idSet", setIDToLink)
                             insCommand.Parameters.AddWithValue("?idMovie", DIrRow)
                             insCommand.ExecuteNonQuery()
                         End If
@@ -224,7 +224,7 @@ Partial Public Class MenuStrip
                     MysqlDtSets.Clear()
                     MysqlDtSetlinkmovie.Clear()
                     MysqlDtMovies.Clear()
-                    MySqlDataAdapter2.Fill(MysqlDtSets)
+                    MySqlDataAdapterSets.Fill(MysqlDtSets)
                     MySqlDataAdapter1.Fill(MysqlDtMovies)
                     If My.Settings.TreeType = "SETS" Then
                         getAutocomplete_Sets()
@@ -241,13 +241,13 @@ Partial Public Class MenuStrip
                 insCommand.Parameters.AddWithValue("?strSet", txtNewSet.Text)
                 insCommand.ExecuteNonQuery()
                 MysqlDtSets.Rows.Clear()
-                MySqlDataAdapter2.Fill(MysqlDtSets)
+                MySqlDataAdapterSets.Fill(MysqlDtSets)
                 If MysqlDtSets.Rows.Count <> 0 Then
                     For Row = 0 To MysqlDtSets.Rows.Count - 1
                         Dim TTitle As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
                         Dim myID As String = MysqlDtSets.Rows(Row).Item("idSet").ToString
                         If TTitle = txtNewSet.Text Then
-                            myIDLink = myID
+                            setIDToLink = myID
                         End If
                     Next
                 End If
@@ -258,7 +258,7 @@ Partial Public Class MenuStrip
                     For Each lv As Object In lvCollection
                         Dim TagRow As String = lv.tag
                         Dim insCommand2 As New MySqlCommand("UPDATE movie SET idSet = ?idSet WHERE idMovie = ?idMovie", MysqlConn)
-                        insCommand2.Parameters.AddWithValue("?idSet", myIDLink)
+                        insCommand2.Parameters.AddWithValue("?idSet", setIDToLink)
                         insCommand2.Parameters.AddWithValue("?idMovie", TagRow)
                         insCommand2.ExecuteNonQuery()
                     Next
@@ -266,7 +266,7 @@ Partial Public Class MenuStrip
                     TreeView1.Nodes.Clear()
                     MysqlDtSets.Clear()
                     MysqlDtMovies.Clear()
-                    MySqlDataAdapter2.Fill(MysqlDtSets)
+                    MySqlDataAdapterSets.Fill(MysqlDtSets)
                     MySqlDataAdapter1.Fill(MysqlDtMovies)
                     If My.Settings.TreeType = "SETS" Then
                         getAutocomplete_Sets()
@@ -306,7 +306,7 @@ Partial Public Class MenuStrip
                         Dim TTitle As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
                         Dim myID As String = MysqlDtSets.Rows(Row).Item("idSet").ToString
                         If TTitle = txtNewSet.Text Then
-                            myIDLink = myID
+                            setIDToLink = myID
                         End If
                     Next
                 End If
@@ -317,7 +317,7 @@ Partial Public Class MenuStrip
                 For Row = 0 To MysqlDtSetlinkmovie.Rows.Count - 1
                     Dim RowID As String = MysqlDtSetlinkmovie.Rows(Row).Item("idSet").ToString
                     Dim RowLinkID As String = MysqlDtSetlinkmovie.Rows(Row).Item("idMovie").ToString
-                    If RowID = myIDLink Then
+                    If RowID = setIDToLink Then
                         myArrayIds.Add(RowLinkID)
                     End If
                 Next
@@ -336,7 +336,7 @@ Partial Public Class MenuStrip
                         Next
                         If My.Settings.Test = "NO" Then
                             Dim insCommand As New SQLiteCommand("INSERT INTO setlinkmovie (idSet,idMovie) VALUES (@idSet,@idMovie);", SQLconnect)
-                            insCommand.Parameters.AddWithValue("@idSet", myIDLink)
+                            insCommand.Parameters.AddWithValue("@idSet", setIDToLink)
                             insCommand.Parameters.AddWithValue("@idMovie", DIrRow)
                             insCommand.ExecuteNonQuery()
                         End If
@@ -368,7 +368,7 @@ Partial Public Class MenuStrip
                         Dim TTitle As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
                         Dim myID As String = MysqlDtSets.Rows(Row).Item("idSet").ToString
                         If TTitle = txtNewSet.Text Then
-                            myIDLink = myID
+                            setIDToLink = myID
                         End If
                     Next
                 End If
@@ -381,7 +381,7 @@ Partial Public Class MenuStrip
                         ' Every selected movie gets a link row without a membership check, because
                         ' the set was created just above and has no links yet.
                         Dim insCommand2 As New SQLiteCommand("INSERT INTO setlinkmovie (idSet,idMovie) VALUES (@idSet,@idMovie);", SQLconnect)
-                        insCommand2.Parameters.AddWithValue("@idSet", myIDLink)
+                        insCommand2.Parameters.AddWithValue("@idSet", setIDToLink)
                         insCommand2.Parameters.AddWithValue("@idMovie", TagRow)
                         insCommand2.ExecuteNonQuery()
                     Next

@@ -213,8 +213,8 @@ Partial Public Class MenuStrip
 
         MysqlDtSets.Clear()
         MysqlDtSetlinkmovie.Clear()
-        MySqlDataAdapter2.Fill(MysqlDtSets)
-        MySqlDataAdapter3.Fill(MysqlDtSetlinkmovie)
+        MySqlDataAdapterSets.Fill(MysqlDtSets)
+        MySqlDataAdapterSetlinkmovie.Fill(MysqlDtSetlinkmovie)
 
         If My.Settings.TreeType = "SETS" Then
             fillTreeView_Frodo_Sets()
@@ -321,8 +321,8 @@ Partial Public Class MenuStrip
 
             MysqlDtSets.Clear()
             MysqlDtSetlinkmovie.Clear()
-            MySqlDataAdapter2.Fill(MysqlDtSets)
-            MySqlDataAdapter3.Fill(MysqlDtSetlinkmovie)
+            MySqlDataAdapterSets.Fill(MysqlDtSets)
+            MySqlDataAdapterSetlinkmovie.Fill(MysqlDtSetlinkmovie)
 
             If My.Settings.TreeType = "SETS" Then
                 getAutocomplete_Sets()
@@ -437,14 +437,14 @@ Partial Public Class MenuStrip
 
             ' The tables are loaded before fixOrphanedSets so it sees the state after the delete.
             ' They are reloaded afterwards so the tree and autocomplete reflect its changes.
-            MySqlDataAdapter2.Fill(MysqlDtSets)
+            MySqlDataAdapterSets.Fill(MysqlDtSets)
             MySqlDataAdapter1.Fill(MysqlDtMovies)
 
             fixOrphanedSets()
 
             MysqlDtSets.Clear()
             MysqlDtMovies.Clear()
-            MySqlDataAdapter2.Fill(MysqlDtSets)
+            MySqlDataAdapterSets.Fill(MysqlDtSets)
             MySqlDataAdapter1.Fill(MysqlDtMovies)
 
 

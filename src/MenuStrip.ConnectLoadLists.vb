@@ -35,7 +35,7 @@ Partial Public Class MenuStrip
                                              "; Character Set=utf8 "
                 MysqlConn.Open()
                 MySqlDataAdapter1 = New MySqlDataAdapter("SELECT * FROM movie", MysqlConn)
-                MySqlDataAdapter2 = New MySqlDataAdapter("SELECT * FROM sets", MysqlConn)
+                MySqlDataAdapterSets = New MySqlDataAdapter("SELECT * FROM sets", MysqlConn)
                 MySqlDataAdapter4 = New MySqlDataAdapter("SELECT * FROM files", MysqlConn)
                 MySqlDataAdapter5 = New MySqlDataAdapter("SELECT * FROM path", MysqlConn)
                 MySqlDataAdapter6 = New MySqlDataAdapter("SELECT * FROM bookmark", MysqlConn)
@@ -55,7 +55,7 @@ Partial Public Class MenuStrip
                 ' Fill adds rows to whatever a table already holds, which is why the connect path
                 ' calls clearDataTables first.
                 MySqlDataAdapter1.Fill(MysqlDtMovies)
-                MySqlDataAdapter2.Fill(MysqlDtSets)
+                MySqlDataAdapterSets.Fill(MysqlDtSets)
                 MySqlDataAdapter4.Fill(MysqlDtFiles)
                 MySqlDataAdapter5.Fill(MysqlDtPath)
                 MySqlDataAdapter6.Fill(MysqlDtBookmark)
@@ -232,12 +232,12 @@ Partial Public Class MenuStrip
         MysqlDtGenreslinkmovie.Rows.Clear()
 
         MySqlDataAdapter1 = New MySqlDataAdapter("SELECT * FROM movie", MysqlConn)
-        MySqlDataAdapter2 = New MySqlDataAdapter("SELECT * FROM sets", MysqlConn)
+        MySqlDataAdapterSets = New MySqlDataAdapter("SELECT * FROM sets", MysqlConn)
         MySqlDataAdapter10 = New MySqlDataAdapter("SELECT * FROM genre", MysqlConn)
         MySqlDataAdapter11 = New MySqlDataAdapter("SELECT * FROM genrelinkmovie", MysqlConn)
 
         MySqlDataAdapter1.Fill(MysqlDtMovies)
-        MySqlDataAdapter2.Fill(MysqlDtSets)
+        MySqlDataAdapterSets.Fill(MysqlDtSets)
         MySqlDataAdapter10.Fill(MysqlDtGenres)
         MySqlDataAdapter11.Fill(MysqlDtGenreslinkmovie)
 

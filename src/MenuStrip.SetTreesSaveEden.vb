@@ -4,9 +4,9 @@ Partial Public Class MenuStrip
     Inherits System.Windows.Forms.Form
 
     Private MysqlConn As MySqlConnection
-    Private MySqlDataAdapter2 As MySqlDataAdapter
-    Private MySqlDataAdapter3 As MySqlDataAdapter
-    Dim myIDLink As String
+    Private MySqlDataAdapterSets As MySqlDataAdapter
+    Private MySqlDataAdapterSetlinkmovie As MySqlDataAdapter
+    Dim setIDToLink As String
 
     Friend WithEvents txtNewSet As System.Windows.Forms.TextBox
     Friend WithEvents ListView1 As System.Windows.Forms.ListView
@@ -83,7 +83,7 @@ Partial Public Class MenuStrip
         ' Clear the treeview (otherwise, if you call this again, you'll get duplicate data).
         myNodes.Clear()
         Dim listText As New ArrayList
-        Dim ValiddoubleSet As Boolean = True
+        Dim ascendingOrder As Boolean = True
         Dim sortedList As New ArrayList
 
 
@@ -100,52 +100,52 @@ Partial Public Class MenuStrip
 
         If MysqlDtSets.Rows.Count <> Nothing Then
             For i = 0 To MysqlDtSets.Rows.Count - 1
-                Dim movieIDset As String = MysqlDtSets.Rows(i).Item("idSet").ToString
+                Dim rowSetID As String = MysqlDtSets.Rows(i).Item("idSet").ToString
 
                 For a = 0 To MysqlDtMovies.Rows.Count - 1
-                    Dim stridset As String = MysqlDtMovies.Rows(a).Item("idSet").ToString
+                    Dim movieSetID As String = MysqlDtMovies.Rows(a).Item("idSet").ToString
 
-                    If movieIDset = stridset Then
-                        Dim tnLink As New ListViewItem
+                    If rowSetID = movieSetID Then
+                        Dim movieItem As New ListViewItem
                         Dim theMovie As String = MysqlDtMovies.Rows(a).Item("c00").ToString
-                        Dim theThe As String = MysqlDtMovies.Rows(a).Item("c10").ToString
-                        Dim theYear As String = MysqlDtMovies.Rows(a).Item("c07").ToString
+                        Dim movieSortTitle As String = MysqlDtMovies.Rows(a).Item("c10").ToString
+                        Dim movieYear As String = MysqlDtMovies.Rows(a).Item("c07").ToString
                         ' Length = Nothing means an empty c10, which falls back to c00. Unlike
                         ' fillTreeView_Frodo_Sets, movies with a null c00 are not skipped here.
-                        If theThe.Length = Nothing Then
-                            tnLink.Text = "( " & theYear & " ) " & MysqlDtMovies.Rows(a).Item("c00").ToString
+                        If movieSortTitle.Length = Nothing Then
+                            movieItem.Text = "( " & movieYear & " ) " & MysqlDtMovies.Rows(a).Item("c00").ToString
                         Else
-                            tnLink.Text = "( " & theYear & " ) " & MysqlDtMovies.Rows(a).Item("c10").ToString
+                            movieItem.Text = "( " & movieYear & " ) " & MysqlDtMovies.Rows(a).Item("c10").ToString
                         End If
-                        tnLink.Tag = MysqlDtMovies.Rows(a).Item("idMovie").ToString
+                        movieItem.Tag = MysqlDtMovies.Rows(a).Item("idMovie").ToString
                         ' The ListViewItem only carries data: Name holds the owning set id, Tag
                         ' the movie id, Text the label.
-                        tnLink.Name = MysqlDtSets.Rows(i).Item("idSet").ToString
+                        movieItem.Name = MysqlDtSets.Rows(i).Item("idSet").ToString
 
-                        sortedList.Add(tnLink)
+                        sortedList.Add(movieItem)
                     End If
                 Next
             Next
         End If
 
-        ' ValiddoubleSet is always True at this point.
-        Dim sorter As New SortListArray(ValiddoubleSet)
+        ' ascendingOrder is always True at this point.
+        Dim sorter As New SortListArray(ascendingOrder)
         sortedList.Sort(sorter)
 
         For Each tn As TreeNode In myNodes
 
             Dim mySets As String = tn.Text
-            Dim myStr As String = tn.Tag
-            Dim strTemp As Integer = myStr.IndexOf("|")
-            Dim mySetsID As String = myStr.Substring(0, strTemp)
+            Dim setTag As String = tn.Tag
+            Dim barIndex As Integer = setTag.IndexOf("|")
+            Dim setID As String = setTag.Substring(0, barIndex)
 
             For Each item In sortedList
                 ' Late-bound member access on Object, which needs Option Strict Off.
-                Dim itemID As String = item.name
+                Dim itemSetID As String = item.name
                 Dim itemtag As String = item.tag
                 Dim itemtext As String = item.text
 
-                If mySetsID = itemID Then
+                If setID = itemSetID Then
                     Dim tn2 As New TreeNode
                     tn2.Text = itemtext
                     tn2.Tag = itemtag & "|ITEMS"
@@ -157,9 +157,9 @@ Partial Public Class MenuStrip
         Next
 
         'Now add the nodes to the treeview...
-        Dim sortergood As New SortListArray(ValiddoubleSet)
+        Dim nodeSorter As New SortListArray(ascendingOrder)
         ' The same comparer type that sorted the ListViewItems also sorts the TreeNodes.
-        myNodes.Sort(sortergood)
+        myNodes.Sort(nodeSorter)
 
         Dim nodeA As TreeNode() = New TreeNode(myNodes.Count - 1) {}
         myNodes.CopyTo(nodeA)
@@ -171,9 +171,9 @@ Partial Public Class MenuStrip
     Private Sub SaveMySQL_Eden()
         Try
 
-            Dim noDuplicateSet As String
-            Dim ID As String
-            Dim AddCount As Integer
+            Dim setName As String
+            Dim setID As String
+            Dim setIndex As Integer
 
             '8888888888888888888888888888888888888888888888888888888888888888888888888888888
             'CHECK IF THE SET ALREADY EXIST IN THE DATABASE
@@ -182,10 +182,10 @@ Partial Public Class MenuStrip
             Dim mysetList As New ArrayList
 
             If MysqlDtSets.Rows.Count <> Nothing Then
-                For AddCount = 0 To MysqlDtSets.Rows.Count - 1
-                    noDuplicateSet = MysqlDtSets.Rows(AddCount).Item("strSet").ToString
+                For setIndex = 0 To MysqlDtSets.Rows.Count - 1
+                    setName = MysqlDtSets.Rows(setIndex).Item("strSet").ToString
 
-                    If txtNewSet.Text = noDuplicateSet Then
+                    If txtNewSet.Text = setName Then
                         My.Settings.checkBox = "YES"
                     End If
 
@@ -199,27 +199,27 @@ Partial Public Class MenuStrip
             If My.Settings.checkBox = "YES" Then
                 'ADD ITEM TO "EXITING SET" - NOT "NEWLY CREATED"
                 If MysqlDtSets.Rows.Count <> Nothing Then
-                    For AddCount = 0 To MysqlDtSets.Rows.Count - 1
-                        noDuplicateSet = MysqlDtSets.Rows(AddCount).Item("strSet").ToString
-                        ID = MysqlDtSets.Rows(AddCount).Item("idSet").ToString
+                    For setIndex = 0 To MysqlDtSets.Rows.Count - 1
+                        setName = MysqlDtSets.Rows(setIndex).Item("strSet").ToString
+                        setID = MysqlDtSets.Rows(setIndex).Item("idSet").ToString
 
-                        If noDuplicateSet = txtNewSet.Text Then
-                            myIDLink = ID
+                        If setName = txtNewSet.Text Then
+                            setIDToLink = setID
                         End If
                     Next
                 End If
 
 
-                Dim setmovielist As New ArrayList
+                Dim setMovieIDs As New ArrayList
 
                 ' Links are read from the in-memory table as of its last Fill, not from the
                 ' database.
-                For Movies = 0 To MysqlDtSetlinkmovie.Rows.Count - 1
-                    Dim setlinkmovie_setID As String = MysqlDtSetlinkmovie.Rows(Movies).Item("idSet").ToString
-                    Dim setlinkmovie_movieID As String = MysqlDtSetlinkmovie.Rows(Movies).Item("idMovie").ToString
+                For linkIndex = 0 To MysqlDtSetlinkmovie.Rows.Count - 1
+                    Dim setlinkmovie_setID As String = MysqlDtSetlinkmovie.Rows(linkIndex).Item("idSet").ToString
+                    Dim setlinkmovie_movieID As String = MysqlDtSetlinkmovie.Rows(linkIndex).Item("idMovie").ToString
 
-                    If setlinkmovie_setID = myIDLink Then
-                        setmovielist.Add(setlinkmovie_movieID)
+                    If setlinkmovie_setID = setIDToLink Then
+                        setMovieIDs.Add(setlinkmovie_movieID)
                     End If
                 Next
 
@@ -237,10 +237,10 @@ Partial Public Class MenuStrip
                         ' Reset for each item so that one already-linked movie doesn't suppress
                         ' the inserts for the movies after it.
                         My.Settings.Test = "NO"
-                        Dim MoviesID As String = item.tag
+                        Dim movieID As String = item.tag
 
-                        For Each s In setmovielist
-                            If s = MoviesID Then
+                        For Each s In setMovieIDs
+                            If s = movieID Then
                                 My.Settings.Test = "YES"
                             End If
                         Next
@@ -249,13 +249,13 @@ Partial Public Class MenuStrip
                         ' selection twice adds no duplicate setlinkmovie rows.
                         If My.Settings.Test = "NO" Then
                             'Not yet in the setlinkmovie
-                            Dim strSQLadd As String = "INSERT INTO setlinkmovie (idSet,idMovie) VALUES (?idSet,?idMovie)"
-                            Dim comaddToDB As New MySqlCommand(strSQLadd, MysqlConn)
-                            comaddToDB.Parameters.AddWithValue("?idSet", myIDLink)
-                            comaddToDB.Parameters.AddWithValue("?idMovie", MoviesID)
+                            Dim insertLinkSql As String = "INSERT INTO setlinkmovie (idSet,idMovie) VALUES (?idSet,?idMovie)"
+                            Dim insertLinkCommand As New MySqlCommand(insertLinkSql, MysqlConn)
+                            insertLinkCommand.Parameters.AddWithValue("?idSet", setIDToLink)
+                            insertLinkCommand.Parameters.AddWithValue("?idMovie", movieID)
                             ' No transaction wraps these inserts. If one fails, the links already
                             ' written stay and the Catch reports the error.
-                            comaddToDB.ExecuteNonQuery()
+                            insertLinkCommand.ExecuteNonQuery()
                         End If
 
                     Next
@@ -265,8 +265,8 @@ Partial Public Class MenuStrip
                     ' ones. MysqlDtMovies is not refilled here.
                     MysqlDtSets.Clear()
                     MysqlDtSetlinkmovie.Clear()
-                    MySqlDataAdapter2.Fill(MysqlDtSets)
-                    MySqlDataAdapter3.Fill(MysqlDtSetlinkmovie)
+                    MySqlDataAdapterSets.Fill(MysqlDtSets)
+                    MySqlDataAdapterSetlinkmovie.Fill(MysqlDtSetlinkmovie)
                     ' The tree is rebuilt only in SETS mode; otherwise only the tables are
                     ' refreshed.
                     If My.Settings.TreeType = "SETS" Then
@@ -289,10 +289,10 @@ Partial Public Class MenuStrip
                 ' The set row is inserted before the selection is checked, so with nothing
                 ' selected the new set stays in the database with no movies and the message still
                 ' appears.
-                Dim strSQLaddnewSET As String = "INSERT INTO sets (strSet) VALUES (?strSet)"
-                Dim comaddtoDBnewSET As New MySqlCommand(strSQLaddnewSET, MysqlConn)
-                comaddtoDBnewSET.Parameters.AddWithValue("?strSet", txtNewSet.Text)
-                comaddtoDBnewSET.ExecuteNonQuery()
+                Dim insertSetSql As String = "INSERT INTO sets (strSet) VALUES (?strSet)"
+                Dim insertSetCommand As New MySqlCommand(insertSetSql, MysqlConn)
+                insertSetCommand.Parameters.AddWithValue("?strSet", txtNewSet.Text)
+                insertSetCommand.ExecuteNonQuery()
 
 
                 '*********************
@@ -300,19 +300,19 @@ Partial Public Class MenuStrip
                 MysqlDtSets.Rows.Clear()
                 ' Reloading is how the new set's idSet is learned: the INSERT supplies only
                 ' strSet, and the id is then looked up by name below.
-                MySqlDataAdapter2.Fill(MysqlDtSets)
+                MySqlDataAdapterSets.Fill(MysqlDtSets)
                 '*********************
 
                 '*****************************************************************************************
                 'NOW ADD THE ITEM TO THE "NEW CREATED SET"
                 If MysqlDtSets.Rows.Count <> Nothing Then
-                    For AddCount = 0 To MysqlDtSets.Rows.Count - 1
-                        noDuplicateSet = MysqlDtSets.Rows(AddCount).Item("strSet").ToString
-                        ID = MysqlDtSets.Rows(AddCount).Item("idSet").ToString
+                    For setIndex = 0 To MysqlDtSets.Rows.Count - 1
+                        setName = MysqlDtSets.Rows(setIndex).Item("strSet").ToString
+                        setID = MysqlDtSets.Rows(setIndex).Item("idSet").ToString
 
                         ' If several sets share this name, the last one in table order wins.
-                        If noDuplicateSet = txtNewSet.Text Then
-                            myIDLink = ID
+                        If setName = txtNewSet.Text Then
+                            setIDToLink = setID
                         End If
                     Next
                 End If
@@ -320,7 +320,7 @@ Partial Public Class MenuStrip
 
                 Dim SelectedItems As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
 
-                Dim setmovielist As New ArrayList
+                Dim setMovieIDs As New ArrayList
 
 
                 Dim myRow As DataRow = MysqlDtSets.NewRow
@@ -328,20 +328,20 @@ Partial Public Class MenuStrip
                 If SelectedItems.Count > 0 Then
                     For Each item In SelectedItems
 
-                        Dim MoviesID As String = item.tag
+                        Dim movieID As String = item.tag
 
-                        Dim strSQLadd As String = "INSERT INTO setlinkmovie (idSet,idMovie) VALUES (?idSet,?idMovie)"
-                        Dim comaddToDB As New MySqlCommand(strSQLadd, MysqlConn)
-                        comaddToDB.Parameters.AddWithValue("?idSet", myIDLink)
-                        comaddToDB.Parameters.AddWithValue("?idMovie", MoviesID)
-                        comaddToDB.ExecuteNonQuery()
+                        Dim insertLinkSql As String = "INSERT INTO setlinkmovie (idSet,idMovie) VALUES (?idSet,?idMovie)"
+                        Dim insertLinkCommand As New MySqlCommand(insertLinkSql, MysqlConn)
+                        insertLinkCommand.Parameters.AddWithValue("?idSet", setIDToLink)
+                        insertLinkCommand.Parameters.AddWithValue("?idMovie", movieID)
+                        insertLinkCommand.ExecuteNonQuery()
                     Next
 
                     Me.TreeView1.Nodes.Clear()
                     MysqlDtSets.Clear()
                     MysqlDtSetlinkmovie.Clear()
-                    MySqlDataAdapter2.Fill(MysqlDtSets)
-                    MySqlDataAdapter3.Fill(MysqlDtSetlinkmovie)
+                    MySqlDataAdapterSets.Fill(MysqlDtSets)
+                    MySqlDataAdapterSetlinkmovie.Fill(MysqlDtSetlinkmovie)
                     If My.Settings.TreeType = "SETS" Then
                         getAutocomplete_Sets()
                         fillTreeView_Frodo_Sets()

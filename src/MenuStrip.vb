@@ -109,8 +109,8 @@ Partial Public Class MenuStrip
 
                 'The following commands create the data adapters for each table
                 MySqlDataAdapter1 = New MySqlDataAdapter("SELECT * FROM movie", MysqlConn)
-                MySqlDataAdapter2 = New MySqlDataAdapter("SELECT * FROM sets", MysqlConn)
-                MySqlDataAdapter3 = New MySqlDataAdapter("SELECT * FROM setlinkmovie", MysqlConn)
+                MySqlDataAdapterSets = New MySqlDataAdapter("SELECT * FROM sets", MysqlConn)
+                MySqlDataAdapterSetlinkmovie = New MySqlDataAdapter("SELECT * FROM setlinkmovie", MysqlConn)
                 MySqlDataAdapter4 = New MySqlDataAdapter("SELECT * FROM files", MysqlConn)
                 MySqlDataAdapter5 = New MySqlDataAdapter("SELECT * FROM path", MysqlConn)
                 MySqlDataAdapter6 = New MySqlDataAdapter("SELECT * FROM bookmark", MysqlConn)
@@ -122,8 +122,8 @@ Partial Public Class MenuStrip
                 MysqlCommandBuilder = New MySqlCommandBuilder(MySqlDataAdapter1)
 
                 MySqlDataAdapter1.Fill(MysqlDtMovies)
-                MySqlDataAdapter2.Fill(MysqlDtSets)
-                MySqlDataAdapter3.Fill(MysqlDtSetlinkmovie)
+                MySqlDataAdapterSets.Fill(MysqlDtSets)
+                MySqlDataAdapterSetlinkmovie.Fill(MysqlDtSetlinkmovie)
                 MySqlDataAdapter4.Fill(MysqlDtFiles)
                 MySqlDataAdapter5.Fill(MysqlDtPath)
                 MySqlDataAdapter6.Fill(MysqlDtBookmark)
@@ -167,8 +167,8 @@ Partial Public Class MenuStrip
         'in order to keep the datatables in sync with the mysql database!!!
 
         MySqlDataAdapter1 = New MySqlDataAdapter("SELECT * FROM movie", MysqlConn)
-        MySqlDataAdapter2 = New MySqlDataAdapter("SELECT * FROM sets", MysqlConn)
-        MySqlDataAdapter3 = New MySqlDataAdapter("SELECT * FROM setlinkmovie", MysqlConn)
+        MySqlDataAdapterSets = New MySqlDataAdapter("SELECT * FROM sets", MysqlConn)
+        MySqlDataAdapterSetlinkmovie = New MySqlDataAdapter("SELECT * FROM setlinkmovie", MysqlConn)
         MySqlDataAdapter4 = New MySqlDataAdapter("SELECT * FROM files", MysqlConn)
         MySqlDataAdapter5 = New MySqlDataAdapter("SELECT * FROM path", MysqlConn)
         MySqlDataAdapter6 = New MySqlDataAdapter("SELECT * FROM bookmark", MysqlConn)
@@ -193,8 +193,8 @@ Partial Public Class MenuStrip
         MysqlDtGenres.Clear()
         MysqlDtGenreslinkmovie.Clear()
         MySqlDataAdapter1.Fill(MysqlDtMovies)
-        MySqlDataAdapter2.Fill(MysqlDtSets)
-        MySqlDataAdapter3.Fill(MysqlDtSetlinkmovie)
+        MySqlDataAdapterSets.Fill(MysqlDtSets)
+        MySqlDataAdapterSetlinkmovie.Fill(MysqlDtSetlinkmovie)
         MySqlDataAdapter4.Fill(MysqlDtFiles)
         MySqlDataAdapter5.Fill(MysqlDtPath)
         MySqlDataAdapter6.Fill(MysqlDtBookmark)
