@@ -14,9 +14,6 @@ Partial Public Class MenuStrip
     Private Sub fillTreeView_Frodo_Sets()
         ' Clear the treeview (otherwise, if you call this again, you'll get duplicate data).
         myNodes.Clear()
-        Dim listText As New ArrayList
-        Dim listTags As New ArrayList
-        Dim ValiddoubleSet As Boolean = True
 
 
         ' Group Join keeps sets with no matching movie as an empty group, which later turns red.
@@ -82,7 +79,6 @@ Partial Public Class MenuStrip
     Private Sub fillTreeView_Frodo_Sets1()
         ' Clear the treeview (otherwise, if you call this again, you'll get duplicate data).
         myNodes.Clear()
-        Dim listText As New ArrayList
         Dim ascendingOrder As Boolean = True
         Dim sortedList As New ArrayList
 
@@ -107,7 +103,6 @@ Partial Public Class MenuStrip
 
                     If rowSetID = movieSetID Then
                         Dim movieItem As New ListViewItem
-                        Dim theMovie As String = MysqlDtMovies.Rows(a).Item("c00").ToString
                         Dim movieSortTitle As String = MysqlDtMovies.Rows(a).Item("c10").ToString
                         Dim movieYear As String = MysqlDtMovies.Rows(a).Item("c07").ToString
                         ' Length = Nothing means an empty c10, which falls back to c00. Unlike
@@ -134,7 +129,6 @@ Partial Public Class MenuStrip
 
         For Each tn As TreeNode In myNodes
 
-            Dim mySets As String = tn.Text
             Dim setTag As String = tn.Tag
             Dim barIndex As Integer = setTag.IndexOf("|")
             Dim setID As String = setTag.Substring(0, barIndex)
@@ -226,10 +220,8 @@ Partial Public Class MenuStrip
                 My.Settings.Test = "NO"
                 Dim SelectedItems As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
 
-                Dim mylistList As New ArrayList
 
 
-                Dim myRow As DataRow = MysqlDtSets.NewRow
 
                 If SelectedItems.Count > 0 Then
                     For Each item In SelectedItems
@@ -320,10 +312,8 @@ Partial Public Class MenuStrip
 
                 Dim SelectedItems As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
 
-                Dim setMovieIDs As New ArrayList
 
 
-                Dim myRow As DataRow = MysqlDtSets.NewRow
 
                 If SelectedItems.Count > 0 Then
                     For Each item In SelectedItems
