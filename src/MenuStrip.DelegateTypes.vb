@@ -7,7 +7,7 @@ Partial Public Class MenuStrip
     ''' <summary>
     ''' Delegate types for parameterless Sub methods with no return value.
     ''' </summary>
-    Private Delegate Sub delegate_deletMySQL()
+    Private Delegate Sub delegate_deleteMySQL()
 
     Private Delegate Sub delegate_fillAutocomplete()
 

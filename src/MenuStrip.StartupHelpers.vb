@@ -12,13 +12,13 @@ Partial Public Class MenuStrip
 
     Public Sub New()
         InitializeComponent()
-        FormInitiateMysqlDatatypes()
+        createConnectionsAndTables()
     End Sub
 
     ''' <summary>
     ''' Creates the connections, tables, commands and lists that the other parts fill and reuse.
     ''' </summary>
-    Private Sub FormInitiateMysqlDatatypes()
+    Private Sub createConnectionsAndTables()
         MysqlConn = New MySqlConnection
         SQLconnect = New SQLiteConnection
         SQLconnectBackup = New SQLiteConnection

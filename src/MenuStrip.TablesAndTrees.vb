@@ -48,7 +48,7 @@ Partial Public Class MenuStrip
         myNodes.Clear()
 
 
-        ' Based on Mysqldatatypes  created in FormInitiateMysqlDatatypes()
+        ' Based on Mysqldatatypes  created in createConnectionsAndTables()
 
         Dim myItemMovieNodes As New ArrayList
 
@@ -160,7 +160,7 @@ Partial Public Class MenuStrip
         myNodes.Clear()
 
 
-        ' Based on Mysqldatatypes  created in FormInitiateMysqlDatatypes()
+        ' Based on Mysqldatatypes  created in createConnectionsAndTables()
 
 
 
@@ -283,7 +283,7 @@ Partial Public Class MenuStrip
         myNodes.Clear()
 
 
-        ' Based on Mysqldatatypes  created in FormInitiateMysqlDatatypes()
+        ' Based on Mysqldatatypes  created in createConnectionsAndTables()
 
 
 
@@ -388,7 +388,7 @@ Partial Public Class MenuStrip
         myNodes.Clear()
 
 
-        ' Based on Mysqldatatypes  created in FormInitiateMysqlDatatypes()
+        ' Based on Mysqldatatypes  created in createConnectionsAndTables()
 
 
         Dim myGenres As New ArrayList
