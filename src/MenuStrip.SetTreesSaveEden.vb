@@ -172,8 +172,6 @@ Partial Public Class MenuStrip
             '8888888888888888888888888888888888888888888888888888888888888888888888888888888
             'CHECK IF THE SET ALREADY EXIST IN THE DATABASE
             My.Settings.checkBox = "NO"
-            Dim myuniquesetList As New ArrayList
-            Dim mysetList As New ArrayList
 
             If MysqlDtSets.Rows.Count <> Nothing Then
                 For setIndex = 0 To MysqlDtSets.Rows.Count - 1
