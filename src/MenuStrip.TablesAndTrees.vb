@@ -50,7 +50,7 @@ Partial Public Class MenuStrip
 
         ' Based on Mysqldatatypes  created in createConnectionsAndTables()
 
-        Dim myItemMovieNodes As New ArrayList
+        Dim myMovieItems As New ArrayList
 
         Dim ascendingOrder As Boolean = True
 
@@ -100,7 +100,7 @@ Partial Public Class MenuStrip
                         item.Name = MysqlDtSetlinkmovie.Rows(i).Item("idSet").ToString
 
                         ' 1. add them all to middle nodes 
-                        myItemMovieNodes.Add(item)
+                        myMovieItems.Add(item)
 
                     End If
                 Next
@@ -117,7 +117,7 @@ Partial Public Class MenuStrip
             Dim index As Integer = setTag.IndexOf("|")
             Dim IDSet As String = setTag.Substring(0, index)
 
-            For Each movieItem As Object In myItemMovieNodes
+            For Each movieItem As Object In myMovieItems
                 ' movieItem is typed Object, so these reads of the ListViewItem's Name, Tag and Text
                 ' are late-bound and need Option Strict Off.
                 Dim name As String = movieItem.name
