@@ -35,7 +35,7 @@ Partial Public Class MenuStrip
                                              "; Character Set=utf8 "
                 MysqlConn.Open()
                 MySqlDataAdapter1 = New MySqlDataAdapter("SELECT * FROM movie", MysqlConn)
-                MySqlDataAdapter2 = New MySqlDataAdapter("SELECT * FROM sets", MysqlConn)
+                MySqlDataAdapterSets = New MySqlDataAdapter("SELECT * FROM sets", MysqlConn)
                 MySqlDataAdapter4 = New MySqlDataAdapter("SELECT * FROM files", MysqlConn)
                 MySqlDataAdapter5 = New MySqlDataAdapter("SELECT * FROM path", MysqlConn)
                 MySqlDataAdapter6 = New MySqlDataAdapter("SELECT * FROM bookmark", MysqlConn)
@@ -55,7 +55,7 @@ Partial Public Class MenuStrip
                 ' Fill adds rows to whatever a table already holds, which is why the connect path
                 ' calls clearDataTables first.
                 MySqlDataAdapter1.Fill(MysqlDtMovies)
-                MySqlDataAdapter2.Fill(MysqlDtSets)
+                MySqlDataAdapterSets.Fill(MysqlDtSets)
                 MySqlDataAdapter4.Fill(MysqlDtFiles)
                 MySqlDataAdapter5.Fill(MysqlDtPath)
                 MySqlDataAdapter6.Fill(MysqlDtBookmark)
@@ -91,7 +91,7 @@ Partial Public Class MenuStrip
     ''' and SQLite never leaves the other open. Sort titles and orphaned sets are fixed before the
     ''' list is built, so the list shows the corrected data.
     ''' </summary>
-    Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ConnectToolStripMenuItem.Click
+    Private Sub ConnectToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ConnectToolStripMenuItem.Click
         Try
             If My.Settings.Connection = "MySQL" Then
                 If MysqlConn.State <> ConnectionState.Closed Then
@@ -108,7 +108,7 @@ Partial Public Class MenuStrip
                 ConnectToMySQL_Frodo()
                 fixSortTitle()
                 fixOrphanedSets()
-                fillListBox_Frodo()
+                fillListView_Frodo()
 
                 ' The tree, set autocomplete and right-click set menu are built only in SETS mode.
                 If My.Settings.TreeType = "SETS" Then
@@ -134,7 +134,7 @@ Partial Public Class MenuStrip
                 connectToSQLite_Frodo()
                 fixSortTitle_SQLite()
                 fixOrphanedSets_SQLite()
-                fillListBox_Frodo()
+                fillListView_Frodo()
 
                 If My.Settings.TreeType = "SETS" Then
                     getAutocomplete_Sets()
@@ -232,12 +232,12 @@ Partial Public Class MenuStrip
         MysqlDtGenreslinkmovie.Rows.Clear()
 
         MySqlDataAdapter1 = New MySqlDataAdapter("SELECT * FROM movie", MysqlConn)
-        MySqlDataAdapter2 = New MySqlDataAdapter("SELECT * FROM sets", MysqlConn)
+        MySqlDataAdapterSets = New MySqlDataAdapter("SELECT * FROM sets", MysqlConn)
         MySqlDataAdapter10 = New MySqlDataAdapter("SELECT * FROM genre", MysqlConn)
         MySqlDataAdapter11 = New MySqlDataAdapter("SELECT * FROM genrelinkmovie", MysqlConn)
 
         MySqlDataAdapter1.Fill(MysqlDtMovies)
-        MySqlDataAdapter2.Fill(MysqlDtSets)
+        MySqlDataAdapterSets.Fill(MysqlDtSets)
         MySqlDataAdapter10.Fill(MysqlDtGenres)
         MySqlDataAdapter11.Fill(MysqlDtGenreslinkmovie)
 
@@ -262,7 +262,7 @@ Partial Public Class MenuStrip
     ''' Group, TreeType and Search are forced to MOVIES, SETS and YES on every start, whatever was
     ''' saved. The tables start empty here, so the connect is not preceded by clearDataTables.
     ''' </summary>
-    Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuStrip_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             My.Settings.Group = "MOVIES"
             ' Paired with ResumeDrawing in Finally, so the many control changes paint once.
@@ -289,7 +289,7 @@ Partial Public Class MenuStrip
                     fixSortTitle()
                     fixSortTitle_TV()
                     fixOrphanedSets()
-                    fillListBox_Frodo()
+                    fillListView_Frodo()
 
                     If My.Settings.TreeType = "SETS" Then
                         getAutocomplete_Sets()
@@ -305,7 +305,7 @@ Partial Public Class MenuStrip
                     fixSortTitle_SQLite()
                     fixSortTitle_SQLite_TV()
                     fixOrphanedSets_SQLite()
-                    fillListBox_Frodo()
+                    fillListView_Frodo()
 
                     If My.Settings.TreeType = "SETS" Then
                         getAutocomplete_Sets()
@@ -351,7 +351,7 @@ Partial Public Class MenuStrip
     ''' Handles the Disconnect menu item. TreeType goes back to SETS and txtNewSet is re-enabled, so
     ''' the next connect starts from the default state.
     ''' </summary>
-    Private Sub Button5_Click(sender As System.Object, e As System.EventArgs) Handles DisconnectToolStripMenuItem.Click
+    Private Sub DisconnectToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles DisconnectToolStripMenuItem.Click
         Try
 
             My.Settings.TreeType = "SETS"
@@ -374,23 +374,22 @@ Partial Public Class MenuStrip
     End Sub
 
     ''' <summary>
-    ''' Uses the same title choice as fillListBox_Frodo, but without the Deleted filter, the year or
+    ''' Uses the same title choice as fillListView_Frodo, but without the Deleted filter, the year or
     ''' the star markers.
     ''' </summary>
-    Private Sub fillListBox_Eden()
+    Private Sub fillListView_Eden()
         Dim myArrayList_ListView As New ArrayList()
-        Dim descendingOrder As Boolean = True
+        Dim ascendingOrder As Boolean = True
         Dim i As Integer
 
 
         If MysqlDtMovies.Rows.Count <> 0 Then
             For i = 0 To MysqlDtMovies.Rows.Count - 1
 
-                Dim movieSort As String = MysqlDtMovies.Rows(i).Item("c00").ToString
-                Dim movieTitle As String = MysqlDtMovies.Rows(i).Item("c10").ToString
+                Dim movieSortTitle As String = MysqlDtMovies.Rows(i).Item("c10").ToString
                 Dim lvi As New ListViewItem
 
-                If movieTitle.Length = 0 Then
+                If movieSortTitle.Length = 0 Then
                     lvi.Text = MysqlDtMovies.Rows(i).Item("c00").ToString
                     lvi.Tag = MysqlDtMovies.Rows(i).Item("idMovie").ToString
                     myArrayList_ListView.Add(lvi)
@@ -402,7 +401,7 @@ Partial Public Class MenuStrip
 
             Next
 
-            Dim sorter As New SortListArray(descendingOrder)
+            Dim sorter As New SortListArray(ascendingOrder)
             myArrayList_ListView.Sort(sorter)
             ' AddRange appends and this method never clears ListView1, so the caller must clear it
             ' first.
@@ -415,13 +414,12 @@ Partial Public Class MenuStrip
     ''' idMovie as text. The star marks set membership in SETS mode and an empty c14 in GENRES mode.
     ''' Any other TreeType adds no colour or star.
     ''' </summary>
-    Private Sub fillListBox_Frodo()
+    Private Sub fillListView_Frodo()
         Dim myArrayList_ListView As New ArrayList()
-        Dim descendingOrder As Boolean = True
+        Dim ascendingOrder As Boolean = True
         Dim item_set_ID As String
         Dim item_sortTitle As String
         Dim item_year As String
-        Dim item_Genre As String
         ' The query is deferred and runs in the For Each below. Rows with Deleted = 1 are skipped,
         ' but the count check includes them, so a table holding only deleted rows still clears the
         ' list to empty.
@@ -434,11 +432,10 @@ Partial Public Class MenuStrip
         If MysqlDtMovies.Rows.Count <> 0 Then
             For Each item In qry
 
-                item_Genre = item.c00.ToString
                 item_sortTitle = item.c10.ToString
                 item_year = item.c07.ToString
                 item_set_ID = item.idSet.ToString
-                Dim movieArt As String = item.c14.ToString
+                Dim item_genres As String = item.c14.ToString
                 Dim lvi As New ListViewItem
 
                 If item_sortTitle.Length = 0 Then
@@ -460,7 +457,7 @@ Partial Public Class MenuStrip
                     End If
 
                     If My.Settings.TreeType = "GENRES" Then
-                        If movieArt.ToString.Length = 0 Then
+                        If item_genres.ToString.Length = 0 Then
                             lvi.ForeColor = Color.Red
                             lvi.Text = lvi.Text + " *"
                         End If
@@ -481,7 +478,7 @@ Partial Public Class MenuStrip
                     End If
 
                     If My.Settings.TreeType = "GENRES" Then
-                        If movieArt.ToString.Length = 0 Then
+                        If item_genres.ToString.Length = 0 Then
                             lvi.ForeColor = Color.Red
                             lvi.Text = lvi.Text + " *"
                         End If
@@ -492,10 +489,10 @@ Partial Public Class MenuStrip
 
             Next
 
-            Dim sorter As New SortListArray(descendingOrder)
+            Dim sorter As New SortListArray(ascendingOrder)
             myArrayList_ListView.Sort(sorter)
 
-            ' Cleared here, unlike in fillListBox_Eden, so repeated calls replace the items rather
+            ' Cleared here, unlike in fillListView_Eden, so repeated calls replace the items rather
             ' than append to them.
             ListView1.Items.Clear()
             ListView1.Items.AddRange(DirectCast(myArrayList_ListView.ToArray(GetType(ListViewItem)), ListViewItem()))
@@ -506,11 +503,10 @@ Partial Public Class MenuStrip
     ''' Shows are named by c15 when it is non-empty, else by c00, with no year. Only GENRES mode
     ''' marks items, in red with a star when c08 is empty. SETS mode leaves them uncoloured.
     ''' </summary>
-    Private Sub fillListBox_Frodo_TV()
+    Private Sub fillListView_Frodo_TV()
         Dim myArrayList_ListView As New ArrayList()
-        Dim descendingOrder As Boolean = True
+        Dim ascendingOrder As Boolean = True
         Dim item_sortTitle As String
-        Dim item_Genre As String
 
         Dim qry = From item1 As DataRow In MysqlDtTVShow.Rows
                      Select c00 = item1.Item("c00"), c15 = item1.Item("c15"), idShow = item1.Item("idShow"), c08 = item1.Item("c08")
@@ -519,9 +515,8 @@ Partial Public Class MenuStrip
             For Each item In qry
 
 
-                item_Genre = item.c00.ToString
                 item_sortTitle = item.c15.ToString
-                Dim item_thumb As String = item.c08.ToString
+                Dim item_genres As String = item.c08.ToString
 
                 Dim lvi As New ListViewItem
                 If item_sortTitle.Length = 0 Then
@@ -529,7 +524,7 @@ Partial Public Class MenuStrip
                     lvi.Tag = item.idShow.ToString
 
                     If My.Settings.TreeType = "GENRES" Then
-                        If item_thumb.ToString.Length = 0 Then
+                        If item_genres.ToString.Length = 0 Then
                             lvi.ForeColor = Color.Red
                             lvi.Text = lvi.Text + " *"
                         End If
@@ -541,7 +536,7 @@ Partial Public Class MenuStrip
                     lvi.Tag = item.idShow.ToString
 
                     If My.Settings.TreeType = "GENRES" Then
-                        If item_thumb.ToString.Length = 0 Then
+                        If item_genres.ToString.Length = 0 Then
                             lvi.ForeColor = Color.Red
                             lvi.Text = lvi.Text + " *"
                         End If
@@ -552,7 +547,7 @@ Partial Public Class MenuStrip
 
             Next
 
-            Dim sorter As New SortListArray(descendingOrder)
+            Dim sorter As New SortListArray(ascendingOrder)
             myArrayList_ListView.Sort(sorter)
 
             ListView1.Items.Clear()
