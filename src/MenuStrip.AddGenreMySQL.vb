@@ -23,8 +23,7 @@ Partial Public Class MenuStrip
         My.Settings.checkBox = "NO"
         myIdGenre = Nothing
         Dim IdGenre As String
-        Dim gList As New ArrayList
-        Dim result As New ArrayList
+        Dim movieIds As New ArrayList
         ' When the genre table is empty, no match is possible and the new-genre block runs.
         If (MysqlDtGenres.Rows.Count <> 0) Then
             For i As Integer = 0 To MysqlDtGenres.Rows.Count - 1
@@ -53,14 +52,14 @@ Partial Public Class MenuStrip
             MysqlDtGenres.Rows.Clear()
             MySqlDataAdapter10.Fill(MysqlDtGenres)
 
-            Dim _Collection = From row As DataRow In MysqlDtGenres.Rows Where CBool(row("strGenre") = txtNewSet.Text)
+            Dim newGenreRows = From row As DataRow In MysqlDtGenres.Rows Where CBool(row("strGenre") = txtNewSet.Text)
                              Select New With {.idGenre = row("idGenre")}
 
 
-            For Each _row In _Collection
+            For Each newGenreRow In newGenreRows
 
 
-                myIdGenre = _row.idGenre
+                myIdGenre = newGenreRow.idGenre
 
 
             Next
@@ -68,7 +67,6 @@ Partial Public Class MenuStrip
             trans = MysqlConn.BeginTransaction()
             command.Transaction = trans
 
-            Dim idmovie As String
 
             command.CommandText = "INSERT INTO genrelinkmovie (idGenre,idMovie) VALUES (?idGenre,?idMovie)"
             command.Connection = MysqlConn
@@ -77,13 +75,12 @@ Partial Public Class MenuStrip
 
                 ' The item's Tag holds the idMovie that is written to the link and later used to
                 ' update c14.
-                Dim descrizione As String = item.tag
-                idmovie = item.text
+                Dim movieId As String = item.tag
 
-                gList.Add(descrizione)
+                movieIds.Add(movieId)
 
                 command.Parameters.AddWithValue("?idGenre", myIdGenre)
-                command.Parameters.AddWithValue("?idMovie", descrizione)
+                command.Parameters.AddWithValue("?idMovie", movieId)
                 command.ExecuteNonQuery()
                 ' The same command object is reused for every title, so its parameters are cleared
                 ' each time and the next pass adds a fresh pair.
@@ -105,26 +102,26 @@ Partial Public Class MenuStrip
             command.CommandText = "UPDATE movie SET c14 = ?c14 WHERE idMovie = ?idMovie"
             command.Connection = MysqlConn
 
-            ' gList holds only the titles touched by this call, so only their stored genre text is
+            ' movieIds holds only the titles touched by this call, so only their stored genre text is
             ' rewritten.
-            For Each obj As Object In gList
+            For Each obj As Object In movieIds
 
-                Dim o = obj.ToString()
+                Dim movieId = obj.ToString()
 
                 ' The genre text is rebuilt from every link row of the title, not just the new
                 ' one. For example, links to Action and Drama give "Action / Drama", in link-table
                 ' order. A title with no links gets an empty string.
-                Dim genreResults = From movLG As DataRow In MysqlDtGenreslinkmovie.Rows Where CBool(movLG("idMovie") = o)
+                Dim genreLinks = From movLG As DataRow In MysqlDtGenreslinkmovie.Rows Where CBool(movLG("idMovie") = movieId)
                                     Select New With {.idgen = movLG("idGenre")}
 
-                Dim genreresults2 = From row As DataRow In MysqlDtGenres.Rows
+                Dim allGenres = From row As DataRow In MysqlDtGenres.Rows
                                    Select New With {.idgen = row("idGenre"), .strGenre = row("strGenre")}
 
-                Dim genres = From gen In genreResults
-                            Join gen2 In genreresults2 On gen.idgen Equals gen2.idgen
+                Dim genreNames = From gen In genreLinks
+                            Join gen2 In allGenres On gen.idgen Equals gen2.idgen
                         Select gen2.strGenre
 
-                Dim c14 As String = String.Join(" / ", genres)
+                Dim c14 As String = String.Join(" / ", genreNames)
                 command.Parameters.AddWithValue("?c14", c14)
                 command.Parameters.AddWithValue("?idMovie", obj.ToString())
                 command.ExecuteNonQuery()
@@ -149,13 +146,12 @@ Partial Public Class MenuStrip
 
             For Each item As Object In selectedItems
 
-                Dim descrizione As String = item.tag
-                Dim idmovie As String = item.text
+                Dim movieId As String = item.tag
 
                 ' Only titles not yet linked to this genre get a new link row and are queued for
                 ' the rebuild, so reapplying an existing genre leaves already-tagged titles
                 ' untouched.
-                Dim _Collectionmov2 = From row As DataRow In MysqlDtGenreslinkmovie.Rows Where CBool(row("idMovie") = descrizione AndAlso row("idGenre") = myIdGenre)
+                Dim existingLinks = From row As DataRow In MysqlDtGenreslinkmovie.Rows Where CBool(row("idMovie") = movieId AndAlso row("idGenre") = myIdGenre)
                                       Select New With {.idGenre = row("idGenre")}
 
 
@@ -167,11 +163,11 @@ Partial Public Class MenuStrip
                 command.CommandText = "INSERT INTO genrelinkmovie (idGenre,idMovie) VALUES (?idGenre,?idMovie)"
                 command.Connection = MysqlConn
 
-                If _Collectionmov2.Count = 0 Then
-                    gList.Add(descrizione)
+                If existingLinks.Count = 0 Then
+                    movieIds.Add(movieId)
 
                     command.Parameters.AddWithValue("?idGenre", myIdGenre)
-                    command.Parameters.AddWithValue("?idMovie", descrizione)
+                    command.Parameters.AddWithValue("?idMovie", movieId)
                     command.ExecuteNonQuery()
                     command.Parameters.Clear()
 
@@ -196,22 +192,22 @@ Partial Public Class MenuStrip
             command.CommandText = "UPDATE movie SET c14 = ?c14 WHERE idMovie = ?idMovie"
             command.Connection = MysqlConn
 
-            ' If every selected title already had this genre, gList is empty and no row is
+            ' If every selected title already had this genre, movieIds is empty and no row is
             ' updated.
-            For Each obj As Object In gList
+            For Each obj As Object In movieIds
 
-                Dim o = obj.ToString()
-                Dim genreResults = From movLG As DataRow In MysqlDtGenreslinkmovie.Rows Where CBool(movLG("idMovie") = o)
+                Dim movieId = obj.ToString()
+                Dim genreLinks = From movLG As DataRow In MysqlDtGenreslinkmovie.Rows Where CBool(movLG("idMovie") = movieId)
                                     Select New With {.idgen = movLG("idGenre")}
 
-                Dim genreresults2 = From row As DataRow In MysqlDtGenres.Rows
+                Dim allGenres = From row As DataRow In MysqlDtGenres.Rows
                                    Select New With {.idgen = row("idGenre"), .strGenre = row("strGenre")}
 
-                Dim genres = From gen In genreResults
-                            Join gen2 In genreresults2 On gen.idgen Equals gen2.idgen
+                Dim genreNames = From gen In genreLinks
+                            Join gen2 In allGenres On gen.idgen Equals gen2.idgen
                         Select gen2.strGenre
 
-                Dim c14 As String = String.Join(" / ", genres)
+                Dim c14 As String = String.Join(" / ", genreNames)
                 command.Parameters.AddWithValue("?c14", c14)
                 command.Parameters.AddWithValue("?idMovie", obj.ToString())
                 command.ExecuteNonQuery()
@@ -238,8 +234,7 @@ Partial Public Class MenuStrip
         My.Settings.checkBox = "NO"
         myIdGenre = Nothing
         Dim IdGenre As String
-        Dim gList As New ArrayList
-        Dim result As New ArrayList
+        Dim showIds As New ArrayList
         If (MysqlDtGenres.Rows.Count <> 0) Then
             For i As Integer = 0 To MysqlDtGenres.Rows.Count - 1
                 Dim strGenre As String = MysqlDtGenres.Rows(i)("strGenre").ToString()
@@ -263,14 +258,14 @@ Partial Public Class MenuStrip
             MysqlDtGenres.Rows.Clear()
             MySqlDataAdapter10.Fill(MysqlDtGenres)
 
-            Dim _Collection = From row As DataRow In MysqlDtGenres.Rows Where CBool(row("strGenre") = txtNewSet.Text)
+            Dim newGenreRows = From row As DataRow In MysqlDtGenres.Rows Where CBool(row("strGenre") = txtNewSet.Text)
                              Select New With {.idGenre = row("idGenre")}
 
 
-            For Each _row In _Collection
+            For Each newGenreRow In newGenreRows
 
 
-                myIdGenre = _row.idGenre
+                myIdGenre = newGenreRow.idGenre
 
 
             Next
@@ -278,7 +273,6 @@ Partial Public Class MenuStrip
             trans = MysqlConn.BeginTransaction()
             command.Transaction = trans
 
-            Dim idshow As String
 
             command.CommandText = "INSERT INTO genrelinktvshow (idGenre,idShow) VALUES (?idGenre,?idShow)"
             command.Connection = MysqlConn
@@ -286,13 +280,12 @@ Partial Public Class MenuStrip
             For Each item As Object In selectedItems
 
                 ' The item's Tag holds the idShow used for the link and for the c08 update.
-                Dim descrizione As String = item.tag
-                idshow = item.text
+                Dim showId As String = item.tag
 
-                gList.Add(descrizione)
+                showIds.Add(showId)
 
                 command.Parameters.AddWithValue("?idGenre", myIdGenre)
-                command.Parameters.AddWithValue("?idShow", descrizione)
+                command.Parameters.AddWithValue("?idShow", showId)
                 command.ExecuteNonQuery()
                 command.Parameters.Clear()
             Next
@@ -312,24 +305,24 @@ Partial Public Class MenuStrip
             command.CommandText = "UPDATE tvshow SET c08 = ?c08 WHERE idShow = ?idShow"
             command.Connection = MysqlConn
 
-            For Each obj As Object In gList
+            For Each obj As Object In showIds
 
-                Dim o = obj.ToString()
+                Dim showId = obj.ToString()
 
                 ' c08 is built from all link rows of the show joined to genre names with " / ".
                 ' For example, Comedy and Crime give "Comedy / Crime", and a show with no links
                 ' gets an empty string.
-                Dim genreResults = From movLG As DataRow In MysqlDtGenreslinktvshow.Rows Where CBool(movLG("idShow") = o)
-                                    Select New With {.idgen = movLG("idGenre")}
+                Dim genreLinks = From showLG As DataRow In MysqlDtGenreslinktvshow.Rows Where CBool(showLG("idShow") = showId)
+                                    Select New With {.idgen = showLG("idGenre")}
 
-                Dim genreresults2 = From row As DataRow In MysqlDtGenres.Rows
+                Dim allGenres = From row As DataRow In MysqlDtGenres.Rows
                                    Select New With {.idgen = row("idGenre"), .strGenre = row("strGenre")}
 
-                Dim genres = From gen In genreResults
-                            Join gen2 In genreresults2 On gen.idgen Equals gen2.idgen
+                Dim genreNames = From gen In genreLinks
+                            Join gen2 In allGenres On gen.idgen Equals gen2.idgen
                         Select gen2.strGenre
 
-                Dim c08 As String = String.Join(" / ", genres)
+                Dim c08 As String = String.Join(" / ", genreNames)
                 command.Parameters.AddWithValue("?c08", c08)
                 command.Parameters.AddWithValue("?idShow", obj.ToString())
                 command.ExecuteNonQuery()
@@ -352,12 +345,11 @@ Partial Public Class MenuStrip
 
             For Each item As Object In selectedItems
 
-                Dim descrizione As String = item.tag
-                Dim idshow As String = item.text
+                Dim showId As String = item.tag
 
                 ' Shows already linked to this genre are skipped, so each show gets at most one
                 ' new link here and only those shows are rebuilt.
-                Dim _Collectionmov2 = From row As DataRow In MysqlDtGenreslinktvshow.Rows Where CBool(row("idShow") = descrizione AndAlso row("idGenre") = myIdGenre)
+                Dim existingLinks = From row As DataRow In MysqlDtGenreslinktvshow.Rows Where CBool(row("idShow") = showId AndAlso row("idGenre") = myIdGenre)
                                       Select New With {.idGenre = row("idGenre")}
 
 
@@ -367,11 +359,11 @@ Partial Public Class MenuStrip
                 command.CommandText = "INSERT INTO genrelinktvshow (idGenre,idShow) VALUES (?idGenre,?idShow)"
                 command.Connection = MysqlConn
 
-                If _Collectionmov2.Count = 0 Then
-                    gList.Add(descrizione)
+                If existingLinks.Count = 0 Then
+                    showIds.Add(showId)
 
                     command.Parameters.AddWithValue("?idGenre", myIdGenre)
-                    command.Parameters.AddWithValue("?idShow", descrizione)
+                    command.Parameters.AddWithValue("?idShow", showId)
                     command.ExecuteNonQuery()
                     command.Parameters.Clear()
 
@@ -394,20 +386,20 @@ Partial Public Class MenuStrip
             command.CommandText = "UPDATE tvshow SET c08 = ?c08 WHERE idShow = ?idShow"
             command.Connection = MysqlConn
 
-            For Each obj As Object In gList
+            For Each obj As Object In showIds
 
-                Dim o = obj.ToString()
-                Dim genreResults = From showLG As DataRow In MysqlDtGenreslinktvshow.Rows Where CBool(showLG("idShow") = o)
+                Dim showId = obj.ToString()
+                Dim genreLinks = From showLG As DataRow In MysqlDtGenreslinktvshow.Rows Where CBool(showLG("idShow") = showId)
                                     Select New With {.idgen = showLG("idGenre")}
 
-                Dim genreresults2 = From row As DataRow In MysqlDtGenres.Rows
+                Dim allGenres = From row As DataRow In MysqlDtGenres.Rows
                                    Select New With {.idgen = row("idGenre"), .strGenre = row("strGenre")}
 
-                Dim genres = From gen In genreResults
-                            Join gen2 In genreresults2 On gen.idgen Equals gen2.idgen
+                Dim genreNames = From gen In genreLinks
+                            Join gen2 In allGenres On gen.idgen Equals gen2.idgen
                         Select gen2.strGenre
 
-                Dim c08 As String = String.Join(" / ", genres)
+                Dim c08 As String = String.Join(" / ", genreNames)
                 command.Parameters.AddWithValue("?c08", c08)
                 command.Parameters.AddWithValue("?idShow", obj.ToString())
                 command.ExecuteNonQuery()

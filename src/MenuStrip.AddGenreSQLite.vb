@@ -21,8 +21,7 @@ Partial Public Class MenuStrip
         myIdGenre = Nothing
         Dim command As SQLiteCommand
         Dim idGenre As String
-        Dim genres As ArrayList = New ArrayList()
-        Dim genrestext As ArrayList = New ArrayList()
+        Dim movieIds As ArrayList = New ArrayList()
         command = New SQLiteCommand()
         Dim transaction As SQLiteTransaction
 
@@ -44,25 +43,25 @@ Partial Public Class MenuStrip
         ' With no selected items this path still inserts the genre row, but it links nothing and
         ' rewrites no c14.
         If My.Settings.checkBox = "NO" Then
-            Dim i2 As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
+            Dim selectedItems As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
 
-            Dim command9 As New SQLiteCommand("INSERT INTO genre (strGenre) VALUES (@strGenre)", SQLconnect)
-            command9.Parameters.AddWithValue("@strGenre", txtNewSet.Text)
-            command9.ExecuteNonQuery()
+            Dim insertGenreCommand As New SQLiteCommand("INSERT INTO genre (strGenre) VALUES (@strGenre)", SQLconnect)
+            insertGenreCommand.Parameters.AddWithValue("@strGenre", txtNewSet.Text)
+            insertGenreCommand.ExecuteNonQuery()
 
             ' The genre table is reloaded so that the idGenre the database assigned to the new row
             ' can be read back.
             MysqlDtGenres.Rows.Clear()
             myAdapter10.Fill(MysqlDtGenres)
 
-            Dim query1 = From row In MysqlDtGenres.Rows().Cast(Of DataRow)
+            Dim newGenreRows = From row In MysqlDtGenres.Rows().Cast(Of DataRow)
                         Where row("strGenre") = txtNewSet.Text
                         Select New With {
                             .idGenre = row("idGenre")
                             }
 
             ' If more than one row matches, the last one wins, the same as in the scan above.
-            For Each item In query1
+            For Each item In newGenreRows
                 myIdGenre = item.idGenre
             Next
 
@@ -73,14 +72,13 @@ Partial Public Class MenuStrip
 
             ' Every selected title is linked without a duplicate check, because the genre was only
             ' just created.
-            For Each i3 In i2
-                Dim myitem11 As String = i3.tag
-                Dim myitem12 As String = i3.text
-                genres.Add(myitem11)
+            For Each listItem In selectedItems
+                Dim movieId As String = listItem.tag
+                movieIds.Add(movieId)
                 ' The parameters are cleared after each execute because the same command object is
                 ' reused for every row.
                 command.Parameters.AddWithValue("@idGenre", myIdGenre)
-                command.Parameters.AddWithValue("@idMovie", myitem11)
+                command.Parameters.AddWithValue("@idMovie", movieId)
                 command.ExecuteNonQuery()
                 command.Parameters.Clear()
             Next
@@ -99,20 +97,20 @@ Partial Public Class MenuStrip
             command.Transaction = transaction
             command.CommandText = "UPDATE movie SET c14 = @c14 WHERE idMovie = @idMovie"
             command.Connection = SQLconnect
-            For Each i4 In genres
+            For Each movieId In movieIds
 
                 ' c14 is rebuilt from every genre linked to the movie, in the link table's row
                 ' order. For example, links to Action and Drama give "Action / Drama".
-                Dim query4 = From row2 In MysqlDtGenreslinkmovie.Rows().Cast(Of DataRow)
-                            Where row2("idMovie") Like i4.ToString()
+                Dim genreNames = From row2 In MysqlDtGenreslinkmovie.Rows().Cast(Of DataRow)
+                            Where row2("idMovie") Like movieId.ToString()
                             Join row In MysqlDtGenres.Rows().Cast(Of DataRow)
                             On row2("idGenre") Equals row("idGenre")
                             Select If(CStr(row("strGenre")) IsNot Nothing, CStr(row("strGenre")), "")
 
-                Dim ResultyGenre = String.Join(" / ", query4)
+                Dim joinedGenres = String.Join(" / ", genreNames)
 
-                command.Parameters.AddWithValue("@c14", ResultyGenre)
-                command.Parameters.AddWithValue("@idMovie", i4.ToString())
+                command.Parameters.AddWithValue("@c14", joinedGenres)
+                command.Parameters.AddWithValue("@idMovie", movieId.ToString())
                 command.ExecuteNonQuery()
                 command.Parameters.Clear()
             Next
@@ -130,15 +128,14 @@ Partial Public Class MenuStrip
         End If
 
         If My.Settings.checkBox = "YES" Then
-            Dim i2 As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
+            Dim selectedItems As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
 
-            For Each i3 In i2
-                Dim myitem11 As String = i3.tag
-                Dim myitem12 As String = i3.text
+            For Each listItem In selectedItems
+                Dim movieId As String = listItem.tag
 
                 ' A title already linked to this genre is skipped, and its c14 is left unchanged.
-                Dim query As IEnumerable(Of Object) = From row2 In MysqlDtGenreslinkmovie.Rows().Cast(Of DataRow)
-                                Where row2("idMovie") Like myitem11 AndAlso row2("idGenre").ToString = myIdGenre
+                Dim existingLinks As IEnumerable(Of Object) = From row2 In MysqlDtGenreslinkmovie.Rows().Cast(Of DataRow)
+                                Where row2("idMovie") Like movieId AndAlso row2("idGenre").ToString = myIdGenre
                                 Select New With {
                                     .idMovie = row2("idMovie")
                                     }
@@ -148,19 +145,19 @@ Partial Public Class MenuStrip
                 command.Transaction = transaction
                 command.CommandText = "INSERT INTO genrelinkmovie (idGenre,idMovie) VALUES (@idGenre,@idMovie)"
                 command.Connection = SQLconnect
-                If query.Count() = 0 Then
-                    ' Only titles that are actually linked here are added to genres, so only their
+                If existingLinks.Count() = 0 Then
+                    ' Only titles that are actually linked here are added to movieIds, so only their
                     ' c14 is rewritten below.
-                    genres.Add(myitem11)
+                    movieIds.Add(movieId)
                     command.Parameters.AddWithValue("@idGenre", myIdGenre)
-                    command.Parameters.AddWithValue("@idMovie", myitem11)
+                    command.Parameters.AddWithValue("@idMovie", movieId)
                     command.ExecuteNonQuery()
                     command.Parameters.Clear()
                 End If
                 transaction.Commit()
                 transaction.Dispose()
 
-            Next i3
+            Next listItem
 
             ' The tables are reloaded so the rebuilt text includes the links added above.
             MysqlDtGenres.Rows.Clear()
@@ -172,17 +169,17 @@ Partial Public Class MenuStrip
             command.Transaction = transaction
             command.CommandText = "UPDATE movie SET c14 = @c14 WHERE idMovie = @idMovie"
             command.Connection = SQLconnect
-            For Each i4 In genres
-                Dim query4 = From row2 In MysqlDtGenreslinkmovie.Rows().Cast(Of DataRow)
-                                Where row2("idMovie") Like i4.ToString()
+            For Each movieId In movieIds
+                Dim genreNames = From row2 In MysqlDtGenreslinkmovie.Rows().Cast(Of DataRow)
+                                Where row2("idMovie") Like movieId.ToString()
                                 Join row In MysqlDtGenres.Rows().Cast(Of DataRow)
                                 On row2("idGenre") Equals row("idGenre")
                                 Select If(CStr(row("strGenre")) IsNot Nothing, CStr(row("strGenre")), "")
 
-                Dim ResultyGenre = String.Join(" / ", query4)
+                Dim joinedGenres = String.Join(" / ", genreNames)
 
-                command.Parameters.AddWithValue("@c14", ResultyGenre)
-                command.Parameters.AddWithValue("@idMovie", i4.ToString())
+                command.Parameters.AddWithValue("@c14", joinedGenres)
+                command.Parameters.AddWithValue("@idMovie", movieId.ToString())
                 command.ExecuteNonQuery()
                 command.Parameters.Clear()
             Next
@@ -207,8 +204,7 @@ Partial Public Class MenuStrip
         myIdGenre = Nothing
         Dim command As SQLiteCommand
         Dim idGenre As String
-        Dim genres As ArrayList = New ArrayList()
-        Dim genrestext As ArrayList = New ArrayList()
+        Dim showIds As ArrayList = New ArrayList()
         command = New SQLiteCommand()
         Dim transaction As SQLiteTransaction
 
@@ -229,23 +225,23 @@ Partial Public Class MenuStrip
 
         ' With no selected items, only the genre row is inserted.
         If My.Settings.checkBox = "NO" Then
-            Dim i2 As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
+            Dim selectedItems As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
 
-            Dim command9 As New SQLiteCommand("INSERT INTO genre (strGenre) VALUES (@strGenre)", SQLconnect)
-            command9.Parameters.AddWithValue("@strGenre", txtNewSet.Text)
-            command9.ExecuteNonQuery()
+            Dim insertGenreCommand As New SQLiteCommand("INSERT INTO genre (strGenre) VALUES (@strGenre)", SQLconnect)
+            insertGenreCommand.Parameters.AddWithValue("@strGenre", txtNewSet.Text)
+            insertGenreCommand.ExecuteNonQuery()
 
             ' The table is reloaded so the new genre's database-assigned idGenre can be found.
             MysqlDtGenres.Rows.Clear()
             myAdapter10.Fill(MysqlDtGenres)
 
-            Dim query1 = From row In MysqlDtGenres.Rows().Cast(Of DataRow)
+            Dim newGenreRows = From row In MysqlDtGenres.Rows().Cast(Of DataRow)
                         Where row("strGenre") = txtNewSet.Text
                         Select New With {
                             .idGenre = row("idGenre")
                             }
 
-            For Each item In query1
+            For Each item In newGenreRows
                 myIdGenre = item.idGenre
             Next
 
@@ -255,12 +251,11 @@ Partial Public Class MenuStrip
             command.Connection = SQLconnect
 
             ' No duplicate check is needed, because the genre is new.
-            For Each i3 In i2
-                Dim myitem11 As String = i3.tag
-                Dim myitem12 As String = i3.text
-                genres.Add(myitem11)
+            For Each listItem In selectedItems
+                Dim showId As String = listItem.tag
+                showIds.Add(showId)
                 command.Parameters.AddWithValue("@idGenre", myIdGenre)
-                command.Parameters.AddWithValue("@idShow", myitem11)
+                command.Parameters.AddWithValue("@idShow", showId)
                 command.ExecuteNonQuery()
                 command.Parameters.Clear()
             Next
@@ -278,20 +273,20 @@ Partial Public Class MenuStrip
             command.Transaction = transaction
             command.CommandText = "UPDATE tvshow SET c08 = @c08 WHERE idShow = @idShow"
             command.Connection = SQLconnect
-            For Each i4 In genres
+            For Each showId In showIds
 
                 ' c08 becomes all of the show's linked genres, joined with " / ", for example
                 ' "Comedy / Drama".
-                Dim query4 = From row2 In MysqlDtGenreslinktvshow.Rows().Cast(Of DataRow)
-                            Where row2("idShow") Like i4.ToString()
+                Dim genreNames = From row2 In MysqlDtGenreslinktvshow.Rows().Cast(Of DataRow)
+                            Where row2("idShow") Like showId.ToString()
                             Join row In MysqlDtGenres.Rows().Cast(Of DataRow)
                             On row2("idGenre") Equals row("idGenre")
                             Select If(CStr(row("strGenre")) IsNot Nothing, CStr(row("strGenre")), "")
 
-                Dim ResultyGenre = String.Join(" / ", query4)
+                Dim joinedGenres = String.Join(" / ", genreNames)
 
-                command.Parameters.AddWithValue("@c08", ResultyGenre)
-                command.Parameters.AddWithValue("@idShow", i4.ToString())
+                command.Parameters.AddWithValue("@c08", joinedGenres)
+                command.Parameters.AddWithValue("@idShow", showId.ToString())
                 command.ExecuteNonQuery()
                 command.Parameters.Clear()
             Next
@@ -309,15 +304,14 @@ Partial Public Class MenuStrip
         End If
 
         If My.Settings.checkBox = "YES" Then
-            Dim i2 As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
+            Dim selectedItems As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
 
-            For Each i3 In i2
-                Dim myitem11 As String = i3.tag
-                Dim myitem12 As String = i3.text
+            For Each listItem In selectedItems
+                Dim showId As String = listItem.tag
 
                 ' A show already linked to this genre is skipped.
-                Dim query = From row2 In MysqlDtGenreslinktvshow.Rows().Cast(Of DataRow)
-                                Where row2("idShow") Like myitem11 AndAlso row2("idGenre").ToString = myIdGenre
+                Dim existingLinks = From row2 In MysqlDtGenreslinktvshow.Rows().Cast(Of DataRow)
+                                Where row2("idShow") Like showId AndAlso row2("idGenre").ToString = myIdGenre
                                 Select New With {
                                     .idShow = row2("idShow")
                                     }
@@ -327,17 +321,17 @@ Partial Public Class MenuStrip
                 command.Transaction = transaction
                 command.CommandText = "INSERT INTO genrelinktvshow (idGenre,idShow) VALUES (@idGenre,@idShow)"
                 command.Connection = SQLconnect
-                If query.Count() = 0 Then
-                    genres.Add(myitem11)
+                If existingLinks.Count() = 0 Then
+                    showIds.Add(showId)
                     command.Parameters.AddWithValue("@idGenre", myIdGenre)
-                    command.Parameters.AddWithValue("@idShow", myitem11)
+                    command.Parameters.AddWithValue("@idShow", showId)
                     command.ExecuteNonQuery()
                     command.Parameters.Clear()
                 End If
                 transaction.Commit()
                 transaction.Dispose()
 
-            Next i3
+            Next listItem
 
             ' The tables are reloaded so the rebuilt c08 includes the new links.
             MysqlDtGenres.Rows.Clear()
@@ -349,18 +343,18 @@ Partial Public Class MenuStrip
             command.Transaction = transaction
             command.CommandText = "UPDATE tvshow SET c08 = @c08 WHERE idShow = @idShow"
             command.Connection = SQLconnect
-            For Each i4 In genres
+            For Each showId In showIds
 
-                Dim query4 = From row2 In MysqlDtGenreslinktvshow.Rows().Cast(Of DataRow)
-                                Where row2("idShow") Like i4.ToString()
+                Dim genreNames = From row2 In MysqlDtGenreslinktvshow.Rows().Cast(Of DataRow)
+                                Where row2("idShow") Like showId.ToString()
                                 Join row In MysqlDtGenres.Rows().Cast(Of DataRow)
                                 On row2("idGenre") Equals row("idGenre")
                                 Select If(CStr(row("strGenre")) IsNot Nothing, CStr(row("strGenre")), "")
 
-                Dim ResultyGenre = String.Join(" / ", query4)
+                Dim joinedGenres = String.Join(" / ", genreNames)
 
-                command.Parameters.AddWithValue("@c08", ResultyGenre)
-                command.Parameters.AddWithValue("@idShow", i4.ToString())
+                command.Parameters.AddWithValue("@c08", joinedGenres)
+                command.Parameters.AddWithValue("@idShow", showId.ToString())
                 command.ExecuteNonQuery()
                 command.Parameters.Clear()
             Next
