@@ -19,8 +19,8 @@ Partial Public Class MenuStrip
             Dim Row As Integer
             If MysqlDtSets.Rows.Count <> 0 Then
                 For Row = 0 To MysqlDtSets.Rows.Count - 1
-                    Dim TTitle As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
-                    If txtNewSet.Text = TTitle Then
+                    Dim setName As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
+                    If txtNewSet.Text = setName Then
                         My.Settings.checkBox = "YES"
                     End If
                 Next
@@ -30,40 +30,40 @@ Partial Public Class MenuStrip
                     ' The loop has no early exit, so when two sets share this name the last
                     ' matching row supplies myIDLink.
                     For Row = 0 To MysqlDtSets.Rows.Count - 1
-                        Dim TTitle As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
-                        Dim myID As String = MysqlDtSets.Rows(Row).Item("idSet").ToString
-                        If TTitle = txtNewSet.Text Then
-                            myIDLink = myID
+                        Dim setName As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
+                        Dim setId As String = MysqlDtSets.Rows(Row).Item("idSet").ToString
+                        If setName = txtNewSet.Text Then
+                            myIDLink = setId
                         End If
                     Next
                 End If
                 ' Collects the movies whose idSet already equals the chosen set. Example: the set
                 ' "Alien" has idSet 3 and movies 10 and 12 carry idSet 3; selecting tags "10" and
                 ' "15" then updates only movie 15.
-                Dim myArrayIds As New ArrayList
+                Dim memberIds As New ArrayList
                 For Row = 0 To MysqlDtMovies.Rows.Count - 1
-                    Dim RowID As String = MysqlDtMovies.Rows(Row).Item("idSet").ToString
-                    Dim RowLinkID As String = MysqlDtMovies.Rows(Row).Item("idMovie").ToString
-                    If RowID = myIDLink Then
-                        myArrayIds.Add(RowLinkID)
+                    Dim rowSetId As String = MysqlDtMovies.Rows(Row).Item("idSet").ToString
+                    Dim rowMovieId As String = MysqlDtMovies.Rows(Row).Item("idMovie").ToString
+                    If rowSetId = myIDLink Then
+                        memberIds.Add(rowMovieId)
                     End If
                 Next
                 ' Test flags, per selected movie, whether that movie is already in the set; it is
                 ' reset for each item in the loop.
                 My.Settings.Test = "NO"
-                Dim lvCollection As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
+                Dim selectedItems As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
                 Dim myTitles As New ArrayList
                 Dim dr As DataRow = MysqlDtSets.NewRow()
-                If lvCollection.Count > 0 Then
-                    For Each lv As Object In lvCollection
+                If selectedItems.Count > 0 Then
+                    For Each listItem As Object In selectedItems
                         My.Settings.Test = "NO"
-                        ' The item Tag holds the idMovie. lv is late-bound, so a Tag that cannot
+                        ' The item Tag holds the idMovie. listItem is late-bound, so a Tag that cannot
                         ' become a String throws here and lands in the Catch.
-                        Dim DIrRow As String = lv.tag
-                        For Each MyId As Object In myArrayIds
+                        Dim movieId As String = listItem.tag
+                        For Each memberId As Object In memberIds
                             ' Ids are compared as the strings from ToString and from the Tag, so
                             ' both must be formatted the same way to match.
-                            If MyId = DIrRow Then
+                            If memberId = movieId Then
                                 My.Settings.Test = "YES"
                             End If
                         Next
@@ -72,7 +72,7 @@ Partial Public Class MenuStrip
                             ' whatever set it was in before.
                             Dim insCommand As New SQLiteCommand("UPDATE movie SET idSet = @idSet WHERE idMovie = @idMovie", SQLconnect)
                             insCommand.Parameters.AddWithValue("@idSet", myIDLink)
-                            insCommand.Parameters.AddWithValue("@idMovie", DIrRow)
+                            insCommand.Parameters.AddWithValue("@idMovie", movieId)
                             ' No transaction wraps these statements. An exception partway keeps
                             ' the rows already changed and only shows a message.
                             insCommand.ExecuteNonQuery()
@@ -99,7 +99,7 @@ Partial Public Class MenuStrip
                 ' Clearing the selected collection deselects the list items, so the next save
                 ' starts with nothing selected. The Exit Sub above means this is reached only
                 ' after a save.
-                lvCollection.Clear()
+                selectedItems.Clear()
             End If
             ' This test also runs after the existing-set branch above. It adds a set only because
             ' that branch never changes checkBox, so that branch must keep leaving it at "YES" or
@@ -118,24 +118,24 @@ Partial Public Class MenuStrip
                 myAdapter2.Fill(MysqlDtSets)
                 If MysqlDtSets.Rows.Count <> 0 Then
                     For Row = 0 To MysqlDtSets.Rows.Count - 1
-                        Dim TTitle As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
-                        Dim myID As String = MysqlDtSets.Rows(Row).Item("idSet").ToString
-                        If TTitle = txtNewSet.Text Then
-                            myIDLink = myID
+                        Dim setName As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
+                        Dim setId As String = MysqlDtSets.Rows(Row).Item("idSet").ToString
+                        If setName = txtNewSet.Text Then
+                            myIDLink = setId
                         End If
                     Next
                 End If
-                Dim lvCollection As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
+                Dim selectedItems As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
                 Dim myTitles As New ArrayList
                 Dim dr As DataRow = MysqlDtSets.NewRow()
-                If lvCollection.Count > 0 Then
-                    For Each lv As Object In lvCollection
-                        Dim TagRow As String = lv.tag
+                If selectedItems.Count > 0 Then
+                    For Each listItem As Object In selectedItems
+                        Dim movieId As String = listItem.tag
                         ' No membership check is needed, since no movie can carry an idSet that
                         ' was only just created.
                         Dim insCommand2 As New SQLiteCommand("UPDATE movie SET idSet = @idSet WHERE idMovie = @idMovie", SQLconnect)
                         insCommand2.Parameters.AddWithValue("@idSet", myIDLink)
-                        insCommand2.Parameters.AddWithValue("@idMovie", TagRow)
+                        insCommand2.Parameters.AddWithValue("@idMovie", movieId)
                         insCommand2.ExecuteNonQuery()
                     Next
                     '** Reload listview / Treeview
@@ -152,7 +152,7 @@ Partial Public Class MenuStrip
                     MsgBox("Please select an item from the list")
                     Exit Sub
                 End If
-                lvCollection.Clear()
+                selectedItems.Clear()
             End If
         Catch ex As Exception
             MsgBox(ex.Message & "  '" & ex.ToString)
@@ -172,8 +172,8 @@ Partial Public Class MenuStrip
             Dim Row As Integer
             If MysqlDtSets.Rows.Count <> 0 Then
                 For Row = 0 To MysqlDtSets.Rows.Count - 1
-                    Dim TTitle As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
-                    If txtNewSet.Text = TTitle Then
+                    Dim setName As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
+                    If txtNewSet.Text = setName Then
                         My.Settings.checkBox = "YES"
                     End If
                 Next
@@ -181,32 +181,32 @@ Partial Public Class MenuStrip
             If My.Settings.checkBox = "YES" Then
                 If MysqlDtSets.Rows.Count <> 0 Then
                     For Row = 0 To MysqlDtSets.Rows.Count - 1
-                        Dim TTitle As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
-                        Dim myID As String = MysqlDtSets.Rows(Row).Item("idSet").ToString
-                        If TTitle = txtNewSet.Text Then
-                            myIDLink = myID
+                        Dim setName As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
+                        Dim setId As String = MysqlDtSets.Rows(Row).Item("idSet").ToString
+                        If setName = txtNewSet.Text Then
+                            myIDLink = setId
                         End If
                     Next
                 End If
-                Dim myArrayIds As New ArrayList
+                Dim memberIds As New ArrayList
                 For Row = 0 To MysqlDtMovies.Rows.Count - 1
-                    Dim RowID As String = MysqlDtMovies.Rows(Row).Item("idSet").ToString
-                    Dim RowLinkID As String = MysqlDtMovies.Rows(Row).Item("idMovie").ToString
-                    If RowID = myIDLink Then
-                        myArrayIds.Add(RowLinkID)
+                    Dim rowSetId As String = MysqlDtMovies.Rows(Row).Item("idSet").ToString
+                    Dim rowMovieId As String = MysqlDtMovies.Rows(Row).Item("idMovie").ToString
+                    If rowSetId = myIDLink Then
+                        memberIds.Add(rowMovieId)
                     End If
                 Next
                 My.Settings.Test = "NO"
 
-                Dim lvCollection As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
+                Dim selectedItems As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
                 Dim myTitles As New ArrayList
                 Dim dr As DataRow = MysqlDtSets.NewRow()
-                If lvCollection.Count > 0 Then
-                    For Each lv As Object In lvCollection
+                If selectedItems.Count > 0 Then
+                    For Each listItem As Object In selectedItems
                         My.Settings.Test = "NO"
-                        Dim DIrRow As String = lv.tag
-                        For Each MyId As Object In myArrayIds
-                            If MyId = DIrRow Then
+                        Dim movieId As String = listItem.tag
+                        For Each memberId As Object In memberIds
+                            If memberId = movieId Then
                                 My.Settings.Test = "YES"
                             End If
                         Next
@@ -215,7 +215,7 @@ Partial Public Class MenuStrip
                             ' to AddWithValue must match those in the SQL text.
                             Dim insCommand As New MySqlCommand("UPDATE movie SET idSet = ?idSet WHERE idMovie = ?idMovie", MysqlConn)
                             insCommand.Parameters.AddWithValue("?idSet", myIDLink)
-                            insCommand.Parameters.AddWithValue("?idMovie", DIrRow)
+                            insCommand.Parameters.AddWithValue("?idMovie", movieId)
                             insCommand.ExecuteNonQuery()
                         End If
                     Next
@@ -234,7 +234,7 @@ Partial Public Class MenuStrip
                     MsgBox("Please select an item from the list")
                     Exit Sub
                 End If
-                lvCollection.Clear()
+                selectedItems.Clear()
             End If
             If My.Settings.checkBox = "NO" Then
                 Dim insCommand As New MySqlCommand("INSERT INTO sets (strSet) VALUES (?strSet)", MysqlConn)
@@ -244,22 +244,22 @@ Partial Public Class MenuStrip
                 MySqlDataAdapter2.Fill(MysqlDtSets)
                 If MysqlDtSets.Rows.Count <> 0 Then
                     For Row = 0 To MysqlDtSets.Rows.Count - 1
-                        Dim TTitle As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
-                        Dim myID As String = MysqlDtSets.Rows(Row).Item("idSet").ToString
-                        If TTitle = txtNewSet.Text Then
-                            myIDLink = myID
+                        Dim setName As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
+                        Dim setId As String = MysqlDtSets.Rows(Row).Item("idSet").ToString
+                        If setName = txtNewSet.Text Then
+                            myIDLink = setId
                         End If
                     Next
                 End If
-                Dim lvCollection As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
+                Dim selectedItems As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
                 Dim myTitles As New ArrayList
                 Dim dr As DataRow = MysqlDtSets.NewRow()
-                If lvCollection.Count > 0 Then
-                    For Each lv As Object In lvCollection
-                        Dim TagRow As String = lv.tag
+                If selectedItems.Count > 0 Then
+                    For Each listItem As Object In selectedItems
+                        Dim movieId As String = listItem.tag
                         Dim insCommand2 As New MySqlCommand("UPDATE movie SET idSet = ?idSet WHERE idMovie = ?idMovie", MysqlConn)
                         insCommand2.Parameters.AddWithValue("?idSet", myIDLink)
-                        insCommand2.Parameters.AddWithValue("?idMovie", TagRow)
+                        insCommand2.Parameters.AddWithValue("?idMovie", movieId)
                         insCommand2.ExecuteNonQuery()
                     Next
                     '** Reload listview / Treeview
@@ -276,7 +276,7 @@ Partial Public Class MenuStrip
                     MsgBox("Please select an item from the list")
                     Exit Sub
                 End If
-                lvCollection.Clear()
+                selectedItems.Clear()
             End If
 
         Catch ex As Exception
@@ -294,8 +294,8 @@ Partial Public Class MenuStrip
             Dim Row As Integer
             If MysqlDtSets.Rows.Count <> 0 Then
                 For Row = 0 To MysqlDtSets.Rows.Count - 1
-                    Dim TTitle As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
-                    If txtNewSet.Text = TTitle Then
+                    Dim setName As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
+                    If txtNewSet.Text = setName Then
                         My.Settings.checkBox = "YES"
                     End If
                 Next
@@ -303,41 +303,41 @@ Partial Public Class MenuStrip
             If My.Settings.checkBox = "YES" Then
                 If MysqlDtSets.Rows.Count <> 0 Then
                     For Row = 0 To MysqlDtSets.Rows.Count - 1
-                        Dim TTitle As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
-                        Dim myID As String = MysqlDtSets.Rows(Row).Item("idSet").ToString
-                        If TTitle = txtNewSet.Text Then
-                            myIDLink = myID
+                        Dim setName As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
+                        Dim setId As String = MysqlDtSets.Rows(Row).Item("idSet").ToString
+                        If setName = txtNewSet.Text Then
+                            myIDLink = setId
                         End If
                     Next
                 End If
-                Dim myArrayIds As New ArrayList
+                Dim memberIds As New ArrayList
                 ' Membership here comes from setlinkmovie rows, so a movie may belong to several
                 ' sets. Skipping movies already linked keeps the insert below from adding a second
                 ' identical pair.
                 For Row = 0 To MysqlDtSetlinkmovie.Rows.Count - 1
-                    Dim RowID As String = MysqlDtSetlinkmovie.Rows(Row).Item("idSet").ToString
-                    Dim RowLinkID As String = MysqlDtSetlinkmovie.Rows(Row).Item("idMovie").ToString
-                    If RowID = myIDLink Then
-                        myArrayIds.Add(RowLinkID)
+                    Dim rowSetId As String = MysqlDtSetlinkmovie.Rows(Row).Item("idSet").ToString
+                    Dim rowMovieId As String = MysqlDtSetlinkmovie.Rows(Row).Item("idMovie").ToString
+                    If rowSetId = myIDLink Then
+                        memberIds.Add(rowMovieId)
                     End If
                 Next
                 My.Settings.Test = "NO"
-                Dim lvCollection As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
+                Dim selectedItems As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
                 Dim myTitles As New ArrayList
                 Dim dr As DataRow = MysqlDtSets.NewRow()
-                If lvCollection.Count > 0 Then
-                    For Each lv As Object In lvCollection
+                If selectedItems.Count > 0 Then
+                    For Each listItem As Object In selectedItems
                         My.Settings.Test = "NO"
-                        Dim DIrRow As String = lv.tag
-                        For Each MyId As Object In myArrayIds
-                            If MyId = DIrRow Then
+                        Dim movieId As String = listItem.tag
+                        For Each memberId As Object In memberIds
+                            If memberId = movieId Then
                                 My.Settings.Test = "YES"
                             End If
                         Next
                         If My.Settings.Test = "NO" Then
                             Dim insCommand As New SQLiteCommand("INSERT INTO setlinkmovie (idSet,idMovie) VALUES (@idSet,@idMovie);", SQLconnect)
                             insCommand.Parameters.AddWithValue("@idSet", myIDLink)
-                            insCommand.Parameters.AddWithValue("@idMovie", DIrRow)
+                            insCommand.Parameters.AddWithValue("@idMovie", movieId)
                             insCommand.ExecuteNonQuery()
                         End If
                     Next
@@ -355,7 +355,7 @@ Partial Public Class MenuStrip
                     MsgBox("Please select an item from the list")
                     Exit Sub
                 End If
-                lvCollection.Clear()
+                selectedItems.Clear()
             End If
             If My.Settings.checkBox = "NO" Then
                 Dim insCommand As New SQLiteCommand("INSERT INTO sets (strSet) VALUES (@strSet);", SQLconnect)
@@ -365,24 +365,24 @@ Partial Public Class MenuStrip
                 myAdapter2.Fill(MysqlDtSets)
                 If MysqlDtSets.Rows.Count <> 0 Then
                     For Row = 0 To MysqlDtSets.Rows.Count - 1
-                        Dim TTitle As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
-                        Dim myID As String = MysqlDtSets.Rows(Row).Item("idSet").ToString
-                        If TTitle = txtNewSet.Text Then
-                            myIDLink = myID
+                        Dim setName As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
+                        Dim setId As String = MysqlDtSets.Rows(Row).Item("idSet").ToString
+                        If setName = txtNewSet.Text Then
+                            myIDLink = setId
                         End If
                     Next
                 End If
-                Dim lvCollection As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
+                Dim selectedItems As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
                 Dim myTitles As New ArrayList
                 Dim dr As DataRow = MysqlDtSets.NewRow()
-                If lvCollection.Count > 0 Then
-                    For Each lv As Object In lvCollection
-                        Dim TagRow As String = lv.tag
+                If selectedItems.Count > 0 Then
+                    For Each listItem As Object In selectedItems
+                        Dim movieId As String = listItem.tag
                         ' Every selected movie gets a link row without a membership check, because
                         ' the set was created just above and has no links yet.
                         Dim insCommand2 As New SQLiteCommand("INSERT INTO setlinkmovie (idSet,idMovie) VALUES (@idSet,@idMovie);", SQLconnect)
                         insCommand2.Parameters.AddWithValue("@idSet", myIDLink)
-                        insCommand2.Parameters.AddWithValue("@idMovie", TagRow)
+                        insCommand2.Parameters.AddWithValue("@idMovie", movieId)
                         insCommand2.ExecuteNonQuery()
                     Next
                     '** Reload listview / Treeview
@@ -399,7 +399,7 @@ Partial Public Class MenuStrip
                     MsgBox("Please select an item from the list")
                     Exit Sub
                 End If
-                lvCollection.Clear()
+                selectedItems.Clear()
             End If
         Catch ex As Exception
             MsgBox(ex.Message & "    " & ex.ToString)
