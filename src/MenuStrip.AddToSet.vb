@@ -14,8 +14,6 @@ Partial Public Class MenuStrip
             ' checkBox is the found/not-found flag for the whole method: "YES" means the typed
             ' name matches an existing set exactly.
             My.Settings.checkBox = "NO"
-            Dim allTitles As New ArrayList
-            Dim myArray As New ArrayList
             Dim Row As Integer
             If MysqlDtSets.Rows.Count <> 0 Then
                 For Row = 0 To MysqlDtSets.Rows.Count - 1
@@ -52,8 +50,6 @@ Partial Public Class MenuStrip
                 ' reset for each item in the loop.
                 My.Settings.Test = "NO"
                 Dim selectedItems As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
-                Dim myTitles As New ArrayList
-                Dim dr As DataRow = MysqlDtSets.NewRow()
                 If selectedItems.Count > 0 Then
                     For Each listItem As Object In selectedItems
                         My.Settings.Test = "NO"
@@ -126,8 +122,6 @@ Partial Public Class MenuStrip
                     Next
                 End If
                 Dim selectedItems As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
-                Dim myTitles As New ArrayList
-                Dim dr As DataRow = MysqlDtSets.NewRow()
                 If selectedItems.Count > 0 Then
                     For Each listItem As Object In selectedItems
                         Dim movieId As String = listItem.tag
@@ -167,8 +161,6 @@ Partial Public Class MenuStrip
         ' adapters set up; this method opens and creates nothing.
         Try
             My.Settings.checkBox = "NO"
-            Dim allTitles As New ArrayList
-            Dim myArray As New ArrayList
             Dim Row As Integer
             If MysqlDtSets.Rows.Count <> 0 Then
                 For Row = 0 To MysqlDtSets.Rows.Count - 1
@@ -199,8 +191,6 @@ Partial Public Class MenuStrip
                 My.Settings.Test = "NO"
 
                 Dim selectedItems As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
-                Dim myTitles As New ArrayList
-                Dim dr As DataRow = MysqlDtSets.NewRow()
                 If selectedItems.Count > 0 Then
                     For Each listItem As Object In selectedItems
                         My.Settings.Test = "NO"
@@ -252,8 +242,6 @@ Partial Public Class MenuStrip
                     Next
                 End If
                 Dim selectedItems As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
-                Dim myTitles As New ArrayList
-                Dim dr As DataRow = MysqlDtSets.NewRow()
                 If selectedItems.Count > 0 Then
                     For Each listItem As Object In selectedItems
                         Dim movieId As String = listItem.tag
@@ -323,8 +311,6 @@ Partial Public Class MenuStrip
                 Next
                 My.Settings.Test = "NO"
                 Dim selectedItems As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
-                Dim myTitles As New ArrayList
-                Dim dr As DataRow = MysqlDtSets.NewRow()
                 If selectedItems.Count > 0 Then
                     For Each listItem As Object In selectedItems
                         My.Settings.Test = "NO"
@@ -373,8 +359,6 @@ Partial Public Class MenuStrip
                     Next
                 End If
                 Dim selectedItems As ListView.SelectedListViewItemCollection = ListView1.SelectedItems
-                Dim myTitles As New ArrayList
-                Dim dr As DataRow = MysqlDtSets.NewRow()
                 If selectedItems.Count > 0 Then
                     For Each listItem As Object In selectedItems
                         Dim movieId As String = listItem.tag
