@@ -302,13 +302,13 @@ Partial Public Class MenuStrip
 
                 If strNodeTag.Contains("|ITEMS") Then
                     Dim intposition = strNodeTag.IndexOf("|")
-                    Dim strSetNumber = strNodeTag.Substring(0, intposition)
+                    Dim strMovieId = strNodeTag.Substring(0, intposition)
 
                     ' The number here is a movie id, and this deletes every setlinkmovie row for
                     ' that movie. This takes the movie out of all sets, not only the selected one.
                     Dim DeleteSetSQL = "DELETE FROM setlinkmovie WHERE idMovie = ?idMovie"
                     Dim deleteCommand As New MySqlCommand(DeleteSetSQL, MysqlConn)
-                    deleteCommand.Parameters.AddWithValue("?idMovie", strSetNumber)
+                    deleteCommand.Parameters.AddWithValue("?idMovie", strMovieId)
                     deleteCommand.ExecuteNonQuery()
 
                 End If
@@ -360,12 +360,12 @@ Partial Public Class MenuStrip
 
                 If strNodeTag.Contains("|ITEMS") Then
                     Dim intposition = strNodeTag.IndexOf("|")
-                    Dim strSetNumber = strNodeTag.Substring(0, intposition)
+                    Dim strMovieId = strNodeTag.Substring(0, intposition)
                     ' For an ITEMS node, the number before "|" is the movie id. Its idSet is
                     ' written from Nothing to take it out of the set.
                     Dim sqlCommand As New SQLiteCommand("UPDATE movie SET idSet = @idSet WHERE idMovie = @idMovie", SQLconnect)
                     sqlCommand.Parameters.AddWithValue("@idSet", Nothing)
-                    sqlCommand.Parameters.AddWithValue("@idMovie", strSetNumber)
+                    sqlCommand.Parameters.AddWithValue("@idMovie", strMovieId)
                     sqlCommand.ExecuteNonQuery()
                 End If
 
@@ -421,10 +421,10 @@ Partial Public Class MenuStrip
                 End If
                 If strNodeTag.Contains("|ITEMS") Then
                     Dim intposition = strNodeTag.IndexOf("|")
-                    Dim strSetNumber = strNodeTag.Substring(0, intposition)
+                    Dim strMovieId = strNodeTag.Substring(0, intposition)
                     Dim sqlCommand As New MySqlCommand("UPDATE movie SET idSet = ?idSet WHERE idMovie = ?idMovie", MysqlConn)
                     sqlCommand.Parameters.AddWithValue("?idSet", Nothing)
-                    sqlCommand.Parameters.AddWithValue("?idMovie", strSetNumber)
+                    sqlCommand.Parameters.AddWithValue("?idMovie", strMovieId)
                     sqlCommand.ExecuteNonQuery()
                 End If
 
@@ -580,25 +580,25 @@ Partial Public Class MenuStrip
                 ' matches against idMovie. The genre name and id come from the parent node.
                 If strNodeTag.Contains("|ITEMS") Then
                     'get the text of the parent because it has the genre name 
-                    Dim parenting = TreeView1.SelectedNode.Parent.Text
+                    Dim parentGenreName = TreeView1.SelectedNode.Parent.Text
 
 
                     Dim intposition = strNodeTag.IndexOf("|")
                     strIdGenre = strNodeTag.Substring(0, intposition)
 
 
-                    Dim genrelinkmovieresults = From myRow As DataRow In MysqlDtMovies.Rows
+                    Dim selectedMovieRows = From myRow As DataRow In MysqlDtMovies.Rows
                                                 Where myRow("idMovie").ToString() = strIdGenre
-                                                Select idMovie = myRow("idMovie"), genremovie = myRow("c14")
+                                                Select idMovie = myRow("idMovie"), c14 = myRow("c14")
                     myTrans = SQLconnect.BeginTransaction()
 
                     sqlCommand.Transaction = myTrans
                     sqlCommand.CommandText = "UPDATE movie SET c14 = @c14 WHERE idMovie = @idMovie"
                     sqlCommand.Connection = SQLconnect
-                    For Each genremovie In genrelinkmovieresults
+                    For Each movieRow In selectedMovieRows
 
-                        If genremovie.ToString.Length > 0 And genremovie.ToString.Contains("/") Then
-                            Dim strRemove As String = String.Join(" / ", genremovie.genremovie.ToString.Split(New String() {" / "}, StringSplitOptions.None).Select(Function(g) If(g = parenting OrElse g & " (1 item)" = parenting, "", g)))
+                        If movieRow.ToString.Length > 0 And movieRow.ToString.Contains("/") Then
+                            Dim strRemove As String = String.Join(" / ", movieRow.c14.ToString.Split(New String() {" / "}, StringSplitOptions.None).Select(Function(g) If(g = parentGenreName OrElse g & " (1 item)" = parentGenreName, "", g)))
                             Dim strRemoveDoubleSpaces As String = strRemove.ToString.Replace("/  /", "/").Trim
                             Dim strCheckFirstChar As String = strRemoveDoubleSpaces.Substring(0, 1)
                             Dim strRemoveFirstCharLast As String
@@ -652,8 +652,8 @@ Partial Public Class MenuStrip
                     'YOU HAVE TO HAVE THE SAME NAMES AS IN THE DELETE SQL IN MY CASE "@idGenre" and "@idMovie"
                     'USE THE @SOMETHING NOT THE ?SOMETHING
                     Dim intpositiongenre As Integer = TreeView1.SelectedNode.Parent.Tag.IndexOf("|")
-                    Dim strGenreNumbergenre As String = TreeView1.SelectedNode.Parent.Tag.Substring(0, intpositiongenre)
-                    sqlCommand2.Parameters.AddWithValue("@idGenre", strGenreNumbergenre)
+                    Dim strParentIdGenre As String = TreeView1.SelectedNode.Parent.Tag.Substring(0, intpositiongenre)
+                    sqlCommand2.Parameters.AddWithValue("@idGenre", strParentIdGenre)
 
                     sqlCommand2.Parameters.AddWithValue("@idMovie", strIdGenre)
 
