@@ -36,7 +36,7 @@ Partial Public Class MenuStrip
                             getGenresToRightClick_TV()
                             ' When a filter is chosen in cboMain, the list is reloaded for that
                             ' filter. Otherwise the whole list is refilled.
-                            If cboMain.Text.ToString.Length > 0 Then
+                            If cboMain.Text.Length > 0 Then
                                 loadListViewFromComboTV()
                             Else
                                 fillListBox_Frodo_TV()
@@ -53,7 +53,7 @@ Partial Public Class MenuStrip
                             End If
                             SaveSQLite_Genres_Frodo_TV()
                             getGenresToRightClick_TV()
-                            If cboMain.Text.ToString.Length > 0 Then
+                            If cboMain.Text.Length > 0 Then
                                 loadListViewFromComboTV()
                             Else
                                 fillListBox_Frodo_TV()
@@ -72,7 +72,7 @@ Partial Public Class MenuStrip
                                 SQLconnect.Open()
                                 SaveSQLite_Genres_Frodo_TV()
                                 getGenresToRightClick_TV()
-                                If cboMain.Text.ToString.Length > 0 Then
+                                If cboMain.Text.Length > 0 Then
                                     loadListViewFromComboTV()
                                 Else
                                     fillListBox_Frodo_TV()
@@ -97,7 +97,7 @@ Partial Public Class MenuStrip
                             End If
                             SaveMySQL_Sets_Frodo()
                             getSetsToRightClick()
-                            If cboMain.Text.ToString.Length > 0 Then
+                            If cboMain.Text.Length > 0 Then
                                 loadListViewFromCombo()
                             Else
                                 fillListBox_Frodo()
@@ -110,7 +110,7 @@ Partial Public Class MenuStrip
                             End If
                             SaveMySQL_Genres_Frodo()
                             getGenresToRightClick()
-                            If cboMain.Text.ToString.Length > 0 Then
+                            If cboMain.Text.Length > 0 Then
                                 loadListViewFromCombo()
                             Else
                                 fillListBox_Frodo()
@@ -127,7 +127,7 @@ Partial Public Class MenuStrip
                             End If
                             SaveSQLite_Sets_Frodo()
                             getSetsToRightClick()
-                            If cboMain.Text.ToString.Length > 0 Then
+                            If cboMain.Text.Length > 0 Then
                                 loadListViewFromCombo()
                             Else
                                 fillListBox_Frodo()
@@ -140,7 +140,7 @@ Partial Public Class MenuStrip
                             End If
                             SaveSQLite_Genres_Frodo()
                             getGenresToRightClick()
-                            If cboMain.Text.ToString.Length > 0 Then
+                            If cboMain.Text.Length > 0 Then
                                 loadListViewFromCombo()
                             Else
                                 fillListBox_Frodo()
@@ -156,7 +156,7 @@ Partial Public Class MenuStrip
                             SQLconnect.Open()
                             SaveSQLite_Sets_Frodo()
                             getSetsToRightClick()
-                            If cboMain.Text.ToString.Length > 0 Then
+                            If cboMain.Text.Length > 0 Then
                                 loadListViewFromCombo()
                             Else
                                 fillListBox_Frodo()
@@ -167,7 +167,7 @@ Partial Public Class MenuStrip
                             SQLconnect.Open()
                             SaveSQLite_Genres_Frodo()
                             getGenresToRightClick()
-                            If cboMain.Text.ToString.Length > 0 Then
+                            If cboMain.Text.Length > 0 Then
                                 loadListViewFromCombo()
                             Else
                                 fillListBox_Frodo()
@@ -512,7 +512,7 @@ Partial Public Class MenuStrip
                                 ' Only the whole name is removed, so "Dark Comedy" stays, and the
                                 ' tree's " (1 item)" suffix on a one-movie genre is not part of it.
                                 Dim strRemove As String = String.Join(" / ", row.ToString.Split(New String() {" / "}, StringSplitOptions.None).Select(Function(g) If(g = strNodeText OrElse g & " (1 item)" = strNodeText, "", g)))
-                                Dim strRemoveDoubleSpaces As String = strRemove.ToString.Replace("/  /", "/").Trim
+                                Dim strRemoveDoubleSpaces As String = strRemove.Replace("/  /", "/").Trim
                                 Dim strCheckFirstChar As String = strRemoveDoubleSpaces.Substring(0, 1)
                                 Dim strRemoveFirstCharLast As String
                                 ' This step handles removing the first genre. Taking "Action" out
@@ -599,7 +599,7 @@ Partial Public Class MenuStrip
 
                         If movieRow.ToString.Length > 0 And movieRow.ToString.Contains("/") Then
                             Dim strRemove As String = String.Join(" / ", movieRow.c14.ToString.Split(New String() {" / "}, StringSplitOptions.None).Select(Function(g) If(g = parentGenreName OrElse g & " (1 item)" = parentGenreName, "", g)))
-                            Dim strRemoveDoubleSpaces As String = strRemove.ToString.Replace("/  /", "/").Trim
+                            Dim strRemoveDoubleSpaces As String = strRemove.Replace("/  /", "/").Trim
                             Dim strCheckFirstChar As String = strRemoveDoubleSpaces.Substring(0, 1)
                             Dim strRemoveFirstCharLast As String
                             If strCheckFirstChar.Contains("/") Then
@@ -646,7 +646,6 @@ Partial Public Class MenuStrip
                     ' The parent genre node's tag has the same "<id>|..." form. Its prefix is the
                     ' idGenre whose single link row to this movie is deleted below, and the
                     ' movie's other genre links are kept.
-                    Dim strGenreNumber As String = TreeView1.SelectedNode.Parent.Tag
                     '### IMPORTANT NOTE ####
                     'TO DELETE RECORDS IN SQLITE USE PARAMETERS LIKE IN MYSQL BUT IT IS A BIT DIFFERENT. BELOW IS AN EXAMPLE.
                     'YOU HAVE TO HAVE THE SAME NAMES AS IN THE DELETE SQL IN MY CASE "@idGenre" and "@idMovie"
