@@ -191,7 +191,7 @@ Partial Public Class MenuStrip
     ''' Both connections are closed and disposed when the form closes. Any exception is reported
     ''' rather than blocking the close.
     ''' </summary>
-    Private Sub frmMain_FormClosed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
+    Private Sub MenuStrip_FormClosed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
         Try
 
             cboMain.Items.Clear()
