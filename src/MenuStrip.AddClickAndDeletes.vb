@@ -379,15 +379,15 @@ Partial Public Class MenuStrip
             ' The tables are loaded before fixOrphanedSets_SQLite so it sees the state after the
             ' delete. They are loaded again afterwards so the tree reflects whatever that call
             ' changed.
-            myAdapter2.Fill(MysqlDtSets)
-            myAdapter1.Fill(MysqlDtMovies)
+            SQLiteAdapterSets.Fill(MysqlDtSets)
+            SQLiteAdapterMovie.Fill(MysqlDtMovies)
 
             fixOrphanedSets_SQLite()
 
             MysqlDtSets.Clear()
             MysqlDtMovies.Clear()
-            myAdapter2.Fill(MysqlDtSets)
-            myAdapter1.Fill(MysqlDtMovies)
+            SQLiteAdapterSets.Fill(MysqlDtSets)
+            SQLiteAdapterMovie.Fill(MysqlDtMovies)
 
             If My.Settings.TreeType = "SETS" Then
                 getAutocomplete_Sets()
@@ -438,14 +438,14 @@ Partial Public Class MenuStrip
             ' The tables are loaded before fixOrphanedSets so it sees the state after the delete.
             ' They are reloaded afterwards so the tree and autocomplete reflect its changes.
             MySqlDataAdapterSets.Fill(MysqlDtSets)
-            MySqlDataAdapter1.Fill(MysqlDtMovies)
+            MySqlDataAdapterMovie.Fill(MysqlDtMovies)
 
             fixOrphanedSets()
 
             MysqlDtSets.Clear()
             MysqlDtMovies.Clear()
             MySqlDataAdapterSets.Fill(MysqlDtSets)
-            MySqlDataAdapter1.Fill(MysqlDtMovies)
+            MySqlDataAdapterMovie.Fill(MysqlDtMovies)
 
 
             If My.Settings.TreeType = "SETS" Then

@@ -3,13 +3,13 @@ Imports MySql.Data.MySqlClient
 Partial Public Class MenuStrip
     Inherits System.Windows.Forms.Form
 
-    Dim MySqlDataAdapter1 As MySqlDataAdapter
-    Dim MySqlDataAdapter10 As MySqlDataAdapter
-    Dim MySqlDataAdapter11 As MySqlDataAdapter
-    Dim MySqlDataAdapter12 As MySqlDataAdapter
-    Dim MySqlDataAdapter15 As MySqlDataAdapter
-    Dim MySqlDataAdapter4, MySqlDataAdapter5, MySqlDataAdapter6, MySqlDataAdapter7, MySqlDataAdapter8, MySqlDataAdapter9 As MySqlDataAdapter
-    Dim MySqlDataAdapter13, MySqlDataAdapter14, MySqlDataAdapter16 As MySqlDataAdapter
+    Dim MySqlDataAdapterMovie As MySqlDataAdapter
+    Dim MySqlDataAdapterGenre As MySqlDataAdapter
+    Dim MySqlDataAdapterGenreLinkMovie As MySqlDataAdapter
+    Dim MySqlDataAdapterTVShow As MySqlDataAdapter
+    Dim MySqlDataAdapterGenreLinkTVShow As MySqlDataAdapter
+    Dim MySqlDataAdapterFiles, MySqlDataAdapterPath, MySqlDataAdapterBookmark, MySqlDataAdapterEpisode, MySqlDataAdapterActors, MySqlDataAdapterActorLinkMovie As MySqlDataAdapter
+    Dim MySqlDataAdapterTVShowLinkPath, MySqlDataAdapterSeasons, MySqlDataAdapterActorLinkTVShow As MySqlDataAdapter
     Dim MysqlCommandBuilder As MySqlCommandBuilder
     Dim trans As MySqlTransaction
     Dim command As MySqlCommand
@@ -50,7 +50,7 @@ Partial Public Class MenuStrip
             ' row can be read back by name. If several rows share that name, the last one read
             ' wins.
             MysqlDtGenres.Rows.Clear()
-            MySqlDataAdapter10.Fill(MysqlDtGenres)
+            MySqlDataAdapterGenre.Fill(MysqlDtGenres)
 
             Dim newGenreRows = From row As DataRow In MysqlDtGenres.Rows Where CBool(row("strGenre") = txtNewSet.Text)
                              Select New With {.idGenre = row("idGenre")}
@@ -94,8 +94,8 @@ Partial Public Class MenuStrip
             ' just inserted.
             MysqlDtGenres.Rows.Clear()
             MysqlDtGenreslinkmovie.Rows.Clear()
-            MySqlDataAdapter10.Fill(MysqlDtGenres)
-            MySqlDataAdapter11.Fill(MysqlDtGenreslinkmovie)
+            MySqlDataAdapterGenre.Fill(MysqlDtGenres)
+            MySqlDataAdapterGenreLinkMovie.Fill(MysqlDtGenreslinkmovie)
 
             trans = MysqlConn.BeginTransaction()
             command.Transaction = trans
@@ -134,7 +134,7 @@ Partial Public Class MenuStrip
             ' The movie table, autocomplete and tree are refreshed only after both commits, so
             ' they show the stored state.
             MysqlDtMovies.Rows.Clear()
-            MySqlDataAdapter1.Fill(MysqlDtMovies)
+            MySqlDataAdapterMovie.Fill(MysqlDtMovies)
             getAutocomplete_Genres()
             TreeView1.Nodes.Clear()
             fillTreeView_Frodo_Genres()
@@ -184,8 +184,8 @@ Partial Public Class MenuStrip
             MysqlDtGenres.Rows.Clear()
             MysqlDtGenreslinkmovie.Rows.Clear()
 
-            MySqlDataAdapter10.Fill(MysqlDtGenres)
-            MySqlDataAdapter11.Fill(MysqlDtGenreslinkmovie)
+            MySqlDataAdapterGenre.Fill(MysqlDtGenres)
+            MySqlDataAdapterGenreLinkMovie.Fill(MysqlDtGenreslinkmovie)
 
             trans = MysqlConn.BeginTransaction()
             command.Transaction = trans
@@ -216,7 +216,7 @@ Partial Public Class MenuStrip
             trans.Commit()
             trans.Dispose()
             MysqlDtMovies.Rows.Clear()
-            MySqlDataAdapter1.Fill(MysqlDtMovies)
+            MySqlDataAdapterMovie.Fill(MysqlDtMovies)
             getAutocomplete_Genres()
             TreeView1.Nodes.Clear()
             fillTreeView_Frodo_Genres()
@@ -256,7 +256,7 @@ Partial Public Class MenuStrip
             cmd.ExecuteNonQuery()
 
             MysqlDtGenres.Rows.Clear()
-            MySqlDataAdapter10.Fill(MysqlDtGenres)
+            MySqlDataAdapterGenre.Fill(MysqlDtGenres)
 
             Dim newGenreRows = From row As DataRow In MysqlDtGenres.Rows Where CBool(row("strGenre") = txtNewSet.Text)
                              Select New With {.idGenre = row("idGenre")}
@@ -297,8 +297,8 @@ Partial Public Class MenuStrip
             ' rebuild.
             MysqlDtGenres.Rows.Clear()
             MysqlDtGenreslinktvshow.Rows.Clear()
-            MySqlDataAdapter10.Fill(MysqlDtGenres)
-            MySqlDataAdapter15.Fill(MysqlDtGenreslinktvshow)
+            MySqlDataAdapterGenre.Fill(MysqlDtGenres)
+            MySqlDataAdapterGenreLinkTVShow.Fill(MysqlDtGenreslinktvshow)
 
             trans = MysqlConn.BeginTransaction()
             command.Transaction = trans
@@ -333,7 +333,7 @@ Partial Public Class MenuStrip
             trans.Commit()
             trans.Dispose()
             MysqlDtTVShow.Rows.Clear()
-            MySqlDataAdapter12.Fill(MysqlDtTVShow)
+            MySqlDataAdapterTVShow.Fill(MysqlDtTVShow)
             getAutocomplete_Genres_TV()
             TreeView1.Nodes.Clear()
             fillTreeView_Frodo_Genres_TV()
@@ -378,8 +378,8 @@ Partial Public Class MenuStrip
             MysqlDtGenres.Rows.Clear()
             MysqlDtGenreslinktvshow.Rows.Clear()
 
-            MySqlDataAdapter10.Fill(MysqlDtGenres)
-            MySqlDataAdapter15.Fill(MysqlDtGenreslinktvshow)
+            MySqlDataAdapterGenre.Fill(MysqlDtGenres)
+            MySqlDataAdapterGenreLinkTVShow.Fill(MysqlDtGenreslinktvshow)
 
             trans = MysqlConn.BeginTransaction()
             command.Transaction = trans
@@ -408,7 +408,7 @@ Partial Public Class MenuStrip
             trans.Commit()
             trans.Dispose()
             MysqlDtTVShow.Rows.Clear()
-            MySqlDataAdapter12.Fill(MysqlDtTVShow)
+            MySqlDataAdapterTVShow.Fill(MysqlDtTVShow)
             getAutocomplete_Genres_TV()
             TreeView1.Nodes.Clear()
             fillTreeView_Frodo_Genres_TV()

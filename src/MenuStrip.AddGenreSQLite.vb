@@ -2,11 +2,11 @@ Imports System.Data.SQLite
 Partial Public Class MenuStrip
     Inherits System.Windows.Forms.Form
 
-    Dim myAdapter1 As SQLiteDataAdapter
-    Dim myAdapter10 As SQLiteDataAdapter
-    Dim myAdapter11 As SQLiteDataAdapter
-    Dim myAdapter12 As SQLiteDataAdapter
-    Dim myAdapter15 As SQLiteDataAdapter
+    Dim SQLiteAdapterMovie As SQLiteDataAdapter
+    Dim SQLiteAdapterGenre As SQLiteDataAdapter
+    Dim SQLiteAdapterGenreLinkMovie As SQLiteDataAdapter
+    Dim SQLiteAdapterTVShow As SQLiteDataAdapter
+    Dim SQLiteAdapterGenreLinkTVShow As SQLiteDataAdapter
 
     Dim SQLconnect As SQLiteConnection
 
@@ -52,7 +52,7 @@ Partial Public Class MenuStrip
             ' The genre table is reloaded so that the idGenre the database assigned to the new row
             ' can be read back.
             MysqlDtGenres.Rows.Clear()
-            myAdapter10.Fill(MysqlDtGenres)
+            SQLiteAdapterGenre.Fill(MysqlDtGenres)
 
             Dim newGenreRows = From row In MysqlDtGenres.Rows().Cast(Of DataRow)
                         Where row("strGenre") = txtNewSet.Text
@@ -90,8 +90,8 @@ Partial Public Class MenuStrip
             ' now.
             MysqlDtGenres.Rows.Clear()
             MysqlDtGenreslinkmovie.Rows.Clear()
-            myAdapter10.Fill(MysqlDtGenres)
-            myAdapter11.Fill(MysqlDtGenreslinkmovie)
+            SQLiteAdapterGenre.Fill(MysqlDtGenres)
+            SQLiteAdapterGenreLinkMovie.Fill(MysqlDtGenreslinkmovie)
 
             transaction = SQLconnect.BeginTransaction()
             command.Transaction = transaction
@@ -121,7 +121,7 @@ Partial Public Class MenuStrip
             ' After the writes, the movie list, the autocomplete source and the tree are
             ' refreshed.
             MysqlDtMovies.Rows.Clear()
-            myAdapter1.Fill(MysqlDtMovies)
+            SQLiteAdapterMovie.Fill(MysqlDtMovies)
             getAutocomplete_Genres()
             TreeView1.Nodes.Clear()
             fillTreeView_Frodo_Genres()
@@ -162,8 +162,8 @@ Partial Public Class MenuStrip
             ' The tables are reloaded so the rebuilt text includes the links added above.
             MysqlDtGenres.Rows.Clear()
             MysqlDtGenreslinkmovie.Rows.Clear()
-            myAdapter10.Fill(MysqlDtGenres)
-            myAdapter11.Fill(MysqlDtGenreslinkmovie)
+            SQLiteAdapterGenre.Fill(MysqlDtGenres)
+            SQLiteAdapterGenreLinkMovie.Fill(MysqlDtGenreslinkmovie)
 
             transaction = SQLconnect.BeginTransaction()
             command.Transaction = transaction
@@ -188,7 +188,7 @@ Partial Public Class MenuStrip
             transaction.Dispose()
 
             MysqlDtMovies.Rows.Clear()
-            myAdapter1.Fill(MysqlDtMovies)
+            SQLiteAdapterMovie.Fill(MysqlDtMovies)
             getAutocomplete_Genres()
             TreeView1.Nodes.Clear()
             fillTreeView_Frodo_Genres()
@@ -233,7 +233,7 @@ Partial Public Class MenuStrip
 
             ' The table is reloaded so the new genre's database-assigned idGenre can be found.
             MysqlDtGenres.Rows.Clear()
-            myAdapter10.Fill(MysqlDtGenres)
+            SQLiteAdapterGenre.Fill(MysqlDtGenres)
 
             Dim newGenreRows = From row In MysqlDtGenres.Rows().Cast(Of DataRow)
                         Where row("strGenre") = txtNewSet.Text
@@ -266,8 +266,8 @@ Partial Public Class MenuStrip
             ' The tables are reloaded so the join sees the links inserted above.
             MysqlDtGenres.Rows.Clear()
             MysqlDtGenreslinktvshow.Rows.Clear()
-            myAdapter10.Fill(MysqlDtGenres)
-            myAdapter15.Fill(MysqlDtGenreslinktvshow)
+            SQLiteAdapterGenre.Fill(MysqlDtGenres)
+            SQLiteAdapterGenreLinkTVShow.Fill(MysqlDtGenreslinktvshow)
 
             transaction = SQLconnect.BeginTransaction()
             command.Transaction = transaction
@@ -297,7 +297,7 @@ Partial Public Class MenuStrip
             ' The show list, the autocomplete source and the tree are refreshed from the updated
             ' data.
             MysqlDtTVShow.Rows.Clear()
-            myAdapter12.Fill(MysqlDtTVShow)
+            SQLiteAdapterTVShow.Fill(MysqlDtTVShow)
             getAutocomplete_Genres_TV()
             TreeView1.Nodes.Clear()
             fillTreeView_Frodo_Genres_TV()
@@ -336,8 +336,8 @@ Partial Public Class MenuStrip
             ' The tables are reloaded so the rebuilt c08 includes the new links.
             MysqlDtGenres.Rows.Clear()
             MysqlDtGenreslinktvshow.Rows.Clear()
-            myAdapter10.Fill(MysqlDtGenres)
-            myAdapter15.Fill(MysqlDtGenreslinktvshow)
+            SQLiteAdapterGenre.Fill(MysqlDtGenres)
+            SQLiteAdapterGenreLinkTVShow.Fill(MysqlDtGenreslinktvshow)
 
             transaction = SQLconnect.BeginTransaction()
             command.Transaction = transaction
@@ -363,7 +363,7 @@ Partial Public Class MenuStrip
             transaction.Dispose()
 
             MysqlDtTVShow.Rows.Clear()
-            myAdapter12.Fill(MysqlDtTVShow)
+            SQLiteAdapterTVShow.Fill(MysqlDtTVShow)
             getAutocomplete_Genres_TV()
             TreeView1.Nodes.Clear()
             fillTreeView_Frodo_Genres_TV()

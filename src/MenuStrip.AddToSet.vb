@@ -2,14 +2,14 @@ Imports System.Data.SQLite
 Imports MySql.Data.MySqlClient
 Partial Public Class MenuStrip
     Inherits System.Windows.Forms.Form
-    Dim myAdapter2 As SQLiteDataAdapter
-    Dim myAdapter3 As SQLiteDataAdapter
+    Dim SQLiteAdapterSets As SQLiteDataAdapter
+    Dim SQLiteAdapterSetLinkMovie As SQLiteDataAdapter
 
 #Region "Save setlinkmovie as Frodo"
     'Database code for saving the SQLITE setlinkmovie table
     Private Sub SaveSQLite_Sets_Frodo()
-        ' The caller must have SQLconnect open and MysqlDtSets, MysqlDtMovies, myAdapter1 and
-        ' myAdapter2 set up; this method opens and creates nothing.
+        ' The caller must have SQLconnect open and MysqlDtSets, MysqlDtMovies, SQLiteAdapterMovie and
+        ' SQLiteAdapterSets set up; this method opens and creates nothing.
         Try
             ' checkBox is the found/not-found flag for the whole method: "YES" means the typed
             ' name matches an existing set exactly.
@@ -81,8 +81,8 @@ Partial Public Class MenuStrip
                     MysqlDtSets.Clear()
                     MysqlDtSetlinkmovie.Clear()
                     MysqlDtMovies.Clear()
-                    myAdapter2.Fill(MysqlDtSets)
-                    myAdapter1.Fill(MysqlDtMovies)
+                    SQLiteAdapterSets.Fill(MysqlDtSets)
+                    SQLiteAdapterMovie.Fill(MysqlDtMovies)
                     getSetsToRightClick()
                     If My.Settings.TreeType = "SETS" Then
                         getAutocomplete_Sets()
@@ -111,7 +111,7 @@ Partial Public Class MenuStrip
                 ' The new idSet is assigned by the database, so the sets table is refilled and
                 ' searched by name to learn it. Clearing the rows first leaves only the rows just
                 ' read.
-                myAdapter2.Fill(MysqlDtSets)
+                SQLiteAdapterSets.Fill(MysqlDtSets)
                 If MysqlDtSets.Rows.Count <> 0 Then
                     For Row = 0 To MysqlDtSets.Rows.Count - 1
                         Dim setName As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
@@ -136,8 +136,8 @@ Partial Public Class MenuStrip
                     TreeView1.Nodes.Clear()
                     MysqlDtSets.Clear()
                     MysqlDtMovies.Clear()
-                    myAdapter2.Fill(MysqlDtSets)
-                    myAdapter1.Fill(MysqlDtMovies)
+                    SQLiteAdapterSets.Fill(MysqlDtSets)
+                    SQLiteAdapterMovie.Fill(MysqlDtMovies)
                     If My.Settings.TreeType = "SETS" Then
                         getAutocomplete_Sets()
                         fillTreeView_Frodo_Sets()
@@ -215,7 +215,7 @@ Partial Public Class MenuStrip
                     MysqlDtSetlinkmovie.Clear()
                     MysqlDtMovies.Clear()
                     MySqlDataAdapterSets.Fill(MysqlDtSets)
-                    MySqlDataAdapter1.Fill(MysqlDtMovies)
+                    MySqlDataAdapterMovie.Fill(MysqlDtMovies)
                     If My.Settings.TreeType = "SETS" Then
                         getAutocomplete_Sets()
                         fillTreeView_Frodo_Sets()
@@ -255,7 +255,7 @@ Partial Public Class MenuStrip
                     MysqlDtSets.Clear()
                     MysqlDtMovies.Clear()
                     MySqlDataAdapterSets.Fill(MysqlDtSets)
-                    MySqlDataAdapter1.Fill(MysqlDtMovies)
+                    MySqlDataAdapterMovie.Fill(MysqlDtMovies)
                     If My.Settings.TreeType = "SETS" Then
                         getAutocomplete_Sets()
                         fillTreeView_Frodo_Sets()
@@ -275,8 +275,8 @@ Partial Public Class MenuStrip
 #Region "Save setlinkmovie as Eden"
     'Database code for saving the SQLITE setlinkmovie table
     Private Sub SaveSQLite()
-        ' The caller must have SQLconnect open and MysqlDtSets, MysqlDtSetlinkmovie, myAdapter2
-        ' and myAdapter3 set up; this method opens and creates nothing.
+        ' The caller must have SQLconnect open and MysqlDtSets, MysqlDtSetlinkmovie, SQLiteAdapterSets
+        ' and SQLiteAdapterSetLinkMovie set up; this method opens and creates nothing.
         Try
             My.Settings.checkBox = "NO"
             Dim Row As Integer
@@ -331,8 +331,8 @@ Partial Public Class MenuStrip
                     TreeView1.Nodes.Clear()
                     MysqlDtSets.Clear()
                     MysqlDtSetlinkmovie.Clear()
-                    myAdapter2.Fill(MysqlDtSets)
-                    myAdapter3.Fill(MysqlDtSetlinkmovie)
+                    SQLiteAdapterSets.Fill(MysqlDtSets)
+                    SQLiteAdapterSetLinkMovie.Fill(MysqlDtSetlinkmovie)
                     If My.Settings.TreeType = "SETS" Then
                         getAutocomplete_Sets()
                         fillTreeView_Frodo_Sets()
@@ -348,7 +348,7 @@ Partial Public Class MenuStrip
                 insCommand.Parameters.AddWithValue("@strSet", txtNewSet.Text)
                 insCommand.ExecuteNonQuery()
                 MysqlDtSets.Rows.Clear()
-                myAdapter2.Fill(MysqlDtSets)
+                SQLiteAdapterSets.Fill(MysqlDtSets)
                 If MysqlDtSets.Rows.Count <> 0 Then
                     For Row = 0 To MysqlDtSets.Rows.Count - 1
                         Dim setName As String = MysqlDtSets.Rows(Row).Item("strSet").ToString
@@ -373,8 +373,8 @@ Partial Public Class MenuStrip
                     TreeView1.Nodes.Clear()
                     MysqlDtSets.Clear()
                     MysqlDtSetlinkmovie.Clear()
-                    myAdapter2.Fill(MysqlDtSets)
-                    myAdapter3.Fill(MysqlDtSetlinkmovie)
+                    SQLiteAdapterSets.Fill(MysqlDtSets)
+                    SQLiteAdapterSetLinkMovie.Fill(MysqlDtSetlinkmovie)
                     If My.Settings.TreeType = "SETS" Then
                         getAutocomplete_Sets()
                         fillTreeView_Frodo_Sets()

@@ -382,7 +382,7 @@ Partial Public Class MenuStrip
 
         ' Reload so the passes below read the rows as they stand after the blanking update.
         MysqlDtMovies.Rows.Clear()
-        myAdapter1.Fill(MysqlDtMovies)
+        SQLiteAdapterMovie.Fill(MysqlDtMovies)
 
         Dim updateCommand As New SQLiteCommand
         Dim cmd11 As New SQLiteCommand
@@ -482,7 +482,7 @@ Partial Public Class MenuStrip
 
         ' Reload so the last pass sees the sort titles the three article passes wrote.
         MysqlDtMovies.Rows.Clear()
-        myAdapter1.Fill(MysqlDtMovies)
+        SQLiteAdapterMovie.Fill(MysqlDtMovies)
 
         Dim moviesWithoutSortTitle = (From movieRow In MysqlDtMovies.Rows.Cast(Of DataRow)()
                          Where IsDBNull(movieRow("c10"))
@@ -506,7 +506,7 @@ Partial Public Class MenuStrip
 
         ' Refill so MysqlDtMovies holds the final c10 values before the connection closes.
         MysqlDtMovies.Rows.Clear()
-        myAdapter1.Fill(MysqlDtMovies)
+        SQLiteAdapterMovie.Fill(MysqlDtMovies)
 
         SQLconnect.Close()
 

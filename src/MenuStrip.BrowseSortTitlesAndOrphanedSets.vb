@@ -21,7 +21,7 @@ Partial Public Class MenuStrip
         MysqlDtTVShow.Rows.Clear()
         ' The table is reloaded so the query below runs against the rows as they are after the
         ' reset.
-        myAdapter12.Fill(MysqlDtTVShow)
+        SQLiteAdapterTVShow.Fill(MysqlDtTVShow)
 
         Dim updateCommand As New SQLite.SQLiteCommand
         Dim command2 As New SQLite.SQLiteCommand
@@ -127,7 +127,7 @@ Partial Public Class MenuStrip
 
         ' This reload lets the copy query below see the sort titles the article passes just wrote.
         MysqlDtTVShow.Rows.Clear()
-        myAdapter12.Fill(MysqlDtTVShow)
+        SQLiteAdapterTVShow.Fill(MysqlDtTVShow)
 #End Region
 
 #Region "Copy Title to Sort Title"
@@ -152,7 +152,7 @@ Partial Public Class MenuStrip
 
         ' The final reload leaves the in-memory table matching what was just committed.
         MysqlDtTVShow.Rows.Clear()
-        myAdapter12.Fill(MysqlDtTVShow)
+        SQLiteAdapterTVShow.Fill(MysqlDtTVShow)
         SQLconnect.Close()
 
     End Sub
@@ -173,7 +173,7 @@ Partial Public Class MenuStrip
         sortTitleCommand.ExecuteNonQuery()
 
         MysqlDtMovies.Rows.Clear()
-        MySqlDataAdapter1.Fill(MysqlDtMovies)
+        MySqlDataAdapterMovie.Fill(MysqlDtMovies)
 
         Dim moviesWithoutSortTitle = (From movieRow As DataRow In MysqlDtMovies.Rows Where IsDBNull(movieRow("c10")) _
                             Select idMovie = movieRow!idMovie, movieTitle = movieRow!c00)
@@ -256,7 +256,7 @@ Partial Public Class MenuStrip
         trans.Dispose()
 
         MysqlDtMovies.Rows.Clear()
-        MySqlDataAdapter1.Fill(MysqlDtMovies)
+        MySqlDataAdapterMovie.Fill(MysqlDtMovies)
 #End Region
 
 #Region "Copy Title to Sort Title"
@@ -278,7 +278,7 @@ Partial Public Class MenuStrip
 #End Region
 
         MysqlDtMovies.Rows.Clear()
-        MySqlDataAdapter1.Fill(MysqlDtMovies)
+        MySqlDataAdapterMovie.Fill(MysqlDtMovies)
 
     End Sub
 
@@ -297,9 +297,9 @@ Partial Public Class MenuStrip
         sortTitleCommand.ExecuteNonQuery()
 
         MysqlDtTVShow.Rows.Clear()
-        ' This uses MySqlDataAdapter12, the MySQL adapter for the TV table. The SQLite method uses
-        ' myAdapter12 instead.
-        MySqlDataAdapter12.Fill(MysqlDtTVShow)
+        ' This uses MySqlDataAdapterTVShow, the MySQL adapter for the TV table. The SQLite method uses
+        ' SQLiteAdapterTVShow instead.
+        MySqlDataAdapterTVShow.Fill(MysqlDtTVShow)
 
         Dim showsWithoutSortTitle = (From showRow As DataRow In MysqlDtTVShow.Rows Where IsDBNull(showRow("c15")) Select idShow = showRow!idShow, movieTitle = showRow!c00)
 
@@ -375,7 +375,7 @@ Partial Public Class MenuStrip
         trans.Dispose()
 
         MysqlDtTVShow.Rows.Clear()
-        MySqlDataAdapter12.Fill(MysqlDtTVShow)
+        MySqlDataAdapterTVShow.Fill(MysqlDtTVShow)
 #End Region
 
 #Region "Copy Title to Sort Title"
@@ -397,7 +397,7 @@ Partial Public Class MenuStrip
 #End Region
 
         MysqlDtTVShow.Rows.Clear()
-        MySqlDataAdapter12.Fill(MysqlDtTVShow)
+        MySqlDataAdapterTVShow.Fill(MysqlDtTVShow)
 
     End Sub
 

@@ -34,41 +34,41 @@ Partial Public Class MenuStrip
                                              cPort & _
                                              "; Character Set=utf8 "
                 MysqlConn.Open()
-                MySqlDataAdapter1 = New MySqlDataAdapter("SELECT * FROM movie", MysqlConn)
+                MySqlDataAdapterMovie = New MySqlDataAdapter("SELECT * FROM movie", MysqlConn)
                 MySqlDataAdapterSets = New MySqlDataAdapter("SELECT * FROM sets", MysqlConn)
-                MySqlDataAdapter4 = New MySqlDataAdapter("SELECT * FROM files", MysqlConn)
-                MySqlDataAdapter5 = New MySqlDataAdapter("SELECT * FROM path", MysqlConn)
-                MySqlDataAdapter6 = New MySqlDataAdapter("SELECT * FROM bookmark", MysqlConn)
-                MySqlDataAdapter7 = New MySqlDataAdapter("SELECT * FROM episode", MysqlConn)
-                MySqlDataAdapter8 = New MySqlDataAdapter("SELECT * FROM actors", MysqlConn)
-                MySqlDataAdapter9 = New MySqlDataAdapter("SELECT * FROM actorlinkmovie", MysqlConn)
-                MySqlDataAdapter10 = New MySqlDataAdapter("SELECT * FROM genre", MysqlConn)
-                MySqlDataAdapter11 = New MySqlDataAdapter("SELECT * FROM genrelinkmovie", MysqlConn)
-                MySqlDataAdapter12 = New MySqlDataAdapter("SELECT * FROM tvshow", MysqlConn)
-                MySqlDataAdapter13 = New MySqlDataAdapter("SELECT * FROM tvshowlinkpath", MysqlConn)
-                MySqlDataAdapter14 = New MySqlDataAdapter("SELECT * FROM seasons", MysqlConn)
-                MySqlDataAdapter15 = New MySqlDataAdapter("SELECT * FROM genrelinktvshow", MysqlConn)
-                MySqlDataAdapter16 = New MySqlDataAdapter("SELECT * FROM actorlinktvshow", MysqlConn)
+                MySqlDataAdapterFiles = New MySqlDataAdapter("SELECT * FROM files", MysqlConn)
+                MySqlDataAdapterPath = New MySqlDataAdapter("SELECT * FROM path", MysqlConn)
+                MySqlDataAdapterBookmark = New MySqlDataAdapter("SELECT * FROM bookmark", MysqlConn)
+                MySqlDataAdapterEpisode = New MySqlDataAdapter("SELECT * FROM episode", MysqlConn)
+                MySqlDataAdapterActors = New MySqlDataAdapter("SELECT * FROM actors", MysqlConn)
+                MySqlDataAdapterActorLinkMovie = New MySqlDataAdapter("SELECT * FROM actorlinkmovie", MysqlConn)
+                MySqlDataAdapterGenre = New MySqlDataAdapter("SELECT * FROM genre", MysqlConn)
+                MySqlDataAdapterGenreLinkMovie = New MySqlDataAdapter("SELECT * FROM genrelinkmovie", MysqlConn)
+                MySqlDataAdapterTVShow = New MySqlDataAdapter("SELECT * FROM tvshow", MysqlConn)
+                MySqlDataAdapterTVShowLinkPath = New MySqlDataAdapter("SELECT * FROM tvshowlinkpath", MysqlConn)
+                MySqlDataAdapterSeasons = New MySqlDataAdapter("SELECT * FROM seasons", MysqlConn)
+                MySqlDataAdapterGenreLinkTVShow = New MySqlDataAdapter("SELECT * FROM genrelinktvshow", MysqlConn)
+                MySqlDataAdapterActorLinkTVShow = New MySqlDataAdapter("SELECT * FROM actorlinktvshow", MysqlConn)
                 ' The builder is bound only to the movie adapter, so only that adapter gets
                 ' generated insert, update and delete commands.
-                MysqlCommandBuilder = New MySqlCommandBuilder(MySqlDataAdapter1)
+                MysqlCommandBuilder = New MySqlCommandBuilder(MySqlDataAdapterMovie)
                 ' Fill adds rows to whatever a table already holds, which is why the connect path
                 ' calls clearDataTables first.
-                MySqlDataAdapter1.Fill(MysqlDtMovies)
+                MySqlDataAdapterMovie.Fill(MysqlDtMovies)
                 MySqlDataAdapterSets.Fill(MysqlDtSets)
-                MySqlDataAdapter4.Fill(MysqlDtFiles)
-                MySqlDataAdapter5.Fill(MysqlDtPath)
-                MySqlDataAdapter6.Fill(MysqlDtBookmark)
-                MySqlDataAdapter7.Fill(MysqlDtEpisode)
-                MySqlDataAdapter8.Fill(MysqlDtActors)
-                MySqlDataAdapter9.Fill(MysqlDtActorLinkMovie)
-                MySqlDataAdapter10.Fill(MysqlDtGenres)
-                MySqlDataAdapter11.Fill(MysqlDtGenreslinkmovie)
-                MySqlDataAdapter12.Fill(MysqlDtTVShow)
-                MySqlDataAdapter13.Fill(MysqlDtTVShowlinkpath)
-                MySqlDataAdapter14.Fill(MysqlDtTVSeasons)
-                MySqlDataAdapter15.Fill(MysqlDtGenreslinktvshow)
-                MySqlDataAdapter16.Fill(MysqlDtActorLinkTVShow)
+                MySqlDataAdapterFiles.Fill(MysqlDtFiles)
+                MySqlDataAdapterPath.Fill(MysqlDtPath)
+                MySqlDataAdapterBookmark.Fill(MysqlDtBookmark)
+                MySqlDataAdapterEpisode.Fill(MysqlDtEpisode)
+                MySqlDataAdapterActors.Fill(MysqlDtActors)
+                MySqlDataAdapterActorLinkMovie.Fill(MysqlDtActorLinkMovie)
+                MySqlDataAdapterGenre.Fill(MysqlDtGenres)
+                MySqlDataAdapterGenreLinkMovie.Fill(MysqlDtGenreslinkmovie)
+                MySqlDataAdapterTVShow.Fill(MysqlDtTVShow)
+                MySqlDataAdapterTVShowLinkPath.Fill(MysqlDtTVShowlinkpath)
+                MySqlDataAdapterSeasons.Fill(MysqlDtTVSeasons)
+                MySqlDataAdapterGenreLinkTVShow.Fill(MysqlDtGenreslinktvshow)
+                MySqlDataAdapterActorLinkTVShow.Fill(MysqlDtActorLinkTVShow)
 
                 Me.Text = "XBMC2Set -> MySQL XBMC Database"
                 Label1.Text = "Status: Connected"
@@ -189,15 +189,15 @@ Partial Public Class MenuStrip
         MysqlDtGenres.Rows.Clear()
         MysqlDtGenreslinkmovie.Rows.Clear()
 
-        myAdapter1 = New SQLiteDataAdapter("SELECT * FROM movie", SQLconnect)
-        myAdapter2 = New SQLiteDataAdapter("SELECT * FROM sets", SQLconnect)
-        myAdapter10 = New SQLiteDataAdapter("SELECT * FROM genre", SQLconnect)
-        myAdapter11 = New SQLiteDataAdapter("SELECT * FROM genrelinkmovie", SQLconnect)
+        SQLiteAdapterMovie = New SQLiteDataAdapter("SELECT * FROM movie", SQLconnect)
+        SQLiteAdapterSets = New SQLiteDataAdapter("SELECT * FROM sets", SQLconnect)
+        SQLiteAdapterGenre = New SQLiteDataAdapter("SELECT * FROM genre", SQLconnect)
+        SQLiteAdapterGenreLinkMovie = New SQLiteDataAdapter("SELECT * FROM genrelinkmovie", SQLconnect)
 
-        myAdapter1.Fill(MysqlDtMovies)
-        myAdapter2.Fill(MysqlDtSets)
-        myAdapter10.Fill(MysqlDtGenres)
-        myAdapter11.Fill(MysqlDtGenreslinkmovie)
+        SQLiteAdapterMovie.Fill(MysqlDtMovies)
+        SQLiteAdapterSets.Fill(MysqlDtSets)
+        SQLiteAdapterGenre.Fill(MysqlDtGenres)
+        SQLiteAdapterGenreLinkMovie.Fill(MysqlDtGenreslinkmovie)
 
     End Sub
 
@@ -210,13 +210,13 @@ Partial Public Class MenuStrip
         MysqlDtGenres.Rows.Clear()
         MysqlDtGenreslinktvshow.Rows.Clear()
 
-        myAdapter12 = New SQLiteDataAdapter("SELECT * FROM tvshow", SQLconnect)
-        myAdapter10 = New SQLiteDataAdapter("SELECT * FROM genre", SQLconnect)
-        myAdapter15 = New SQLiteDataAdapter("SELECT * FROM genrelinktvshow", SQLconnect)
+        SQLiteAdapterTVShow = New SQLiteDataAdapter("SELECT * FROM tvshow", SQLconnect)
+        SQLiteAdapterGenre = New SQLiteDataAdapter("SELECT * FROM genre", SQLconnect)
+        SQLiteAdapterGenreLinkTVShow = New SQLiteDataAdapter("SELECT * FROM genrelinktvshow", SQLconnect)
 
-        myAdapter12.Fill(MysqlDtTVShow)
-        myAdapter10.Fill(MysqlDtGenres)
-        myAdapter15.Fill(MysqlDtGenreslinktvshow)
+        SQLiteAdapterTVShow.Fill(MysqlDtTVShow)
+        SQLiteAdapterGenre.Fill(MysqlDtGenres)
+        SQLiteAdapterGenreLinkTVShow.Fill(MysqlDtGenreslinktvshow)
 
     End Sub
 
@@ -231,15 +231,15 @@ Partial Public Class MenuStrip
         MysqlDtGenres.Rows.Clear()
         MysqlDtGenreslinkmovie.Rows.Clear()
 
-        MySqlDataAdapter1 = New MySqlDataAdapter("SELECT * FROM movie", MysqlConn)
+        MySqlDataAdapterMovie = New MySqlDataAdapter("SELECT * FROM movie", MysqlConn)
         MySqlDataAdapterSets = New MySqlDataAdapter("SELECT * FROM sets", MysqlConn)
-        MySqlDataAdapter10 = New MySqlDataAdapter("SELECT * FROM genre", MysqlConn)
-        MySqlDataAdapter11 = New MySqlDataAdapter("SELECT * FROM genrelinkmovie", MysqlConn)
+        MySqlDataAdapterGenre = New MySqlDataAdapter("SELECT * FROM genre", MysqlConn)
+        MySqlDataAdapterGenreLinkMovie = New MySqlDataAdapter("SELECT * FROM genrelinkmovie", MysqlConn)
 
-        MySqlDataAdapter1.Fill(MysqlDtMovies)
+        MySqlDataAdapterMovie.Fill(MysqlDtMovies)
         MySqlDataAdapterSets.Fill(MysqlDtSets)
-        MySqlDataAdapter10.Fill(MysqlDtGenres)
-        MySqlDataAdapter11.Fill(MysqlDtGenreslinkmovie)
+        MySqlDataAdapterGenre.Fill(MysqlDtGenres)
+        MySqlDataAdapterGenreLinkMovie.Fill(MysqlDtGenreslinkmovie)
 
     End Sub
 
@@ -248,13 +248,13 @@ Partial Public Class MenuStrip
         MysqlDtGenres.Rows.Clear()
         MysqlDtGenreslinktvshow.Rows.Clear()
 
-        MySqlDataAdapter12 = New MySqlDataAdapter("SELECT * FROM tvshow", MysqlConn)
-        MySqlDataAdapter10 = New MySqlDataAdapter("SELECT * FROM genre", MysqlConn)
-        MySqlDataAdapter15 = New MySqlDataAdapter("SELECT * FROM genrelinktvshow", MysqlConn)
+        MySqlDataAdapterTVShow = New MySqlDataAdapter("SELECT * FROM tvshow", MysqlConn)
+        MySqlDataAdapterGenre = New MySqlDataAdapter("SELECT * FROM genre", MysqlConn)
+        MySqlDataAdapterGenreLinkTVShow = New MySqlDataAdapter("SELECT * FROM genrelinktvshow", MysqlConn)
 
-        MySqlDataAdapter12.Fill(MysqlDtTVShow)
-        MySqlDataAdapter10.Fill(MysqlDtGenres)
-        MySqlDataAdapter15.Fill(MysqlDtGenreslinktvshow)
+        MySqlDataAdapterTVShow.Fill(MysqlDtTVShow)
+        MySqlDataAdapterGenre.Fill(MysqlDtGenres)
+        MySqlDataAdapterGenreLinkTVShow.Fill(MysqlDtGenreslinktvshow)
 
     End Sub
 

@@ -256,9 +256,9 @@ Partial Public Class MenuStrip
             MysqlDtGenres.Clear()
             MysqlDtGenreslinkmovie.Clear()
 
-            MySqlDataAdapter1.Fill(MysqlDtMovies)
-            MySqlDataAdapter10.Fill(MysqlDtGenres)
-            MySqlDataAdapter11.Fill(MysqlDtGenreslinkmovie)
+            MySqlDataAdapterMovie.Fill(MysqlDtMovies)
+            MySqlDataAdapterGenre.Fill(MysqlDtGenres)
+            MySqlDataAdapterGenreLinkMovie.Fill(MysqlDtGenreslinkmovie)
 
             getAutocomplete_Genres()
             fillTreeView_Frodo_Genres()
@@ -312,8 +312,8 @@ Partial Public Class MenuStrip
             MysqlDtSets.Clear()
             MysqlDtSetlinkmovie.Clear()
 
-            myAdapter2.Fill(MysqlDtSets)
-            myAdapter3.Fill(MysqlDtSetlinkmovie)
+            SQLiteAdapterSets.Fill(MysqlDtSets)
+            SQLiteAdapterSetLinkMovie.Fill(MysqlDtSetlinkmovie)
 
             ' The tree is cleared above in every case but rebuilt only when TreeType is "SETS".
             If My.Settings.TreeType = "SETS" Then

@@ -157,8 +157,8 @@ Partial Public Class MenuStrip
                 ' adding to them.
                 MysqlDtMovies.Rows.Clear()
                 MysqlDtSets.Rows.Clear()
-                myAdapter1.Fill(MysqlDtMovies)
-                myAdapter2.Fill(MysqlDtSets)
+                SQLiteAdapterMovie.Fill(MysqlDtMovies)
+                SQLiteAdapterSets.Fill(MysqlDtSets)
                 getAutocomplete_Sets()
                 getSetsToRightClick()
 
@@ -196,8 +196,8 @@ Partial Public Class MenuStrip
 
                 MysqlDtMovies.Rows.Clear()
                 MysqlDtSets.Rows.Clear()
-                myAdapter1.Fill(MysqlDtMovies)
-                myAdapter2.Fill(MysqlDtSets)
+                SQLiteAdapterMovie.Fill(MysqlDtMovies)
+                SQLiteAdapterSets.Fill(MysqlDtSets)
                 getAutocomplete_Sets()
 
                 TreeView1.Nodes.Clear()
@@ -291,7 +291,7 @@ Partial Public Class MenuStrip
 
                 MysqlDtMovies.Rows.Clear()
                 MysqlDtSets.Rows.Clear()
-                MySqlDataAdapter1.Fill(MysqlDtMovies)
+                MySqlDataAdapterMovie.Fill(MysqlDtMovies)
                 MySqlDataAdapterSets.Fill(MysqlDtSets)
                 getAutocomplete_Sets()
                 getSetsToRightClick()
@@ -326,7 +326,7 @@ Partial Public Class MenuStrip
                 cmd2.ExecuteNonQuery()
 
                 MysqlDtMovies.Rows.Clear()
-                MySqlDataAdapter1.Fill(MysqlDtMovies)
+                MySqlDataAdapterMovie.Fill(MysqlDtMovies)
 
                 getAutocomplete_Sets()
 
@@ -418,8 +418,8 @@ Partial Public Class MenuStrip
                 MysqlDtGenres.Rows.Clear()
                 MysqlDtGenreslinkmovie.Rows.Clear()
 
-                myAdapter10.Fill(MysqlDtGenres)
-                myAdapter11.Fill(MysqlDtGenreslinkmovie)
+                SQLiteAdapterGenre.Fill(MysqlDtGenres)
+                SQLiteAdapterGenreLinkMovie.Fill(MysqlDtGenreslinkmovie)
 
                 Dim trans1 As SQLiteTransaction
                 trans1 = SQLconnect.BeginTransaction
@@ -504,8 +504,8 @@ Partial Public Class MenuStrip
                 MysqlDtGenres.Rows.Clear()
                 MysqlDtGenreslinkmovie.Rows.Clear()
 
-                myAdapter10.Fill(MysqlDtGenres)
-                myAdapter11.Fill(MysqlDtGenreslinkmovie)
+                SQLiteAdapterGenre.Fill(MysqlDtGenres)
+                SQLiteAdapterGenreLinkMovie.Fill(MysqlDtGenreslinkmovie)
 
                 Dim linkedGenreIds = From row1 As DataRow In MysqlDtGenreslinkmovie.Rows
                            Where row1.Item(1) = selectedNodeId
@@ -533,7 +533,7 @@ Partial Public Class MenuStrip
 
             ' The movies table is refilled so it carries the new c14 values.
             MysqlDtMovies.Rows.Clear()
-            myAdapter1.Fill(MysqlDtMovies)
+            SQLiteAdapterMovie.Fill(MysqlDtMovies)
             getAutocomplete_Genres()
 
             TreeView1.Nodes.Clear()

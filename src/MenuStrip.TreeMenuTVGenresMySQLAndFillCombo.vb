@@ -67,8 +67,8 @@ Partial Public Class MenuStrip
 
                 MysqlDtGenres.Rows.Clear()
                 MysqlDtGenreslinktvshow.Rows.Clear()
-                MySqlDataAdapter10.Fill(MysqlDtGenres)
-                MySqlDataAdapter15.Fill(MysqlDtGenreslinktvshow)
+                MySqlDataAdapterGenre.Fill(MysqlDtGenres)
+                MySqlDataAdapterGenreLinkTVShow.Fill(MysqlDtGenreslinktvshow)
 
                 trans = MysqlConn.BeginTransaction()
                 command.Transaction = trans
@@ -147,8 +147,8 @@ Partial Public Class MenuStrip
                 ' Refilled so the c08 text below includes the link just inserted and no longer
                 ' includes the removed one.
                 MysqlDtGenreslinktvshow.Rows.Clear()
-                MySqlDataAdapter10.Fill(MysqlDtGenres)
-                MySqlDataAdapter15.Fill(MysqlDtGenreslinktvshow)
+                MySqlDataAdapterGenre.Fill(MysqlDtGenres)
+                MySqlDataAdapterGenreLinkTVShow.Fill(MysqlDtGenreslinktvshow)
 
                 Dim showLinks = From row As DataRow In MysqlDtGenreslinktvshow.Rows _
                               Where row.Item("idShow") = selectedNodeId _
@@ -170,7 +170,7 @@ Partial Public Class MenuStrip
 
             'retreive movie and repopulate datagridview------------------------------------
             MysqlDtTVShow.Rows.Clear()
-            MySqlDataAdapter12.Fill(MysqlDtTVShow)
+            MySqlDataAdapterTVShow.Fill(MysqlDtTVShow)
             'update the combobox selection
             getAutocomplete_Genres_TV()
 
@@ -237,8 +237,8 @@ Partial Public Class MenuStrip
 
                 MysqlDtGenres.Rows.Clear()
                 MysqlDtGenreslinkmovie.Rows.Clear()
-                MySqlDataAdapter10.Fill(MysqlDtGenres)
-                MySqlDataAdapter11.Fill(MysqlDtGenreslinkmovie)
+                MySqlDataAdapterGenre.Fill(MysqlDtGenres)
+                MySqlDataAdapterGenreLinkMovie.Fill(MysqlDtGenreslinkmovie)
 
 
                 trans = MysqlConn.BeginTransaction()
@@ -274,7 +274,7 @@ Partial Public Class MenuStrip
 
                 'retreive movie and repopulate datagridview------------------------------------
                 MysqlDtMovies.Rows.Clear()
-                MySqlDataAdapter1.Fill(MysqlDtMovies)
+                MySqlDataAdapterMovie.Fill(MysqlDtMovies)
                 'update the combobox selection
                 getAutocomplete_Genres()
 
@@ -326,8 +326,8 @@ Partial Public Class MenuStrip
                 MysqlDtGenres.Rows.Clear()
                 ' Refilled so the c14 text below reflects the move just made.
                 MysqlDtGenreslinkmovie.Rows.Clear()
-                MySqlDataAdapter10.Fill(MysqlDtGenres)
-                MySqlDataAdapter11.Fill(MysqlDtGenreslinkmovie)
+                MySqlDataAdapterGenre.Fill(MysqlDtGenres)
+                MySqlDataAdapterGenreLinkMovie.Fill(MysqlDtGenreslinkmovie)
 
                 Dim movieLinks = From row As DataRow In MysqlDtGenreslinkmovie.Rows _
                               Where row.Item("idMovie") = selectedNodeId _
@@ -349,7 +349,7 @@ Partial Public Class MenuStrip
 
             'retreive movie and repopulate datagridview------------------------------------
             MysqlDtMovies.Rows.Clear()
-            MySqlDataAdapter1.Fill(MysqlDtMovies)
+            MySqlDataAdapterMovie.Fill(MysqlDtMovies)
             'update the combobox selection
             getAutocomplete_Genres()
 

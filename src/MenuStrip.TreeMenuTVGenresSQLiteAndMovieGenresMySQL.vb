@@ -85,8 +85,8 @@ Partial Public Class MenuStrip
                 ' links as they now stand in the database.
                 MysqlDtGenres.Rows.Clear()
                 MysqlDtGenreslinktvshow.Rows.Clear()
-                myAdapter10.Fill(MysqlDtGenres)
-                myAdapter15.Fill(MysqlDtGenreslinktvshow)
+                SQLiteAdapterGenre.Fill(MysqlDtGenres)
+                SQLiteAdapterGenreLinkTVShow.Fill(MysqlDtGenreslinktvshow)
 
                 ' A second transaction holds all the c08 updates, so they commit together.
                 SQLtransact = SQLconnect.BeginTransaction()
@@ -168,8 +168,8 @@ Partial Public Class MenuStrip
                 ' The tables are refilled so the rebuilt c08 reflects the moved link.
                 MysqlDtGenres.Rows.Clear()
                 MysqlDtGenreslinktvshow.Rows.Clear()
-                myAdapter10.Fill(MysqlDtGenres)
-                myAdapter15.Fill(MysqlDtGenreslinktvshow)
+                SQLiteAdapterGenre.Fill(MysqlDtGenres)
+                SQLiteAdapterGenreLinkTVShow.Fill(MysqlDtGenreslinktvshow)
 
                 Dim showLinks = (From row1 As DataRow In MysqlDtGenreslinktvshow.Rows
                               Where row1("idshow").ToString = selectedNodeId
@@ -195,7 +195,7 @@ Partial Public Class MenuStrip
             ' The show table is refilled after the c08 changes, then the autocomplete and the tree
             ' are rebuilt from the refreshed tables.
             MysqlDtTVShow.Rows.Clear()
-            myAdapter12.Fill(MysqlDtTVShow)
+            SQLiteAdapterTVShow.Fill(MysqlDtTVShow)
             getAutocomplete_Genres_TV()
             TreeView1.Nodes.Clear()
             fillTreeView_Frodo_Genres_TV()
@@ -270,8 +270,8 @@ Partial Public Class MenuStrip
                 ' The tables are refilled so c14 is built from the links just committed.
                 MysqlDtGenres.Rows.Clear()
                 MysqlDtGenreslinkmovie.Rows.Clear()
-                MySqlDataAdapter10.Fill(MysqlDtGenres)
-                MySqlDataAdapter11.Fill(MysqlDtGenreslinkmovie)
+                MySqlDataAdapterGenre.Fill(MysqlDtGenres)
+                MySqlDataAdapterGenreLinkMovie.Fill(MysqlDtGenreslinkmovie)
 
                 ' A second transaction holds all the c14 updates, so they commit together.
                 trans = MysqlConn.BeginTransaction()
@@ -340,8 +340,8 @@ Partial Public Class MenuStrip
 
                     MysqlDtGenres.Rows.Clear()
                     MysqlDtGenreslinkmovie.Rows.Clear()
-                    MySqlDataAdapter10.Fill(MysqlDtGenres)
-                    MySqlDataAdapter11.Fill(MysqlDtGenreslinkmovie)
+                    MySqlDataAdapterGenre.Fill(MysqlDtGenres)
+                    MySqlDataAdapterGenreLinkMovie.Fill(MysqlDtGenreslinkmovie)
 
                     Dim movieLinks = (From row As DataRow In MysqlDtGenreslinkmovie.Rows
                               Where row("idMovie").ToString = selectedNodeId
@@ -368,7 +368,7 @@ Partial Public Class MenuStrip
             End If
             ' Movies are reloaded so the autocomplete and the rebuilt tree show the new c14 text.
             MysqlDtMovies.Rows.Clear()
-            MySqlDataAdapter1.Fill(MysqlDtMovies)
+            MySqlDataAdapterMovie.Fill(MysqlDtMovies)
             getAutocomplete_Genres()
             TreeView1.Nodes.Clear()
             fillTreeView_Frodo_Genres()

@@ -108,28 +108,28 @@ Partial Public Class MenuStrip
                 MysqlConn.Open()
 
                 'The following commands create the data adapters for each table
-                MySqlDataAdapter1 = New MySqlDataAdapter("SELECT * FROM movie", MysqlConn)
+                MySqlDataAdapterMovie = New MySqlDataAdapter("SELECT * FROM movie", MysqlConn)
                 MySqlDataAdapterSets = New MySqlDataAdapter("SELECT * FROM sets", MysqlConn)
                 MySqlDataAdapterSetlinkmovie = New MySqlDataAdapter("SELECT * FROM setlinkmovie", MysqlConn)
-                MySqlDataAdapter4 = New MySqlDataAdapter("SELECT * FROM files", MysqlConn)
-                MySqlDataAdapter5 = New MySqlDataAdapter("SELECT * FROM path", MysqlConn)
-                MySqlDataAdapter6 = New MySqlDataAdapter("SELECT * FROM bookmark", MysqlConn)
-                MySqlDataAdapter7 = New MySqlDataAdapter("SELECT * FROM episode", MysqlConn)
-                MySqlDataAdapter8 = New MySqlDataAdapter("SELECT * FROM actors", MysqlConn)
-                MySqlDataAdapter9 = New MySqlDataAdapter("SELECT * FROM actorlinkmovie", MysqlConn)
+                MySqlDataAdapterFiles = New MySqlDataAdapter("SELECT * FROM files", MysqlConn)
+                MySqlDataAdapterPath = New MySqlDataAdapter("SELECT * FROM path", MysqlConn)
+                MySqlDataAdapterBookmark = New MySqlDataAdapter("SELECT * FROM bookmark", MysqlConn)
+                MySqlDataAdapterEpisode = New MySqlDataAdapter("SELECT * FROM episode", MysqlConn)
+                MySqlDataAdapterActors = New MySqlDataAdapter("SELECT * FROM actors", MysqlConn)
+                MySqlDataAdapterActorLinkMovie = New MySqlDataAdapter("SELECT * FROM actorlinkmovie", MysqlConn)
                 ' The builder is attached only to this adapter instance, so generated update
                 ' commands exist only for the movie table as loaded here.
-                MysqlCommandBuilder = New MySqlCommandBuilder(MySqlDataAdapter1)
+                MysqlCommandBuilder = New MySqlCommandBuilder(MySqlDataAdapterMovie)
 
-                MySqlDataAdapter1.Fill(MysqlDtMovies)
+                MySqlDataAdapterMovie.Fill(MysqlDtMovies)
                 MySqlDataAdapterSets.Fill(MysqlDtSets)
                 MySqlDataAdapterSetlinkmovie.Fill(MysqlDtSetlinkmovie)
-                MySqlDataAdapter4.Fill(MysqlDtFiles)
-                MySqlDataAdapter5.Fill(MysqlDtPath)
-                MySqlDataAdapter6.Fill(MysqlDtBookmark)
-                MySqlDataAdapter7.Fill(MysqlDtEpisode)
-                MySqlDataAdapter8.Fill(MysqlDtActors)
-                MySqlDataAdapter9.Fill(MysqlDtActorLinkMovie)
+                MySqlDataAdapterFiles.Fill(MysqlDtFiles)
+                MySqlDataAdapterPath.Fill(MysqlDtPath)
+                MySqlDataAdapterBookmark.Fill(MysqlDtBookmark)
+                MySqlDataAdapterEpisode.Fill(MysqlDtEpisode)
+                MySqlDataAdapterActors.Fill(MysqlDtActors)
+                MySqlDataAdapterActorLinkMovie.Fill(MysqlDtActorLinkMovie)
 
                 ' This is reached only if Open and every Fill succeed. If a Fill fails after Open,
                 ' the connection stays open and later calls take the "already open" branch.
@@ -166,17 +166,17 @@ Partial Public Class MenuStrip
         'This method will get called after each tag is written to the database, 
         'in order to keep the datatables in sync with the mysql database!!!
 
-        MySqlDataAdapter1 = New MySqlDataAdapter("SELECT * FROM movie", MysqlConn)
+        MySqlDataAdapterMovie = New MySqlDataAdapter("SELECT * FROM movie", MysqlConn)
         MySqlDataAdapterSets = New MySqlDataAdapter("SELECT * FROM sets", MysqlConn)
         MySqlDataAdapterSetlinkmovie = New MySqlDataAdapter("SELECT * FROM setlinkmovie", MysqlConn)
-        MySqlDataAdapter4 = New MySqlDataAdapter("SELECT * FROM files", MysqlConn)
-        MySqlDataAdapter5 = New MySqlDataAdapter("SELECT * FROM path", MysqlConn)
-        MySqlDataAdapter6 = New MySqlDataAdapter("SELECT * FROM bookmark", MysqlConn)
-        MySqlDataAdapter7 = New MySqlDataAdapter("SELECT * FROM episode", MysqlConn)
-        MySqlDataAdapter8 = New MySqlDataAdapter("SELECT * FROM actors", MysqlConn)
-        MySqlDataAdapter9 = New MySqlDataAdapter("SELECT * FROM actorlinkmovie", MysqlConn)
-        MySqlDataAdapter10 = New MySqlDataAdapter("SELECT * FROM genre", MysqlConn)
-        MySqlDataAdapter11 = New MySqlDataAdapter("SELECT * FROM genrelinkmovie", MysqlConn)
+        MySqlDataAdapterFiles = New MySqlDataAdapter("SELECT * FROM files", MysqlConn)
+        MySqlDataAdapterPath = New MySqlDataAdapter("SELECT * FROM path", MysqlConn)
+        MySqlDataAdapterBookmark = New MySqlDataAdapter("SELECT * FROM bookmark", MysqlConn)
+        MySqlDataAdapterEpisode = New MySqlDataAdapter("SELECT * FROM episode", MysqlConn)
+        MySqlDataAdapterActors = New MySqlDataAdapter("SELECT * FROM actors", MysqlConn)
+        MySqlDataAdapterActorLinkMovie = New MySqlDataAdapter("SELECT * FROM actorlinkmovie", MysqlConn)
+        MySqlDataAdapterGenre = New MySqlDataAdapter("SELECT * FROM genre", MysqlConn)
+        MySqlDataAdapterGenreLinkMovie = New MySqlDataAdapter("SELECT * FROM genrelinkmovie", MysqlConn)
 
 
         ' Each table is emptied before its Fill, since the tables have no primary key and Fill
@@ -192,17 +192,17 @@ Partial Public Class MenuStrip
         MysqlDtActorLinkMovie.Clear()
         MysqlDtGenres.Clear()
         MysqlDtGenreslinkmovie.Clear()
-        MySqlDataAdapter1.Fill(MysqlDtMovies)
+        MySqlDataAdapterMovie.Fill(MysqlDtMovies)
         MySqlDataAdapterSets.Fill(MysqlDtSets)
         MySqlDataAdapterSetlinkmovie.Fill(MysqlDtSetlinkmovie)
-        MySqlDataAdapter4.Fill(MysqlDtFiles)
-        MySqlDataAdapter5.Fill(MysqlDtPath)
-        MySqlDataAdapter6.Fill(MysqlDtBookmark)
-        MySqlDataAdapter7.Fill(MysqlDtEpisode)
-        MySqlDataAdapter8.Fill(MysqlDtActors)
-        MySqlDataAdapter9.Fill(MysqlDtActorLinkMovie)
-        MySqlDataAdapter10.Fill(MysqlDtGenres)
-        MySqlDataAdapter11.Fill(MysqlDtGenreslinkmovie)
+        MySqlDataAdapterFiles.Fill(MysqlDtFiles)
+        MySqlDataAdapterPath.Fill(MysqlDtPath)
+        MySqlDataAdapterBookmark.Fill(MysqlDtBookmark)
+        MySqlDataAdapterEpisode.Fill(MysqlDtEpisode)
+        MySqlDataAdapterActors.Fill(MysqlDtActors)
+        MySqlDataAdapterActorLinkMovie.Fill(MysqlDtActorLinkMovie)
+        MySqlDataAdapterGenre.Fill(MysqlDtGenres)
+        MySqlDataAdapterGenreLinkMovie.Fill(MysqlDtGenreslinkmovie)
 
     End Sub
 
